@@ -109,6 +109,58 @@ Partial Public Class CmMessageModel
     End Function
 
     ''' <summary>
+    ''' メッセージワーク読込
+    ''' </summary>
+    ''' <param name="terminalId">クライアント端末コード</param>
+    ''' <param name="sessionId">セッションID</param>
+    ''' <returns>メッセージワーク結果モデル</returns>
+    Public Function GetTargetWkMessageData(ByVal terminalId As String, ByVal sessionId As String, ByVal messageNo As String) As WkMessageSendDataResultModel
+        Dim objActiveX As Object = Nothing
+        Dim ret As New WkMessageSendDataResultModel
+        Dim retValue() As String
+        Dim clsCache As New WebFunction.CacheFunction
+        If (clsCache.ConnectCache(sessionId, terminalId, True) = False) Then
+            With ret.LoginCheckResult
+                .ErrorHandle = CInt(clsCache.ErrorHandle)
+                .ErrMsgInfo = clsCache.ErrorMessageInfo
+            End With
+            Return ret
+        End If
+        Dim clsLogFile As New WebFunction.LogFileFunction
+        Try
+            objActiveX = clsCache.Factory.Static("Wk.MessageSendData")
+            retValue = objActiveX.GetTargetData(messageNo).ToString.Split(ControlChars.Tab)
+            With ret
+                ' Fields 0 to 11 are laid out as in GetTargetMessageSendData, then the address
+                ' group of the first destination.
+                .MessageNo = retValue(0)
+                .PatientId = retValue(1)
+                .PatientName = retValue(2)
+                .Importance = retValue(3)
+                .ImportanceName = retValue(4)
+                .Subject = retValue(5)
+                .BodyText = retValue(6)
+                .LimitDate = retValue(7)
+                .ReadRequestFlg = retValue(8)
+                .DelFlg = retValue(9)
+                .CreationInfo = SetRevisionInfo(retValue(10))
+                .RevisionInfo = SetRevisionInfo(retValue(11))
+                .AddressGroupClass = retValue(12)
+                .AddressGroupId = retValue(13)
+                .AddressGroupName = retValue(14)
+            End With
+        Catch ex As Exception
+            clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR, "CmMessageModel", "GetTargetWkMessageData", ex.ToString)
+        Finally
+            clsCache.ReleaseObject(objActiveX)
+        End Try
+        clsCache.DisConnectCache(terminalId)
+        clsLogFile = Nothing
+        clsCache = Nothing
+        Return ret
+    End Function
+
+    ''' <summary>
     ''' 特定メッセージ（受信）取得処理
     ''' </summary>
     ''' <param name="terminalId">クライアント端末コード</param>
@@ -337,9 +389,7 @@ Partial Public Class CmMessageModel
         Try
             'Instance generation
             Dim clsid As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
-            ' The condition list is a COM object created from this class ID, so that class must be
-            ' registered on the server machine.
-            objList = Activator.CreateInstance(Marshal.GetTypeFromCLSID(clsid))
+            objList = New CacheActiveX.Syslist
             'Extraction condition
             objList.Add(dispMode.ToString())
             objList.Add(dispExpiration.ToString())

@@ -60,7 +60,7 @@ Partial Public Class CmMessageModel
 
         Try
             'セグメント情報取得
-            segment = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))), CacheActiveX.Syslist)
+            segment = New CacheActiveX.Syslist
             With segment
                 .Add(dispMode.ToString)
                 .Add(dispExpiration.ToString)
@@ -74,7 +74,7 @@ Partial Public Class CmMessageModel
                 '送信データ絞込条件
             End With
             'メッセージ受信データ取得条件
-            segment1 = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))), CacheActiveX.Syslist)
+            segment1 = New CacheActiveX.Syslist
             With segment1
                 .Add(dispMode.ToString)
                 .Add(dispExpiration.ToString)
@@ -281,7 +281,7 @@ Partial Public Class CmMessageModel
         Try
 
             'セグメント情報取得
-            segment = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))), CacheActiveX.Syslist)
+            segment = New CacheActiveX.Syslist
             With segment
                 .Add(dispMode.ToString)
                 .Add(dispExpiration.ToString)
@@ -433,7 +433,7 @@ Partial Public Class CmMessageModel
 
         Try
             'セグメント情報取得
-            segment = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))), CacheActiveX.Syslist)
+            segment = New CacheActiveX.Syslist
             With segment
                 .Add(dispMode.ToString)
                 .Add(dispExpiration.ToString)
@@ -709,7 +709,7 @@ Partial Public Class CmMessageModel
             cache.Factory.TransactionStart()
 
             'マスター情報取得
-            segment = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))), CacheActiveX.Syslist)
+            segment = New CacheActiveX.Syslist
             With segment
                 .Add(stampId)
                 .Add(importance.ToString)
@@ -720,7 +720,7 @@ Partial Public Class CmMessageModel
                 .Add(readRequestFlg.ToString)
                 .Add(processInfo)
             End With
-            segment1 = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))), CacheActiveX.Syslist)
+            segment1 = New CacheActiveX.Syslist
             With segment1
                 .Add(stampCategory)
                 .Add(parentId)

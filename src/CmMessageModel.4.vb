@@ -41,10 +41,9 @@ Partial Public Class CmMessageModel
             cache.Factory.TransactionStart()
 
 
-            ' The list object is created from its COM class id and cast to CacheActiveX.Syslist,
-            ' because the type is not constructed with New here. SetAddressGroup creates its list
-            ' the same way with the same id.
-            Dim classType As Type = System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))
+            ' The list object is created from its type and cast to CacheActiveX.Syslist.
+            ' SetAddressGroup creates its list the same way.
+            Dim classType As Type = GetType(CacheActiveX.Syslist)
             cacheList = CType(Activator.CreateInstance(classType), CacheActiveX.Syslist)
 
             ' The order of these Add calls is the field order SetData receives: stamp id, process
@@ -510,6 +509,50 @@ Partial Public Class CmMessageModel
         Return result
     End Function
 
+    ''' <summary>
+    ''' 一覧表示先の名称を取得します（画面レイアウト "DispInfo"/"Destination" の名称）
+    ''' </summary>
+    ''' <param name="terminalId">端末ID</param>
+    ''' <param name="sessionId">セッションID</param>
+    ''' <param name="moduleName">モジュール名</param>
+    ''' <returns>表示先名称</returns>
+    Public Function GetDestinationName(ByVal terminalId As String, ByVal sessionId As String, ByVal moduleName As String) As String
+        Dim result As String = String.Empty
+        Dim cache As New CacheFunction
+        If cache.ConnectCache(sessionId, terminalId, True) = False Then
+            Return result
+        End If
+
+        Dim log As New LogFileFunction
+        Dim cacheData As Object = Nothing
+        Dim layoutKey As New CacheActiveX.Syslist
+        Dim layoutData As New CacheActiveX.Syslist
+
+        Try
+            layoutKey.Add(moduleName)
+            layoutKey.Add(0)
+            layoutKey.Add("DispInfo")
+            layoutKey.Add("Destination")
+            cacheData = cache.Factory.Static("Cm.Layout")
+            ' A return of 1 fills layoutData; item 1 is the layout name.
+            If cacheData.GetData(sessionId, layoutKey, layoutData) = 1 Then
+                result = CStr(layoutData(1))
+            End If
+
+        Catch ex As Exception
+            log.WriteLog(terminalId, LogFileFunction.LogType.Debug, "CmMessageModel", "GetDestinationName", ex.ToString)
+            result = String.Empty
+        Finally
+            cache.ReleaseObject(cacheData)
+        End Try
+
+        cache.DisConnectCache(terminalId)
+        log = Nothing
+        cache = Nothing
+
+        Return result
+    End Function
+
 #Region "対象者グループ（アドレス帳グループ）"
 
     ''' <summary>
@@ -541,7 +584,7 @@ Partial Public Class CmMessageModel
             cache.Factory.TransactionStart()
 
 
-            Dim classType As Type = System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))
+            Dim classType As Type = GetType(CacheActiveX.Syslist)
             cacheList = CType(Activator.CreateInstance(classType), CacheActiveX.Syslist)
 
             ' Field order for Mst.AddressGroup is group id, name, class, display number, detail

@@ -299,11 +299,9 @@ Partial Public Class CmMessageModel
 
         Try
 
-            ' Syslist is created from its COM class ID. The same ID is used for every parameter
-            ' list in this file.
+            ' Each parameter list in this file is a new CacheActiveX.Syslist.
             Dim paramSysList As New Guid("{61877501-F23B-41B3-AC08-0BC10CDF6707}")
-            dispModelParam = CType(Activator.CreateInstance(Type.[GetTypeFromCLSID](paramSysList)), _
-                                                         Syslist)
+            dispModelParam = New CacheActiveX.Syslist
             ' Syslist entries are positional, so keep this order. The sixth entry is the Integer
             ' 0, not a string.
             dispModelParam.Add(dispMode.ToString())
@@ -317,8 +315,7 @@ Partial Public Class CmMessageModel
             dispModelParam.Add(sortType.ToString())
 
             Dim paramSysList1 As New Guid("{61877501-F23B-41B3-AC08-0BC10CDF6707}")
-            dispModelParam1 = CType(Activator.CreateInstance(Type.[GetTypeFromCLSID](paramSysList1)), _
-                                                         Syslist)
+            dispModelParam1 = New CacheActiveX.Syslist
             ' This list has a different layout from dispModelParam: a fixed "1" sits third and
             ' dispDeleted moves to fourth. The two lists are not interchangeable.
             dispModelParam1.Add(dispMode.ToString())
@@ -597,8 +594,7 @@ Partial Public Class CmMessageModel
 
             '日付系は、検索実行日と患者選択日まで遡れる日数を元に、検索前に算出＞Cache処理へ渡す形
             Dim paramSysList As New Guid("{61877501-F23B-41B3-AC08-0BC10CDF6707}")
-            dispModelParam = CType(Activator.CreateInstance(Type.[GetTypeFromCLSID](paramSysList)), _
-                                                         Syslist)
+            dispModelParam = New CacheActiveX.Syslist
             dispModelParam.Add(patientId)
             dispModelParam.Add(startDate.ToString())
             dispModelParam.Add(endDate.ToString())

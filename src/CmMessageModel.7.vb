@@ -28,8 +28,7 @@ Partial Public Class CmMessageModel
 
             'クラスファクトリオブジェクト生成
             Dim CacheSysListClsId As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
-            ' The Caché list type is looked up by its COM class ID at run time.
-            cacheSyslist = Activator.CreateInstance(Marshal.GetTypeFromCLSID(CacheSysListClsId))
+            cacheSyslist = New CacheActiveX.Syslist
             ' Parameters go to the server in the order given. An empty paraList sends an empty
             ' list.
             For i = 0 To paraList.Count - 1

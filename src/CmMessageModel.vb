@@ -46,7 +46,7 @@ Partial Public Class CmMessageModel
 			' Each field's position comes from the order of the Add calls: 18 entries,
 			' numbered in the trailing comments. Inserting, removing or reordering a call
 			' shifts every later field.
-			objSyslist = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(ClassGUID)), CacheActiveX.Syslist)
+			objSyslist = New CacheActiveX.Syslist
 			objSyslist.Add(messageNo)			'01.メッセージ管理番号
 			objSyslist.Add(patientId)			'02.患者ＩＤ
 			objSyslist.Add(importance)		'03.重要度
@@ -120,10 +120,10 @@ Partial Public Class CmMessageModel
 		Try
 			factory.Factory.TransactionStart()
 
-			' This uses the same COM class id as SetMessageSendData. Here the list holds five
+			' As in SetMessageSendData, the list is a Syslist. Here it holds five
 			' positional entries in the commented order.
 			Dim ClassGUID As Guid = New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
-			objSyslist = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(ClassGUID)), CacheActiveX.Syslist)
+			objSyslist = New CacheActiveX.Syslist
 			objSyslist.Add(messageNo)			                    '01.メッセージ管理番号
 			' Entries are added as text, so integer arguments are converted with ToString.
 			objSyslist.Add(addressGroupClass.ToString)	        '02.宛先区分
@@ -182,7 +182,7 @@ Partial Public Class CmMessageModel
 			Dim ClassGUID As Guid = New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
 			' This list holds six positional entries, and the order of the Add calls fixes
 			' each field's position.
-			objSyslist = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(ClassGUID)), CacheActiveX.Syslist)
+			objSyslist = New CacheActiveX.Syslist
 			objSyslist.Add(messageNo)			                      '01.メッセージ管理番号
 			objSyslist.Add(processSeq.ToString)	              '02.処理順序
 			objSyslist.Add(activityType.ToString)			          '03.処理アクティビティ種別
@@ -213,6 +213,75 @@ Partial Public Class CmMessageModel
 		factory = Nothing
 
 		Return response
+	End Function
+
+	''' <summary>
+	''' 発信・下書更新（メッセージワーク）
+	''' </summary>
+	''' <param name="relativeDateCode">相対日付コード</param>
+	''' <param name="relativeDate">相対日付</param>
+	Public Function SetWkMessageSendData(ByVal terminalId As String, ByVal sessionId As String, ByVal messageNo As String, ByVal patientId As String, _
+																			 ByVal importance As String, ByVal subject As String, ByVal bodyText As String, ByVal relativeDateCode As String, _
+																			 ByVal relativeDate As String, ByVal readRequestFlg As String, ByVal addressInfo As String, ByVal processInfo As String, _
+																			 ByVal departmentCode As String, ByVal enforcedInfoUserId As String) As String
+
+		Dim response As String = CStr(0)
+		Dim factory As New CacheFunction()
+		Dim objSyslist As CacheActiveX.Syslist = Nothing
+		Dim ins As Object = Nothing
+		' ソケット通信
+		If (Not factory.ConnectCache(sessionId, terminalId, True)) Then
+			Return response
+		End If
+		'ログ出力クラス
+		Dim logWriter As New LogFileFunction()
+		Try
+			factory.Factory.TransactionStart()
+
+			' As in SetMessageSendData, a relative date code replaces relativeDate with the computed date.
+			If ((relativeDateCode.Length > 0) AndAlso (CDbl(relativeDateCode) <> 0)) Then
+				ins = factory.Factory.Static("MstC.RelativeDate")
+				relativeDate = ins.GetCalculationDate(relativeDateCode, relativeDate, "")
+				factory.ReleaseObject(ins)
+			End If
+
+			objSyslist = New CacheActiveX.Syslist
+			objSyslist.Add(messageNo)			'01.メッセージ管理番号
+			objSyslist.Add(patientId)			'02.患者ＩＤ
+			objSyslist.Add(importance)		'03.重要度
+			objSyslist.Add(subject)				'04.件名
+			objSyslist.Add(bodyText)			'05.本文
+			objSyslist.Add(relativeDate)	'06.期限日時
+			objSyslist.Add(readRequestFlg)	'07.既読確認フラグ
+			objSyslist.Add(addressInfo)		'08.宛先構成情報
+			objSyslist.Add(processInfo)		'09.処理情報
+			objSyslist.Add(departmentCode)	'10.診療科コード
+			objSyslist.Add(enforcedInfoUserId)	'11.実施者ID
+
+			ins = factory.Factory.Static("Wk.MessageSendData")
+			response = ins.SetData(sessionId, objSyslist)
+
+			'処理成功分だけコミットする
+			If (response <> "0") Then
+				factory.Factory.TransactionCommit()
+			Else
+				factory.Factory.TransactionRollBack()
+			End If
+		Catch objException As Exception
+			factory.Factory.TransactionRollBack()
+			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERROR_LOG, "CmMessageModel", "SetWkMessageSendData", objException.ToString)
+			response = CStr(0)
+		Finally
+			factory.ReleaseObject(objSyslist)
+			factory.ReleaseObject(ins)
+		End Try
+		'DBとの接続を解除する
+		factory.DisConnectCache(terminalId)
+		logWriter = Nothing
+		factory = Nothing
+
+		Return response
+
 	End Function
 
 #End Region
@@ -251,6 +320,45 @@ Partial Public Class CmMessageModel
 			factory.Factory.TransactionRollBack()
 			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERROR_LOG, "CmMessageModel", "DeleteMessageSendData", objException.ToString)
 			response = 0
+		Finally
+			factory.ReleaseObject(ins)
+		End Try
+		'DBとの接続を解除する
+		factory.DisConnectCache(terminalId)
+		logWriter = Nothing
+		factory = Nothing
+
+		Return response
+	End Function
+
+	''' <summary>
+	''' メッセージワーク物理削除
+	''' </summary>
+	Public Function DeleteWkMessageSendData(ByVal terminalId As String, ByVal sessionId As String, ByVal messageNo As String) As String
+		Dim response As String = CStr(0)
+		Dim factory As New CacheFunction()
+		If (Not factory.ConnectCache(sessionId, terminalId, True)) Then
+			Return response
+		End If
+		'ログ出力クラス
+		Dim logWriter As New LogFileFunction()
+		Dim ins As Object = Nothing
+		Try
+			factory.Factory.TransactionStart()
+
+			ins = factory.Factory.Static("Wk.MessageSendData")
+			response = CStr(ins.DeleteData(sessionId, messageNo))
+
+			'処理成功分だけコミットする
+			If (response = "1") Then
+				factory.Factory.TransactionCommit()
+			Else
+				factory.Factory.TransactionRollBack()
+			End If
+		Catch objException As Exception
+			factory.Factory.TransactionRollBack()
+			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERROR_LOG, "CmMessageModel", "DeleteWkMessageSendData", objException.ToString)
+			response = CStr(0)
 		Finally
 			factory.ReleaseObject(ins)
 		End Try

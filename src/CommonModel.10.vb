@@ -102,11 +102,10 @@ Partial Public Class CommonModel
             End If
 
 
-            ' The argument list is a COM object created from this CLSID and used as
-            ' CacheActiveX.Syslist. The back end reads its entries by position, so the order
+            ' The argument list is a CacheActiveX.Syslist. The back end reads its entries by position, so the order
             ' of the Add calls is part of the contract.
             Dim wkGuid As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
-            wkSysList = Activator.CreateInstance(Type.GetTypeFromCLSID(wkGuid))
+            wkSysList = New CacheActiveX.Syslist
 
             ' Order: patient, order number, order type, enforced date, modality, GoGlobal
             ' mode, end flag. piNatMode is not sent.
@@ -210,7 +209,7 @@ Partial Public Class CommonModel
 
             '患者IDクラス
             Dim guid As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
-            sys = Activator.CreateInstance(Type.GetTypeFromCLSID(guid))
+            sys = New CacheActiveX.Syslist
             sys.Add(patientId)
             ' The patient ID is the only Syslist entry.
             patientInfo = cf.Factory.Static("Pp.IrregularId")
@@ -276,7 +275,7 @@ Partial Public Class CommonModel
 
             Dim guid As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
             ' 書式変換したデータを配列に格納する。
-            sc = Activator.CreateInstance(Type.GetTypeFromCLSID(guid))
+            sc = New CacheActiveX.Syslist
             ' Sixteen fields, read by position on the back end: device, terminal, IP, user,
             ' assignment, patient, department, function, information type, operation, info ID,
             ' sequence, sub ID, info type, date, time.
@@ -543,7 +542,7 @@ Partial Public Class CommonModel
             '**************************Syslist作成**************************
             Dim wkGuid As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
             ' Order: date, time, patient ID.
-            list = Activator.CreateInstance(Type.GetTypeFromCLSID(wkGuid))
+            list = New CacheActiveX.Syslist
             list.Add(piDate)
             list.Add(piTime)
             list.Add(piPatientID)

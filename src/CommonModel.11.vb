@@ -23,7 +23,7 @@ Partial Public Class CommonModel
 
         ' The Syslist is created before the Try block, so a failure here reaches the caller
         ' without being logged. It is released in Finally.
-        Dim meTyp As System.Type = System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))
+        Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
         Dim objSysInfo As CacheActiveX.Syslist = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
 
         ' These start empty and are read back after the Caché call as output arguments. If the
@@ -123,7 +123,7 @@ Partial Public Class CommonModel
         Dim oCacheFncClass As New WebFunction.CacheFunction
 
         Dim strMethodName As String = "Cm.PatientIdConversionLibrary"
-        Dim meTyp As System.Type = System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))
+        Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
         Dim objSysInfo As CacheActiveX.Syslist = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
         Dim oCacheObj As Object = Nothing
 
@@ -195,7 +195,7 @@ Partial Public Class CommonModel
         Dim oCacheFncClass As New WebFunction.CacheFunction
 
         Dim strMethodName As String = "Cm.PatientIdConversionLibrary"
-        Dim meTyp As System.Type = System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))
+        Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
         Dim objSysInfo As CacheActiveX.Syslist = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
         Dim oCacheObj As Object = Nothing
 
@@ -262,7 +262,7 @@ Partial Public Class CommonModel
         Dim oCacheFncClass As New WebFunction.CacheFunction
 
         Dim strMethodName As String = "Cm.PatientIdConversionLibrary"
-        Dim meTyp As System.Type = System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))
+        Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
         Dim objSysInfo As CacheActiveX.Syslist = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
         Dim oCacheObj As Object = Nothing
 
@@ -322,7 +322,7 @@ Partial Public Class CommonModel
         Dim oCacheFncClass As New WebFunction.CacheFunction
 
         Dim strMethodName As String = "Cm.PatientIdConversionLibrary"
-        Dim meTyp As System.Type = System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))
+        Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
         Dim objSysInfo As CacheActiveX.Syslist = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
         Dim oCacheObj As Object = Nothing
 
@@ -382,7 +382,7 @@ Partial Public Class CommonModel
         Dim oCacheFncClass As New WebFunction.CacheFunction
 
         Dim strMethodName As String = "Cm.PatientIdConversionLibrary"
-        Dim meTyp As System.Type = System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))
+        Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
         Dim objSysInfo As CacheActiveX.Syslist = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
         Dim oCacheObj As Object = Nothing
 
@@ -432,7 +432,7 @@ Partial Public Class CommonModel
     Friend Shared Function ConvertSysList(ByVal piStrArrayData() As String) As CacheActiveX.Syslist
 
         ' Each call creates a new Syslist, which the caller receives.
-        Dim meTyp As System.Type = System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))
+        Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
         Dim objSysInfo As CacheActiveX.Syslist = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
 
         ' Nothing yields an empty Syslist rather than Nothing, so the multi-patient calls always
@@ -543,7 +543,7 @@ Partial Public Class CommonModel
 
             ' The Syslist is created only after a successful connect. On the failed-connect path,
             ' Finally releases it while it is still Nothing.
-            Dim meTyp As System.Type = System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))
+            Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
             sysList = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
             ' The parameterList order becomes positions 1 upward. A Nothing list or Nothing
             ' element throws and ends as a logged exception with an empty result.
@@ -637,7 +637,7 @@ Partial Public Class CommonModel
 
         Dim oCacheFncClass As New WebFunction.CacheFunction
 
-        Dim meTyp As System.Type = System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))
+        Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
         Dim objSysInfo As CacheActiveX.Syslist = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
 
         ' ReDim Preserve below sets the upper bound to 6, giving seven elements. A three-element

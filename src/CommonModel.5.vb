@@ -281,7 +281,7 @@ Partial Public Class CommonModel
         Dim _retSys As CacheActiveX.Syslist
 
         Dim guid As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
-        _syslist = DirectCast(System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(guid)), CacheActiveX.Syslist)
+        _syslist = New CacheActiveX.Syslist
 
         Dim _cacheControl As New WebFunction.CacheFunction
 
@@ -299,7 +299,7 @@ Partial Public Class CommonModel
             Return _retList
         End If
         Dim guid2 As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
-        _retSys = DirectCast(System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(guid2)), CacheActiveX.Syslist)
+        _retSys = New CacheActiveX.Syslist
 
         Try
             ' OriginalInfo items are passed in array order. When it is Nothing, an empty list
@@ -373,7 +373,7 @@ Partial Public Class CommonModel
             End If
 
             Dim guid As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
-            _paramList = DirectCast(System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(guid)), CacheActiveX.Syslist)
+            _paramList = New CacheActiveX.Syslist
 
             ' The parameter list is positional: post code first, base date second.
             _paramList.Add(piPostCode)  ' ポストコード

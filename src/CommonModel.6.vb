@@ -55,13 +55,13 @@ Partial Public Class CommonModel
         Dim retDetailList As Syslist
         ' Both lists are created before the Try so the Finally block always hands a
         ' non-Nothing object to ReleaseObject, even if the Try fails on its first line.
-        retList = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))), CacheActiveX.Syslist)
-        retDetailList = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))), CacheActiveX.Syslist)
+        retList = New CacheActiveX.Syslist
+        retDetailList = New CacheActiveX.Syslist
         Try
             '----------------------------'
             ' 入力データ一段目（基本）のリスト検索用ｵﾌﾞｼﾞｪｸﾄ作成
             '----------------------------'
-            retList = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))), CacheActiveX.Syslist)
+            retList = New CacheActiveX.Syslist
             ' An empty stampList sends an empty Syslist. A Nothing list throws here and is
             ' reported through the Catch as error 99.
             For stampCnt As Integer = 0 To stampList.Count - 1
@@ -71,7 +71,7 @@ Partial Public Class CommonModel
             '----------------------------'
             ' 入力データ二段目（詳細）のリスト検索用ｵﾌﾞｼﾞｪｸﾄ作成
             '----------------------------'
-            retDetailList = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))), CacheActiveX.Syslist)
+            retDetailList = New CacheActiveX.Syslist
             For detailCnt As Integer = 0 To detailList.Count - 1
                 retDetailList.Add(detailList(detailCnt))
             Next
@@ -350,7 +350,7 @@ Partial Public Class CommonModel
             End If
 
             'パラメータのSyslistオブジェクトの生成
-            oInData = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))), CacheActiveX.Syslist)
+            oInData = New CacheActiveX.Syslist
             ' The five values are added in a fixed order, and each position carries one
             ' meaning. piNameMergeFlg is "0" unless the caller passes it.
             oInData.Add(piPatientId)
@@ -443,7 +443,7 @@ Partial Public Class CommonModel
             End If
 
             'パラメータのSyslistオブジェクトの生成
-            oInData = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))), CacheActiveX.Syslist)
+            oInData = New CacheActiveX.Syslist
             ' The stamp flag is the only item in the input list and is sent as text. For
             ' example, 1 becomes "1".
             oInData.Add(piStampFlg.ToString())
@@ -551,7 +551,7 @@ Partial Public Class CommonModel
             End If
 
             '入力データの作成
-            oInData = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))), CacheActiveX.Syslist)
+            oInData = New CacheActiveX.Syslist
             oInData.Add(piSessionId)
             oInData.Add(piModuleName)
             oInData.Add(piTerminalId)
@@ -661,7 +661,7 @@ Partial Public Class CommonModel
 
             ' An empty Syslist is passed as the last argument to GetItemName. The licence name
             ' itself comes from the return value.
-            oResultSet = CType(Activator.CreateInstance(Marshal.GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707"))), CacheActiveX.Syslist)
+            oResultSet = New CacheActiveX.Syslist
             'メソッドの呼び出し
             oObject = oCacheFunc.Factory.Static("Mst.SmCreatorLicense")
             ' This method only logs its errors. The caller gets an empty string on a

@@ -49,9 +49,7 @@ Partial Public Class CommonModel
                 End Try
             End If
 
-            ' The Syslist is created from its COM class ID. If that class is not registered,
-            ' CreateInstance throws and the call ends in the catch.
-            wSyslist = CreateInstance(GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")))
+            wSyslist = New CacheActiveX.Syslist
 
             ' wModule is late bound, so the member name GetItemName is resolved only at run time.
             ' A mismatch surfaces as an exception in the catch.
@@ -129,7 +127,7 @@ Partial Public Class CommonModel
             End If
 
             ' インスタンス作成
-            wSyslist = CreateInstance(GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")))
+            wSyslist = New CacheActiveX.Syslist
             ' Syslist entries are positional: staff, department, date. The back-end method reads
             ' them in this order, so the Add calls must stay in step with it.
             wSyslist.Add(piStaffId)
@@ -231,7 +229,7 @@ Partial Public Class CommonModel
             End If
 
             ' インスタンス作成
-            wSyslist = CreateInstance(GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")))
+            wSyslist = New CacheActiveX.Syslist
             ' Positional order here is staff, program, date.
             wSyslist.Add(piStaffId)
             wSyslist.Add(piProgramId)
@@ -327,7 +325,7 @@ Partial Public Class CommonModel
             End If
 
             ' インスタンス作成
-            wSyslist = CreateInstance(GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")))
+            wSyslist = New CacheActiveX.Syslist
             ' Positional order is staff, program, detail code, date. The overload that takes a
             ' connection builds the same list.
             wSyslist.Add(piStaffId)
@@ -420,7 +418,7 @@ Partial Public Class CommonModel
             End If
 
             ' インスタンス作成
-            wSyslist = CreateInstance(GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")))
+            wSyslist = New CacheActiveX.Syslist
             ' Must match the order used by the other GetFuncRight: staff, program, detail code,
             ' date.
             wSyslist.Add(piStaffId)
@@ -517,7 +515,7 @@ Partial Public Class CommonModel
             End If
 
             ' インスタンス作成
-            wSyslist = CreateInstance(GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")))
+            wSyslist = New CacheActiveX.Syslist
             wSyslist.Add(piStaffId)
             wSyslist.Add(piProgramId)
             wSyslist.Add(piDetailCode)
@@ -586,7 +584,7 @@ Partial Public Class CommonModel
         ' 初期処理
         Dim wResultList As New RightFuncList
         ' Lists every function permission for one staff member and program. An empty result set
-        ' gives an empty FuncList with no error handle set.
+        ' gives an empty RightFuncList with no error handle set.
         Dim wLogFileFunction As New WebFunction.LogFileFunction
         Dim wCacheFunction As New WebFunction.CacheFunction
         Dim wModule As Object = Nothing
@@ -612,7 +610,7 @@ Partial Public Class CommonModel
             End If
 
             ' インスタンス作成
-            wSyslist = CreateInstance(GetTypeFromCLSID(New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")))
+            wSyslist = New CacheActiveX.Syslist
             ' Positional order is staff, program, date, with no detail code.
             wSyslist.Add(piStaffId)
             wSyslist.Add(piProgramId)
@@ -637,11 +635,11 @@ Partial Public Class CommonModel
                 ' "Print".
                 wLine = wResultSet.GetData(1).ToString
                 ' A line with fewer than three tab-separated fields throws here. Rows added before
-                ' it stay in FuncList, and ErrorHandle becomes 99.
+                ' it stay in RightFuncList, and ErrorHandle becomes 99.
                 wFuncList.RightCode = wLine.Split(vbTab)(1)
                 wFuncList.RightName = wLine.Split(vbTab)(2)
                 ' 取得データをモデルのリストへセット
-                wResultList.FuncList.Add(wFuncList)
+                wResultList.RightFuncList.Add(wFuncList)
             End While
 
 
@@ -649,7 +647,7 @@ Partial Public Class CommonModel
             'エラーログ出力
             wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.A, "CommonModel",
                                       "GetFuncRightAll", ex.Message + ex.ToString)
-            ' FuncList may already be partly filled at this point, so callers should check
+            ' RightFuncList may already be partly filled at this point, so callers should check
             ' ErrorHandle rather than the list's count.
             wResultList.MessageInfo.ErrorHandle = 99
             ' Runs before Finally disconnects the connection this lookup uses.

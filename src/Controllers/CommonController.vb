@@ -1941,10 +1941,10 @@ Namespace Controllers
             Dim strDBAddress As String = String.Empty
 
             Try
-                If HttpContext.Current Is Nothing Then
+                If System.Web.HttpContext.Current Is Nothing Then
                     strConfigFile = AppDomain.CurrentDomain.BaseDirectory
                 Else
-                    strConfigFile = HttpContext.Current.Server.MapPath(HttpContext.Current.Request.ApplicationPath)
+                    strConfigFile = System.Web.HttpContext.Current.Server.MapPath(System.Web.HttpContext.Current.Request.ApplicationPath)
                     strConfigFile = IO.Path.Combine(strConfigFile, "bin")
                 End If
 
@@ -2038,7 +2038,7 @@ Namespace Controllers
 
             Catch ex As Exception
                 oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.ERR, "CommonController", "GetInPatientDepartment", ex.ToString)
-                Dim obj As New Models.CommonModel
+                Dim obj As New CommonModel
                 oResult.MessageInfo = obj.GetExceptionErrorMessage(piSessionId, piTerminalId, ex.ToString)
                 oResult.MessageInfo.ErrorHandle = 99
                 If Not obj Is Nothing Then
@@ -2107,7 +2107,7 @@ Namespace Controllers
             Try
                 oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "GetHttpAddress", "開始")
 
-                strResult = oCommonModel.GetHttpAddress(piTerminalId, piSessionId, piModuleName, piNatMode)
+                strResult = oCommonModel.GetHttpAddress(piSessionId, piTerminalId, piModuleName, piNatMode)
 
             Catch ex As Exception
                 oLogFileRW.WriteLog(piTerminalId, LogType.ERR, "CommonController", "GetHttpAddress", ex.ToString)
@@ -2583,7 +2583,7 @@ Namespace Controllers
             Dim patientId As String = piParameterList(4)
             Dim strCategoryCode As String = piParameterList(5)
             Dim strProblemCode As String = piParameterList(6)
-            Dim oPostResultModel As New Models.ProblemDispNoListModel
+            Dim oPostResultModel As New ProblemDispNoListModel
 
             Try
                 'ログ出し
@@ -2972,7 +2972,7 @@ Namespace Controllers
                 Return Json(oNowDateTimeModel)
             Catch ex As Exception
                 oLogFileRW.WriteLog(strTerminal, LogType.ERR, "CommonController", "GetNowDate", ex.ToString())
-                Dim obj As New Models.CommonModel
+                Dim obj As New CommonModel
                 oNowDateTimeModel.MessageInfo = obj.GetExceptionErrorMessage(strSession, strTerminal, ex.ToString)
                 oNowDateTimeModel.MessageInfo.ErrorHandle = 99
                 If Not obj Is Nothing Then

@@ -1,0 +1,46 @@
+''' <summary>A message to show on the client: text, font, icon and buttons.</summary>
+Public Class MessageInfo
+
+    Public Enum FontSizeType
+        Normal = 0
+        Nomal = 0
+        FONTSIZE_DEFAULT = 0
+        FONT_SIZE_TYPE_NORMAL = 0
+        Small = 1
+    End Enum
+
+    Public Enum FontColorType
+        Normal = 0
+        [Default] = 0
+        Black = 0
+        FONT_COLOR_TYPE_NORMAL = 0
+    End Enum
+
+    Public Enum IconType
+        None = 0
+        NON = 0
+        INFO_ICON = 1
+        Error_ = 2
+        ICON_ERROR = 2
+    End Enum
+
+    Public Enum MsgType
+        Result = 0
+        MsgType_Modal = 0
+        KENSE = 0
+        BTN_OK = 0
+        ERR = 1
+    End Enum
+
+    Public Property SubId() As String = String.Empty
+    Public Property MsgId() As String = String.Empty
+    Public Property Message() As String = String.Empty
+    Public Property FontSize() As Integer
+    Public Property FontColor() As Integer
+    Public Property Icon() As Integer
+    Public Property BottonCount() As Integer
+    ''' <summary>The captions of up to three buttons (indexes 0 to 2).</summary>
+    Public Property BottonCaption() As String() = New String(2) {}
+    Public Property BottonFocus() As Integer
+    Public Property MessageType() As Integer
+End Class

@@ -1,0 +1,33 @@
+' Stand-in server classes of the package Sm (staff and sessions), called members only.
+Namespace Server.Sm
+
+    ''' <summary>Signed-in sessions (table Session: SessionId, TerminalId, UserId, ApServer).</summary>
+    Public Class Session
+        Inherits ServerObject
+
+        ''' <summary>1 when the session is signed in at the terminal, else 0.</summary>
+        Public Function CheckLogin(ByVal sessionId As String, ByVal terminalId As String) As Integer
+            Return If(Store.Find("Session", sessionId, terminalId) Is Nothing, 0, 1)
+        End Function
+
+        ''' <summary>Moves the session to a known AP server: 0, else 2 (not signed in) or 3 (unknown server).</summary>
+        Public Function ChangeAPServer(ByVal sessionId As String, ByVal terminalId As String, ByVal apServer As String) As Integer
+            Dim row As String() = Store.Find("Session", sessionId, terminalId)
+            If row Is Nothing Then Return 2
+            If Store.Find("ApServer", apServer) Is Nothing Then Return 3
+            SetField(row, 3, apServer)
+            Return 0
+        End Function
+    End Class
+
+    ''' <summary>Messages that a user has been shown (table UserNonMessage: UserId, SubId, MsgId).</summary>
+    Public Class UserNonMessage
+        Inherits ServerObject
+
+        Public Function SaveData(ByVal sessionId As String, ByVal subId As String, ByVal msgId As String) As Integer
+            Dim userId As String = SessionRow(sessionId)(2)
+            If Store.Find("UserNonMessage", userId, subId, msgId) Is Nothing Then Insert("UserNonMessage", userId, subId, msgId)
+            Return 1
+        End Function
+    End Class
+End Namespace

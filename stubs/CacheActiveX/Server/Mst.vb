@@ -30,4 +30,9 @@ Namespace Server.Mst
             Return String.Join(vbTab, row.Skip(2))
         End Function
     End Class
+
+    ''' <summary>Environment settings.</summary>
+    Public Class EnvironmentSetup
+        Inherits ServerObject
+    End Class
 End Namespace

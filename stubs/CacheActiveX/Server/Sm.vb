@@ -30,4 +30,9 @@ Namespace Server.Sm
             Return 1
         End Function
     End Class
+
+    ''' <summary>Staff (table Staff: UserId, FullName, AssignCode, AssignName, LicenseCode, LicenseName, PositionCode, PositionName, KanaName).</summary>
+    Public Class Staff
+        Inherits ServerObject
+    End Class
 End Namespace

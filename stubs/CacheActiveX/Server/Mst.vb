@@ -31,8 +31,16 @@ Namespace Server.Mst
         End Function
     End Class
 
-    ''' <summary>Environment settings.</summary>
+    ''' <summary>Environment settings (table EnvironmentSetup: SubId, ProcessId, SectionId, ItemId, Value1, Value2, …).</summary>
     Public Class EnvironmentSetup
         Inherits ServerObject
+
+        ''' <summary>Value n (1-based) of the setting; "" when there is none.</summary>
+        Public Function GetEnvironmentSetupData(ByVal subId As String, ByVal processId As String, ByVal sectionId As String,
+                                                ByVal itemId As String, ByVal valueNumber As Integer) As String
+            Dim row As String() = Store.Find("EnvironmentSetup", subId, processId, sectionId, itemId)
+            If row Is Nothing OrElse valueNumber < 1 OrElse 3 + valueNumber >= row.Length Then Return ""
+            Return row(3 + valueNumber)
+        End Function
     End Class
 End Namespace

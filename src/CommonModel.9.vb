@@ -476,7 +476,7 @@ Partial Public Class CommonModel
         Dim objLogFileFunction As New LogFileFunction, objFacade As Object = Nothing
         Dim objSystemPara As CacheActiveX.Syslist = Nothing, objSystemParaOptional As CacheActiveX.Syslist = Nothing
         Dim objCacheFunction As New CacheFunction
-        Dim intResult As Integer = 0
+        Dim intResult As Integer = 1
         Dim strPostName As String = String.Empty
         Dim objCommonModel As New CommonModel
         Dim objPostName As New PostClassResultModel
@@ -586,6 +586,7 @@ Partial Public Class CommonModel
 
             '５．トランザクションのコミット
             objCacheFunction.Factory.TransactionCommit()
+            intResult = 0
 
         Catch ex As Exception
             '６．トランザクションのロールバック

@@ -130,6 +130,16 @@ Public MustInherit Class ServerObject
         Return If(value Is Nothing OrElse value.ToString() = "", "0", value.ToString())
     End Function
 
+    ''' <summary>A date argument as yyyyMMdd text: today for Nothing, "" or 0.</summary>
+    Protected Shared Function OnDay(ByVal value As Object) As String
+        Return If(Number(value) = "0", Now.ToString("yyyyMMdd"), value.ToString())
+    End Function
+
+    ''' <summary>Whether the row's period (yyyyMMdd start at index i, end at i + 1) covers the day.</summary>
+    Protected Shared Function Covers(ByVal row As String(), ByVal i As Integer, ByVal day As String) As Boolean
+        Return String.CompareOrdinal(row(i), day) <= 0 AndAlso String.CompareOrdinal(day, row(i + 1)) <= 0
+    End Function
+
     ''' <summary>The entries of a list such as addressInfo: entries split on "|", fields on ",".</summary>
     Protected Shared Function Entries(ByVal text As String) As List(Of String())
         If String.IsNullOrEmpty(text) Then Return New List(Of String())

@@ -41,4 +41,38 @@ Namespace Server.Cm
             Return 1
         End Function
     End Class
+
+    ''' <summary>Performance log (table PerformanceLog: PerformanceId, Seq, TerminalName, IpAddress, ProgramId, WrittenAt).</summary>
+    Public Class PerformanceLog
+        Inherits ServerObject
+
+        ''' <summary>Writes [terminalName, ipAddress, programId] as step seq; returns the new performance ID.</summary>
+        Public Function WritePerformanceLog(ByVal seq As Integer, ByVal data As Syslist) As Integer
+            Dim item As String() = data.ToStrings()
+            SyncLock Store.Gate
+                Dim id As Integer = Store.NextNumber("PerformanceLog")
+                Insert("PerformanceLog", CStr(id), CStr(seq), item(0), item(1), item(2), Now.ToString("yyyy-MM-dd HH:mm:ss.fff"))
+                Return id
+            End SyncLock
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' Access log (table AccessLog: AccessNo, SessionId, ModuleName, then the 16 fields that the caller
+    ''' sends: DeviceType, TerminalId, TerminalIp, UserID, UserAssignCode, PatientId,
+    ''' PatientDepartmentCode, FuncCode, InformationType, OperationType, InfoId, InfoSeq, InfoSubId,
+    ''' InfoType, InfoDate, InfoTime).
+    ''' </summary>
+    Public Class AccessLog
+        Inherits ServerObject
+
+        ''' <summary>Writes the access: 1, or 0 when the session is not signed in.</summary>
+        Public Function WriteAccessLog(ByVal sessionId As String, ByVal moduleName As String, ByVal data As Syslist) As Integer
+            If SessionRow(sessionId) Is Nothing Then Return 0
+            SyncLock Store.Gate
+                Insert("AccessLog", {CStr(Store.NextNumber("AccessLog")), sessionId, moduleName}.Concat(data.ToStrings()).ToArray())
+            End SyncLock
+            Return 1
+        End Function
+    End Class
 End Namespace

@@ -34,5 +34,29 @@ Namespace Server.Sm
     ''' <summary>Staff (table Staff: UserId, FullName, AssignCode, AssignName, LicenseCode, LicenseName, PositionCode, PositionName, KanaName).</summary>
     Public Class Staff
         Inherits ServerObject
+
+        ''' <summary>
+        ''' The values of the staff member's tag that are valid on the date (blank: today), in order (table
+        ''' StaffTag: UserId, TagName, StartDate, EndDate, Value); Nothing for an unknown staff member.
+        ''' </summary>
+        Public Function GetTagValue(ByVal userId As String, ByVal tagName As String, ByVal targetDate As String) As Syslist
+            If Store.Find("Staff", userId) Is Nothing Then Return Nothing
+            Dim day As String = OnDay(targetDate)
+            Dim result As New Syslist
+            For Each row In Store.FindAll("StaffTag", userId, tagName).Where(Function(r) Covers(r, 2, day))
+                result.Add(row(4))
+            Next
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' 1 when [staffId, programId, detailCode, baseDate (blank: today)] names a right that the staff
+        ''' member holds on that day (table FuncRight: StaffId, ProgramId, DetailCode, StartDate, EndDate), else 0.
+        ''' </summary>
+        Public Function GetFuncRight(ByVal sessionId As String, ByVal moduleName As String, ByVal condition As Syslist) As Integer
+            Dim item As String() = condition.ToStrings()
+            Dim day As String = OnDay(item(3))
+            Return If(Store.FindAll("FuncRight", item(0), item(1), item(2)).Any(Function(r) Covers(r, 3, day)), 1, 0)
+        End Function
     End Class
 End Namespace

@@ -51,4 +51,51 @@ Namespace Server.Wk
             Return 1
         End Function
     End Class
+
+    ''' <summary>
+    ''' Work data of the Flutter screens, kept for each session: common data (table FlutterCommonData:
+    ''' SessionId, Key, Value1, Value2, Value3, Value4) and a key-value map (table FlutterMap: SessionId,
+    ''' Key, Value).
+    ''' </summary>
+    Public Class FlutterWork
+        Inherits ServerObject
+
+        ''' <summary>Stores [key, value1, value2, value3, value4] for the session, in place of the key's earlier values. Returns 1.</summary>
+        Public Function SaveFlutterCommonData(ByVal sessionId As String, ByVal data As Syslist) As Integer
+            Dim item As String() = data.ToStrings()
+            Dim row As String() = Store.Find("FlutterCommonData", sessionId, item(0))
+            If row IsNot Nothing Then Delete("FlutterCommonData", row)
+            Insert("FlutterCommonData", sessionId, item(0), item(1), item(2), item(3), item(4))
+            Return 1
+        End Function
+
+        ''' <summary>The four values stored for the session under the key (list item 1); none when there are none.</summary>
+        Public Function GetFlutterCommonData(ByVal sessionId As String, ByVal condition As Syslist) As Syslist
+            Dim result As New Syslist
+            Dim row As String() = If(condition.Count = 0, Nothing, Store.Find("FlutterCommonData", sessionId, condition(1)))
+            If row IsNot Nothing Then
+                For i As Integer = 2 To 5
+                    result.Add(row(i))
+                Next
+            End If
+            Return result
+        End Function
+
+        ''' <summary>Sets the session's value of the key. Returns 1.</summary>
+        Public Function SetFlutterMapData(ByVal sessionId As String, ByVal key As String, ByVal value As String) As Integer
+            Dim row As String() = Store.Find("FlutterMap", sessionId, key)
+            If row Is Nothing Then
+                Insert("FlutterMap", sessionId, key, value)
+            Else
+                SetField(row, 2, value)
+            End If
+            Return 1
+        End Function
+
+        ''' <summary>The session's value of the key; "" when it has none.</summary>
+        Public Function GetFlutterMapData(ByVal sessionId As String, ByVal key As String) As String
+            Dim row As String() = Store.Find("FlutterMap", sessionId, key)
+            Return If(row Is Nothing, "", row(2))
+        End Function
+    End Class
 End Namespace

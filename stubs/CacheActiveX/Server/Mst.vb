@@ -43,4 +43,98 @@ Namespace Server.Mst
             Return row(3 + valueNumber)
         End Function
     End Class
+
+    ''' <summary>
+    ''' Address groups, the destinations a message can go to (table AddressGroup: AddressGroupId,
+    ''' AddressGroupName, AddressGroupClass, DispNo, DelFlg, RevisionInfo; table AddressGroupDetail:
+    ''' AddressGroupId, AddressGroupClass, ItemClass (1 staff, 2 post), ItemCode).
+    ''' </summary>
+    Public Class AddressGroup
+        Inherits ServerObject
+
+        ''' <summary>
+        ''' Stores the group of [addressGroupId, addressGroupName, addressGroupClass, dispNo,
+        ''' detailInfo] (a blank id or display number takes the next one) and replaces its details by
+        ''' those of detailInfo. Returns 1.
+        ''' </summary>
+        Public Function SetData(ByVal sessionId As String, ByVal data As Syslist) As Integer
+            Dim item As String() = data.ToStrings()
+            Dim id As String = If(item(0) = "", CStr(Store.NextNumber("AddressGroup")), item(0))
+            Dim dispNo As String = If(item(3) = "", CStr(Store.NextNumber("AddressGroup", 3)), item(3))
+            Dim old As String() = Store.Find("AddressGroup", id)
+            If old IsNot Nothing Then Delete("AddressGroup", old)
+            Insert("AddressGroup", id, item(1), Number(item(2)), dispNo, If(old Is Nothing, "0", old(4)), Revision(sessionId))
+            For Each row As String() In Store.FindAll("AddressGroupDetail", id)
+                Delete("AddressGroupDetail", row)
+            Next
+            For Each detail As String() In Entries(item(4))
+                Insert("AddressGroupDetail", id, Number(detail(0)), detail(1), detail(2))
+            Next
+            Return 1
+        End Function
+
+        ''' <summary>Marks the group deleted: 1, or 0 for an unknown group.</summary>
+        Public Function DeleteData(ByVal sessionId As String, ByVal addressGroupId As String) As Integer
+            Dim row As String() = Store.Find("AddressGroup", addressGroupId)
+            If row Is Nothing Then Return 0
+            SetField(row, 4, "1")
+            SetField(row, 5, Revision(sessionId))
+            Return 1
+        End Function
+
+        ''' <summary>Numbers the groups of the comma-separated id list 1, 2, … in its order: 1, or 0 when one is unknown.</summary>
+        Public Function UpdateDispNo(ByVal sessionId As String, ByVal addressGroupIdList As String) As Integer
+            Dim ids As String() = If(addressGroupIdList, "").Split(","c)
+            For i As Integer = 0 To ids.Length - 1
+                Dim row As String() = Store.Find("AddressGroup", ids(i))
+                If row Is Nothing Then Return 0
+                SetField(row, 3, i + 1)
+            Next
+            Return 1
+        End Function
+
+        ''' <summary>The groups of the class in display order (deleted ones when includeDel is 1): AddressGroupId, AddressGroupName, DelFlg.</summary>
+        Public Function GetData(ByVal sessionId As String, ByVal addressGroupClass As Integer, ByVal includeDel As Integer) As Rows
+            Dim result As New Rows
+            For Each row As String() In Store.FindAll("AddressGroup", Nothing, Nothing, CStr(addressGroupClass)).OrderBy(Function(r) Val(r(3)))
+                If includeDel = 1 OrElse row(4) = "0" Then result.Add({row(0), row(1), row(4)})
+            Next
+            Return result
+        End Function
+
+        ''' <summary>The group's details: AddressGroupClass, ItemClass and its name, ItemCode and its name (staff or post).</summary>
+        Public Function GetDetailInfo(ByVal addressGroupId As String) As Rows
+            Dim result As New Rows
+            For Each row As String() In Store.FindAll("AddressGroupDetail", addressGroupId)
+                Dim post As String() = Store.Find("PostClass", Nothing, row(3))
+                Dim name As String = If(row(2) = "1", MasterName("Staff", row(3)), If(post Is Nothing, "", post(2)))
+                result.Add({row(1), row(2), MasterName("AddressItemClass", row(2)), row(3), name})
+            Next
+            Return result
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' Posts by class (table PostClass: PostClass, PostCode, PostName, PostSName, PostSName2,
+    ''' LimitStartDate, LimitEndDate, HospitalNo).
+    ''' </summary>
+    Public Class PostClass
+        Inherits ServerObject
+
+        ''' <summary>
+        ''' The posts of [postClass, startDate, endDate] (blank: any class, no bound; a post counts when
+        ''' its validity overlaps the dates), numbered from 1, from row startRow on: RowCount, PostCode,
+        ''' PostName, PostSName, PostSName2, LimitStartDate, LimitEndDate, HospitalNo.
+        ''' </summary>
+        Public Function GetPostClass(ByVal sessionId As String, ByVal moduleName As String, ByVal startRow As Integer, ByVal conditions As Syslist) As Rows
+            Dim item As String() = conditions.ToStrings()
+            Dim result As New Rows
+            For Each row As String() In Store.FindAll("PostClass", If(item(0) = "", Nothing, item(0)))
+                If (item(1) <> "" AndAlso Val(row(6)) < Val(item(1))) OrElse (item(2) <> "" AndAlso Val(row(5)) > Val(item(2))) Then Continue For
+                result.Add({CStr(result.Count + 1)}.Concat(row.Skip(1)).ToArray())
+            Next
+            result.RemoveAll(Function(row) CInt(row(0)) < startRow)
+            Return result
+        End Function
+    End Class
 End Namespace

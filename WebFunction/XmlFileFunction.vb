@@ -19,7 +19,7 @@ Public Class XmlFileFunction
     ''' The common settings file: the application root's parent + WebCommon\Settings\WebCommon.xml
     ''' (outside a web host, the parent of the folder that holds the program's folder).
     ''' </summary>
-    Public Shared Function WebCommonFolder() As String
+    Friend Shared Function WebCommonFolder() As String
         Dim binFolder As String
         If Web.HttpRuntime.AppDomainAppPath Is Nothing Then
             binFolder = AppDomain.CurrentDomain.BaseDirectory
@@ -30,7 +30,7 @@ Public Class XmlFileFunction
     End Function
 
     ''' <summary>A value of WebCommon.xml.</summary>
-    Public Shared Function WebCommonValue(ByVal section As String, ByVal key As String, ByVal defaultValue As String) As String
+    Friend Shared Function WebCommonValue(ByVal section As String, ByVal key As String, ByVal defaultValue As String) As String
         Dim settings As New XmlFileFunction
         settings.FilePath = Path.Combine(WebCommonFolder(), "WebCommon", "Settings", "WebCommon.xml")
         Return settings.GetStringValue(section, key, defaultValue)

@@ -99,7 +99,7 @@ Public Class CommonTests
         Dim marker As String = Guid.NewGuid().ToString()
         Assert.Equal(0, Data(Make(Of CommonController).WriteDebugLog("T0001", "S0001", "Test", "debug " & marker)))
         Assert.Equal("1", Data(Make(Of CommonController).DebugLog("S0001", "T0001", "info " & marker)))
-        Dim log As String = IO.File.ReadAllText(IO.Path.Combine(WebFunction.XmlFileFunction.WebCommonFolder(), "logs", Now.ToString("yyyyMMdd") & ".log"))
+        Dim log As String = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "logs", Now.ToString("yyyyMMdd") & ".log"))
         Assert.Contains("DEBUG" & vbTab & "T0001" & vbTab & "CommonController" & vbTab & "WriteDebugLog" & vbTab & "debug " & marker, log)
         Assert.Contains("INFO" & vbTab & "T0001" & vbTab & "CommonController" & vbTab & "DebugLog" & vbTab & "info " & marker, log)
     End Sub

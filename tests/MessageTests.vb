@@ -171,7 +171,10 @@ Public Class MessageTests
     End Sub
 
     <Fact>
-    Public Sub UnknownMessageNumberFindsNothing()
+    Public Sub UnknownOrAbsentMessageNumberFindsNothing()
+        Send("ほかのメッセージ")
+        Assert.Equal("", Data(Make(Of MessageEntryController).GetTargetMessageSendData(Nothing)).PatientId)
+        Assert.Equal(0, Data(Make(Of MessageEntryController).UpdateReplyFlg(Nothing, 1)))
         Assert.Equal("", Data(Make(Of MessageEntryController).GetTargetMessageSendData("999999")).PatientId)
         Dim whole As MessageSendDataListResultModel = Data(Make(Of MessageEntryController).GetTargetMessageData("999999"))
         Assert.Equal("", whole.PatientId)

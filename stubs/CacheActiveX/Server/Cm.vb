@@ -97,7 +97,7 @@ Namespace Server.Cm
         ''' <summary>Sets the values from the field on, and the revision, in the recipient's rows: 1, or 0 when there are none.</summary>
         Protected Function Mark(ByVal sessionId As String, ByVal messageNo As String, ByVal addressId As String,
                                 ByVal field As Integer, ByVal ParamArray values() As Object) As Integer
-            Dim rows As List(Of String()) = Store.FindAll("MessageReceiveData", messageNo, addressId)
+            Dim rows As List(Of String()) = Store.FindAll("MessageReceiveData", If(messageNo, ""), If(addressId, ""))
             For Each row As String() In rows
                 For i As Integer = 0 To values.Length - 1
                     SetField(row, field + i, values(i))
@@ -148,7 +148,7 @@ Namespace Server.Cm
 
         ''' <summary>The message's fields (MessageObject.SentFields), tab-separated; "" for an unknown number.</summary>
         Public Function GetTargetData(ByVal messageNo As String) As String
-            Dim row As String() = Store.Find("MessageSendData", messageNo)
+            Dim row As String() = Store.Find("MessageSendData", If(messageNo, ""))
             Return If(row Is Nothing, "", String.Join(vbTab, SentFields(row)))
         End Function
 
@@ -164,7 +164,7 @@ Namespace Server.Cm
 
         ''' <summary>The recipient's fields (MessageObject.ReceiverFields), tab-separated; "" when there is none.</summary>
         Public Function GetTargetData(ByVal messageNo As String, ByVal addressId As String) As String
-            Dim row As String() = Store.Find("MessageReceiveData", messageNo, addressId)
+            Dim row As String() = Store.Find("MessageReceiveData", If(messageNo, ""), If(addressId, ""))
             Return If(row Is Nothing, "", String.Join(vbTab, ReceiverFields(row)))
         End Function
 
@@ -175,7 +175,7 @@ Namespace Server.Cm
         ''' </summary>
         Public Function GetDataByMessageNo(ByVal messageNo As String, ByVal conditions As Syslist) As Rows
             Dim result As New Rows
-            Dim sent As String() = Store.Find("MessageSendData", messageNo)
+            Dim sent As String() = Store.Find("MessageSendData", If(messageNo, ""))
             If sent Is Nothing Then Return result
             Dim message As String() = SentFields(sent)
             Dim processes As List(Of String()) = Store.FindAll("MessageProcessData", messageNo)
@@ -217,7 +217,7 @@ Namespace Server.Cm
         ''' <summary>The message's processes: MessageObject.ProcessFields, ProcessFlg, ProcessKey and its name, RevisionInfo.</summary>
         Public Function GetData(ByVal messageNo As String) As Rows
             Dim result As New Rows
-            For Each row As String() In Store.FindAll("MessageProcessData", messageNo)
+            For Each row As String() In Store.FindAll("MessageProcessData", If(messageNo, ""))
                 result.Add(ProcessFields(row).Concat({row(6), row(7), MedicalDataTitle(row(7)), row(8)}).ToArray())
             Next
             Return result

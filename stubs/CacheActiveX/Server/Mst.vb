@@ -75,7 +75,7 @@ Namespace Server.Mst
 
         ''' <summary>Marks the group deleted: 1, or 0 for an unknown group.</summary>
         Public Function DeleteData(ByVal sessionId As String, ByVal addressGroupId As String) As Integer
-            Dim row As String() = Store.Find("AddressGroup", addressGroupId)
+            Dim row As String() = Store.Find("AddressGroup", If(addressGroupId, ""))
             If row Is Nothing Then Return 0
             SetField(row, 4, "1")
             SetField(row, 5, Revision(sessionId))
@@ -105,7 +105,7 @@ Namespace Server.Mst
         ''' <summary>The group's details: AddressGroupClass, ItemClass and its name, ItemCode and its name (staff or post).</summary>
         Public Function GetDetailInfo(ByVal addressGroupId As String) As Rows
             Dim result As New Rows
-            For Each row As String() In Store.FindAll("AddressGroupDetail", addressGroupId)
+            For Each row As String() In Store.FindAll("AddressGroupDetail", If(addressGroupId, ""))
                 Dim post As String() = Store.Find("PostClass", Nothing, row(3))
                 Dim name As String = If(row(2) = "1", MasterName("Staff", row(3)), If(post Is Nothing, "", post(2)))
                 result.Add({row(1), row(2), MasterName("AddressItemClass", row(2)), row(3), name})

@@ -10,7 +10,7 @@ Namespace Server.Nt
         ''' DocExternal: DocNo, SystemCode, SystemDocId); "" for a document from no other system.
         ''' </summary>
         Public Function GetDocInfoExternal(ByVal docNo As String, ByVal kind As Integer) As String
-            Dim row As String() = Store.Find("DocExternal", docNo)
+            Dim row As String() = Store.Find("DocExternal", If(docNo, ""))
             Return If(row Is Nothing, "", row(1) & vbTab & row(2))
         End Function
     End Class

@@ -32,7 +32,7 @@ Namespace Server.St
         ''' RelativeDate, ReadRequestFlg, RevisionInfo, tab-separated; "" for an unknown stamp.
         ''' </summary>
         Public Function GetTargetData(ByVal stampId As String) As String
-            Dim row As String() = Store.Find("MessageStampData", stampId)
+            Dim row As String() = Store.Find("MessageStampData", If(stampId, ""))
             If row Is Nothing Then Return ""
             Return String.Join(vbTab, row(0), row(1), row(2), MasterName("Importance", row(2)), row(3), row(4), row(5), row(6), row(7), row(11))
         End Function
@@ -48,7 +48,7 @@ Namespace Server.St
         ''' <summary>The stamp's processes: MessageObject.ProcessFields, RevisionInfo.</summary>
         Public Function GetData(ByVal stampId As String) As Rows
             Dim result As New Rows
-            For Each row As String() In Store.FindAll("MessageProcessStampData", stampId)
+            For Each row As String() In Store.FindAll("MessageProcessStampData", If(stampId, ""))
                 result.Add(ProcessFields(row).Concat({row(6)}).ToArray())
             Next
             Return result

@@ -36,7 +36,7 @@ Namespace Server.Wk
         ''' (class, id, name) of the first destination; tab-separated, "" for an unknown number.
         ''' </summary>
         Public Function GetTargetData(ByVal messageNo As String) As String
-            Dim row As String() = Store.Find("WkMessageSendData", messageNo)
+            Dim row As String() = Store.Find("WkMessageSendData", If(messageNo, ""))
             If row Is Nothing Then Return ""
             Dim group As String() = Entries(row(8)).DefaultIfEmpty({"0", "", ""}).First()
             Return String.Join(vbTab, row(0), row(2), MasterName("Patient", row(2)), row(3), MasterName("Importance", row(3)),
@@ -45,7 +45,7 @@ Namespace Server.Wk
 
         ''' <summary>Deletes the draft: 1, or 0 when there is none.</summary>
         Public Function DeleteData(ByVal sessionId As String, ByVal messageNo As String) As Integer
-            Dim row As String() = Store.Find("WkMessageSendData", messageNo)
+            Dim row As String() = Store.Find("WkMessageSendData", If(messageNo, ""))
             If row Is Nothing Then Return 0
             Delete("WkMessageSendData", row)
             Return 1

@@ -1,0 +1,1 @@
+<%@ Application Inherits="CmMessageEntry.MvcApplication" Language="VB" %>

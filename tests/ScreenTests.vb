@@ -7,72 +7,51 @@ Public Class ScreenTests
         Return Data(Make(Of CommonController).GetEncryptQueryString("S0001", "T0001", pairs))
     End Function
 
-    ''' <summary>Checks that the view got the query's k and q as Qval and Qdata.</summary>
-    Private Sub HasQuery(ByVal query As String, ByVal controller As Controller)
+    ''' <summary>Opens a screen with the query and checks that it shows a view with k and q as Qval and Qdata.</summary>
+    Private Function Opened(Of T As {Controller, New})(ByVal query As String, ByVal screen As Func(Of T, ActionResult)) As T
+        Dim controller = Make(Of T)(query:=query)
+        Assert.IsType(Of ViewResult)(screen(controller))
         Dim sent = HttpUtility.ParseQueryString(query)
         Assert.Equal(sent("k"), controller.ViewData("Qval"))
         Assert.Equal(sent("q"), controller.ViewData("Qdata"))
-    End Sub
+        Return controller
+    End Function
 
     <Fact>
     Public Sub MessageEntryScreensTakeTheQueryAndTheSetting()
-        Dim q As String = Query("4")
-        Dim entry = Make(Of MessageEntryController)(query:=q)
-        Assert.IsType(Of ViewResult)(entry.MessageEntry())
-        HasQuery(q, entry)
+        Dim entry = Opened(Of MessageEntryController)(Query("4"), Function(c) c.MessageEntry())
         Assert.Equal(1, entry.ViewData("MobileMode"))
         Assert.Equal(0, entry.ViewData("expirationDate"))
         Assert.Equal("1", entry.ViewData("LimitStartDateDispFlg"))
-
-        Dim desk = Make(Of MessageEntryController)(query:=Query("1"))
-        desk.MessageEntry()
-        Assert.Equal(0, desk.ViewData("MobileMode"))
+        Assert.Equal(0, Opened(Of MessageEntryController)(Query("1"), Function(c) c.MessageEntry()).ViewData("MobileMode"))
 
         Dim plain = Make(Of MessageEntryController)()
         plain.MessageEntry()
         Assert.Equal(0, plain.ViewData("MobileMode"))
         Assert.Null(plain.ViewData("Qval"))
 
-        For Each screen As Func(Of MessageEntryController, ActionResult) In {
-                Function(c) c.MessageEntrySettings(), Function(c) c.MessageDestination(),
-                Function(c) c.MessageAppend(), Function(c) c.MessagePatientRelated()}
-            Dim other = Make(Of MessageEntryController)(query:=q)
-            Assert.IsType(Of ViewResult)(screen(other))
-            HasQuery(q, other)
-        Next
+        Assert.Equal(0, Opened(Of MessageEntryController)(Query("1"), Function(c) c.MessageEntrySettings()).ViewData("expirationDate"))
+        Opened(Of MessageEntryController)(Query("1"), Function(c) c.MessageDestination())
+        Opened(Of MessageEntryController)(Query("1"), Function(c) c.MessageAppend())
+        Opened(Of MessageEntryController)(Query("1"), Function(c) c.MessagePatientRelated())
     End Sub
 
     <Fact>
     Public Sub MessageBoardEntryIsMobileForDeviceType6()
-        Dim q As String = Query("6")
-        Dim board = Make(Of MessageBoardEntryController)(query:=q)
-        Assert.IsType(Of ViewResult)(board.MessageBoardEntry())
-        HasQuery(q, board)
-        Assert.Equal(1, board.ViewData("MobileMode"))
+        Assert.Equal(1, Opened(Of MessageBoardEntryController)(Query("6"), Function(c) c.MessageBoardEntry()).ViewData("MobileMode"))
     End Sub
 
     <Fact>
     Public Sub MyGroupScreensTakeTheQuery()
-        Dim q As String = Query("4")
-        Dim edit = Make(Of MyGroupController)(query:=q)
-        Assert.IsType(Of ViewResult)(edit.MyGroupEdit())
-        HasQuery(q, edit)
-        Assert.Equal(0, edit.ViewData("MobileMode"))
-
-        Dim selection = Make(Of MyGroupController)(query:=q)
-        Assert.IsType(Of ViewResult)(selection.MyGroupSelection())
-        HasQuery(q, selection)
+        Assert.Equal(0, Opened(Of MyGroupController)(Query("4"), Function(c) c.MyGroupEdit()).ViewData("MobileMode"))
+        Opened(Of MyGroupController)(Query("4"), Function(c) c.MyGroupSelection())
         Assert.IsType(Of ViewResult)(Make(Of MyGroupController)().MyGroupRegister())
         Assert.IsType(Of ViewResult)(Make(Of MyGroupController)().MyGroupSort())
     End Sub
 
     <Fact>
     Public Sub MessageStampIsMobileForDeviceType4()
-        Dim q As String = Query("4")
-        Dim stamp = Make(Of MessageStampController)(query:=q)
-        Assert.IsType(Of ViewResult)(stamp.MessageStamp())
-        HasQuery(q, stamp)
-        Assert.Equal(1, stamp.ViewData("MobileMode"))
+        Assert.Equal(1, Opened(Of MessageStampController)(Query("4"), Function(c) c.MessageStamp()).ViewData("MobileMode"))
     End Sub
 
     <Fact>

@@ -1,8 +1,52 @@
 ' Stand-in server classes of the package Pp (patients), called members only.
 Namespace Server.Pp
 
-    ''' <summary>Patient functions (table Patient: PatientId, KanjiName, KanaName, BirthDay, Sex, …).</summary>
+    ''' <summary>
+    ''' Patient functions (table Patient: PatientId, KanjiName, KanaName, BirthDay, Sex (1 male,
+    ''' 2 female), AboType, RhType, OtherBloodType, PhotoFile, PatientClass, IrregularFlg).
+    ''' </summary>
     Public Class Library
         Inherits ServerObject
+
+        ''' <summary>
+        ''' The patient's 17 fields, tab-separated: kana and kanji name, age on baseDate (yyyyMMdd,
+        ''' blank: today) for the chart (63歳1ヶ月) and plain, birthday as wareki and yyyy/MM/dd, sex,
+        ''' photo path (none with natMode 1, the external mode), then the blood types, each for the
+        ''' chart and plain, and their classes (1 known, 0 not). "" for an unknown patient or date.
+        ''' </summary>
+        Public Function GetPatientBaseInfo(ByVal patientId As String, ByVal natMode As Integer, ByVal baseDate As String) As String
+            Dim row As String() = Store.Find("Patient", patientId)
+            Dim birth, base As Date
+            If row Is Nothing OrElse Not Cm.Library.ParseDate(row(3), birth) Then Return ""
+            If String.IsNullOrEmpty(baseDate) Then
+                base = Today
+            ElseIf Not Cm.Library.ParseDate(baseDate, base) Then
+                Return ""
+            End If
+            Dim months As Integer = (base.Year - birth.Year) * 12 + base.Month - birth.Month - If(base.Day < birth.Day, 1, 0)
+            Dim abo As String = row(5), rh As String = row(6), other As String = row(7)
+            Dim rhText As String = If(rh = "", "", "Rh(" & rh & ")")
+            Return String.Join(vbTab, row(2), row(1), (months \ 12) & "歳" & (months Mod 12) & "ヶ月", months \ 12, Cm.Library.Wareki(birth), birth.ToString("yyyy/MM/dd"),
+                               If(row(4) = "1", "男", If(row(4) = "2", "女", "")), If(natMode = 1 OrElse row(8) = "", "", "/PatientPhoto/" & row(8)),
+                               If(abo = "", "", abo & "型"), abo, rh, Trim(If(abo = "", "", abo & "型 ") & rhText), abo & rh, other,
+                               If(abo <> "" AndAlso rh <> "", "確定", "未確定"), If(abo <> "" AndAlso rh <> "", "1", "0"), If(other = "", "0", "1"))
+        End Function
+
+        ''' <summary>The patient's class (1 registered, 2 reserved: an id given ahead of the first visit); "" for an unknown patient.</summary>
+        Public Function CheckReservePatientId(ByVal sessionId As String, ByVal moduleName As String, ByVal patientId As String, ByVal convExc As String) As String
+            Dim row As String() = Store.Find("Patient", patientId)
+            Return If(row Is Nothing, "", row(9))
+        End Function
+    End Class
+
+    ''' <summary>Irregular (temporary) patient ids: IrregularFlg 1 in table Patient.</summary>
+    Public Class IrregularId
+        Inherits ServerObject
+
+        ''' <summary>1 when orders can be made for the patient [patientId]: a known patient whose id is not irregular; else 0.</summary>
+        Public Function CheckCanMakeOrder(ByVal sessionId As String, ByVal moduleName As String, ByVal condition As Syslist) As Integer
+            Dim row As String() = Store.Find("Patient", condition(1))
+            Return If(row IsNot Nothing AndAlso row(10) <> "1", 1, 0)
+        End Function
     End Class
 End Namespace

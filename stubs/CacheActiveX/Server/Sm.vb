@@ -34,5 +34,15 @@ Namespace Server.Sm
     ''' <summary>Staff (table Staff: UserId, FullName, AssignCode, AssignName, LicenseCode, LicenseName, PositionCode, PositionName, KanaName).</summary>
     Public Class Staff
         Inherits ServerObject
+
+        Private Shared ReadOnly Fields As String() = {"UserId", "FullName", "AssignCode", "AssignName", "LicenseCode", "LicenseName", "PositionCode", "PositionName", "KanaName"}
+
+        ''' <summary>The named field (a Staff column name) of the session user's row; "" when unknown.</summary>
+        Public Function GetStaffInfoFromSessionId(ByVal sessionId As String, ByVal fieldName As String) As String
+            Dim staff As String() = SessionUser(sessionId)
+            Dim at As Integer = Array.IndexOf(Fields, fieldName)
+            If staff Is Nothing OrElse at < 0 Then Return ""
+            Return staff(at)
+        End Function
     End Class
 End Namespace

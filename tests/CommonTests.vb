@@ -99,7 +99,12 @@ Public Class CommonTests
         Dim marker As String = Guid.NewGuid().ToString()
         Assert.Equal(0, Data(Make(Of CommonController).WriteDebugLog("T0001", "S0001", "Test", "debug " & marker)))
         Assert.Equal("1", Data(Make(Of CommonController).DebugLog("S0001", "T0001", "info " & marker)))
-        Dim log As String = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "logs", Now.ToString("yyyyMMdd") & ".log"))
+        Dim log As String
+        ' Read with the file shared for writing: tests of other classes log meanwhile.
+        Using reader As New IO.StreamReader(New IO.FileStream(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "logs", Now.ToString("yyyyMMdd") & ".log"),
+                                                              IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite))
+            log = reader.ReadToEnd()
+        End Using
         Assert.Contains("DEBUG" & vbTab & "T0001" & vbTab & "CommonController" & vbTab & "WriteDebugLog" & vbTab & "debug " & marker, log)
         Assert.Contains("INFO" & vbTab & "T0001" & vbTab & "CommonController" & vbTab & "DebugLog" & vbTab & "info " & marker, log)
     End Sub

@@ -26,9 +26,16 @@ Public Class CommonPart2Tests
     End Sub
 
     <Fact>
-    Public Sub GetTargetPostCodeGivesTheCodeOfTheDay()
-        Assert.Equal("090", Data(Make(Of CommonController).GetTargetPostCode("S0001", "Test", "T0001", 9, 20150101)))
-        Assert.Equal("091", Data(Make(Of CommonController).GetTargetPostCode("S0001", "Test", "T0001", 9, 20240101)))
+    Public Sub GetPostListsThePostsOfTheClass()
+        Dim posts As List(Of PostClassResultModel) = Data(Make(Of CommonController).GetPost("T0001", "S0001", "Test", 1, "1", "20240101", "20240101"))
+        Assert.Equal({"010", "020"}, posts.Select(Function(p) p.PostCode))
+        Assert.Equal("内科", posts(0).PostName)
+    End Sub
+
+    <Fact>
+    Public Sub GetTargetPostCodeGivesTheUsersPostOfTheClass()
+        Assert.Equal("020", Data(Make(Of CommonController).GetTargetPostCode("S0002", "Test", "T0002", 1, 20240101)))
+        Assert.Equal("", Data(Make(Of CommonController).GetTargetPostCode("S0002", "Test", "T0002", 2, 20240101)))
     End Sub
 
     <Fact>

@@ -42,31 +42,218 @@ Namespace Server.Mst
             If row Is Nothing OrElse valueNumber < 1 OrElse 3 + valueNumber >= row.Length Then Return ""
             Return row(3 + valueNumber)
         End Function
+
+        ''' <summary>All values of the setting [subId, processId, sectionId, itemId], tab-separated; "" when there is none.</summary>
+        Public Function GetEnvironmentSetupAllValueData(ByVal key As Syslist) As String
+            Dim item As String() = key.ToStrings()
+            Dim row As String() = Store.Find("EnvironmentSetup", item(0), item(1), item(2), item(3))
+            If row Is Nothing Then Return ""
+            Return String.Join(vbTab, row.Skip(4))
+        End Function
     End Class
 
     ''' <summary>
-    ''' Posts (table MstPost: PostCode, PostName, PostSName, PostSName2, LimitStartDate, LimitEndDate,
-    ''' PostIdClass). A post keeps its PostIdClass when its code changes from one period to the next.
+    ''' The menus of each device type (table Menu: DeviceType, ProgramId, MenuItem, MenuName,
+    ''' FontSize, IconType, CallType, CallFunction, Parameter, ProgramTitle, MultiFlg); a blank
+    ''' ProgramId marks a menu common to the device type.
     ''' </summary>
+    Public Class Menu
+        Inherits ServerObject
+
+        ''' <summary>
+        ''' The menus of [deviceType, sessionId or "", programId] from row startRow on: the program's
+        ''' own menus, and the device type's common ones when the second item is blank. Each row is
+        ''' the row number, then MenuItem … MultiFlg.
+        ''' </summary>
+        Public Function GetDispMenuData(ByVal sessionId As String, ByVal moduleName As String, ByVal startRow As Integer, ByVal condition As Syslist) As Rows
+            Dim item As String() = condition.ToStrings()
+            Dim menus = Store.FindAll("Menu", item(0)).Where(Function(row) row(1) = item(2) OrElse (item(1) = "" AndAlso row(1) = ""))
+            Dim result As New Rows
+            For Each row In menus.Skip(Math.Max(startRow, 1) - 1)
+                result.Add({CStr(result.Count + Math.Max(startRow, 1))}.Concat(row.Skip(2)).ToArray())
+            Next
+            Return result
+        End Function
+    End Class
+
+    ''' <summary>Context menus (table ContextMenu: MenuId, MenuCategory, MenuContent).</summary>
+    Public Class ContextMenu
+        Inherits ServerObject
+
+        ''' <summary>The content of the menu; "" for an unknown id.</summary>
+        Public Function GetMenuContentById(ByVal menuId As String) As String
+            Dim row As String() = Store.Find("ContextMenu", menuId)
+            If row Is Nothing Then Return ""
+            Return row(2)
+        End Function
+
+        ''' <summary>The menus of the category, as columns MenuId and MenuContent.</summary>
+        Public Function GetMenuContentByCategory(ByVal menuCategory As String) As Rows
+            Dim result As New Rows("MenuId", "MenuContent")
+            For Each row In Store.FindAll("ContextMenu", Nothing, menuCategory)
+                result.Add({row(0), row(2)})
+            Next
+            Return result
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' The hospital's holidays (table HospitalHoliday: Date yyyyMMdd, Name, CSSName); Saturdays
+    ''' and Sundays are closed too.
+    ''' </summary>
+    Public Class HospitalHoliday
+        Inherits ServerObject
+
+        ''' <summary>
+        ''' "date TAB CSSName TAB ToolTip" for each holiday of the base month (yyyyMM…), and with
+        ''' threeMonthFlg "1" of the months before and after, by date. The caller's own items
+        ''' ("yyyyMMdd,CSSName,ToolTip") in those months are added among them.
+        ''' </summary>
+        Public Function GetCalendarInfo(ByVal sessionId As String, ByVal moduleName As String, ByVal terminalId As String, ByVal userId As String,
+                                        ByVal baseMonth As String, ByVal threeMonthFlg As String, ByVal originalInfo As Syslist) As Syslist
+            Dim result As New Syslist
+            Dim month As Date
+            If Not Date.TryParseExact(Left(baseMonth & "", 6), "yyyyMM", Nothing, Globalization.DateTimeStyles.None, month) Then Return result
+            Dim span As Integer = If(threeMonthFlg = "1", 1, 0)
+            Dim first As String = month.AddMonths(-span).ToString("yyyyMMdd")
+            Dim last As String = month.AddMonths(span + 1).ToString("yyyyMMdd")
+            Dim days = Store.FindAll("HospitalHoliday").Select(Function(row) {row(0), row(2), row(1)}) _
+                .Concat(originalInfo.ToStrings().Select(Function(text) text.Split(","c)).Where(Function(parts) parts.Length = 3))
+            For Each entry In days.Where(Function(parts) parts(0) >= first AndAlso parts(0) < last).OrderBy(Function(parts) parts(0))
+                result.Add(String.Join(vbTab, entry))
+            Next
+            Return result
+        End Function
+
+        ''' <summary>True when the hospital is open on the day: a weekday that is no holiday.</summary>
+        Friend Shared Function IsOpenDay(ByVal day As Date) As Boolean
+            If day.DayOfWeek = DayOfWeek.Saturday OrElse day.DayOfWeek = DayOfWeek.Sunday Then Return False
+            Return Store.Find("HospitalHoliday", day.ToString("yyyyMMdd")) Is Nothing
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' Address groups, the destinations a message can go to (table AddressGroup: AddressGroupId,
+    ''' AddressGroupName, AddressGroupClass, DispNo, DelFlg, RevisionInfo; table AddressGroupDetail:
+    ''' AddressGroupId, AddressGroupClass, ItemClass (1 staff, 2 post), ItemCode).
+    ''' </summary>
+    Public Class AddressGroup
+        Inherits ServerObject
+
+        ''' <summary>
+        ''' Stores the group of [addressGroupId, addressGroupName, addressGroupClass, dispNo,
+        ''' detailInfo] (a blank id or display number takes the next one) and replaces its details by
+        ''' those of detailInfo. Returns 1.
+        ''' </summary>
+        Public Function SetData(ByVal sessionId As String, ByVal data As Syslist) As Integer
+            Dim item As String() = data.ToStrings()
+            Dim id As String = If(item(0) = "", CStr(Store.NextNumber("AddressGroup")), item(0))
+            Dim dispNo As String = If(item(3) = "", CStr(Store.NextNumber("AddressGroup", 3)), item(3))
+            Dim old As String() = Store.Find("AddressGroup", id)
+            If old IsNot Nothing Then Delete("AddressGroup", old)
+            Insert("AddressGroup", id, item(1), Number(item(2)), dispNo, If(old Is Nothing, "0", old(4)), Revision(sessionId))
+            For Each row As String() In Store.FindAll("AddressGroupDetail", id)
+                Delete("AddressGroupDetail", row)
+            Next
+            For Each detail As String() In Entries(item(4))
+                Insert("AddressGroupDetail", id, Number(detail(0)), detail(1), detail(2))
+            Next
+            Return 1
+        End Function
+
+        ''' <summary>Marks the group deleted: 1, or 0 for an unknown group.</summary>
+        Public Function DeleteData(ByVal sessionId As String, ByVal addressGroupId As String) As Integer
+            Dim row As String() = Store.Find("AddressGroup", If(addressGroupId, ""))
+            If row Is Nothing Then Return 0
+            SetField(row, 4, "1")
+            SetField(row, 5, Revision(sessionId))
+            Return 1
+        End Function
+
+        ''' <summary>Numbers the groups of the comma-separated id list 1, 2, … in its order: 1, or 0 when one is unknown.</summary>
+        Public Function UpdateDispNo(ByVal sessionId As String, ByVal addressGroupIdList As String) As Integer
+            Dim ids As String() = If(addressGroupIdList, "").Split(","c)
+            For i As Integer = 0 To ids.Length - 1
+                Dim row As String() = Store.Find("AddressGroup", ids(i))
+                If row Is Nothing Then Return 0
+                SetField(row, 3, i + 1)
+            Next
+            Return 1
+        End Function
+
+        ''' <summary>The groups of the class in display order (deleted ones when includeDel is 1): AddressGroupId, AddressGroupName, DelFlg.</summary>
+        Public Function GetData(ByVal sessionId As String, ByVal addressGroupClass As Integer, ByVal includeDel As Integer) As Rows
+            Dim result As New Rows
+            For Each row As String() In Store.FindAll("AddressGroup", Nothing, Nothing, CStr(addressGroupClass)).OrderBy(Function(r) Val(r(3)))
+                If includeDel = 1 OrElse row(4) = "0" Then result.Add({row(0), row(1), row(4)})
+            Next
+            Return result
+        End Function
+
+        ''' <summary>The group's details: AddressGroupClass, ItemClass and its name, ItemCode and its name (staff or post).</summary>
+        Public Function GetDetailInfo(ByVal addressGroupId As String) As Rows
+            Dim result As New Rows
+            For Each row As String() In Store.FindAll("AddressGroupDetail", If(addressGroupId, ""))
+                Dim post As String() = Store.Find("PostClass", Nothing, row(3))
+                Dim name As String = If(row(2) = "1", MasterName("Staff", row(3)), If(post Is Nothing, "", post(2)))
+                result.Add({row(1), row(2), MasterName("AddressItemClass", row(2)), row(3), name})
+            Next
+            Return result
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' Posts by class (table PostClass: PostClass, PostCode, PostName, PostSName, PostSName2,
+    ''' LimitStartDate, LimitEndDate, HospitalNo).
+    ''' </summary>
+    Public Class PostClass
+        Inherits ServerObject
+
+        ''' <summary>
+        ''' The posts of [postClass, startDate, endDate] (blank: any class, no bound; a post counts when
+        ''' its validity overlaps the dates), numbered from 1, from row startRow on: RowCount, PostCode,
+        ''' PostName, PostSName, PostSName2, LimitStartDate, LimitEndDate, HospitalNo.
+        ''' </summary>
+        Public Function GetPostClass(ByVal sessionId As String, ByVal moduleName As String, ByVal startRow As Integer, ByVal conditions As Syslist) As Rows
+            Dim item As String() = conditions.ToStrings()
+            Dim result As New Rows
+            For Each row As String() In Store.FindAll("PostClass", If(item(0) = "", Nothing, item(0)))
+                If (item(1) <> "" AndAlso Val(row(6)) < Val(item(1))) OrElse (item(2) <> "" AndAlso Val(row(5)) > Val(item(2))) Then Continue For
+                result.Add({CStr(result.Count + 1)}.Concat(row.Skip(1)).ToArray())
+            Next
+            result.RemoveAll(Function(row) CInt(row(0)) < startRow)
+            Return result
+        End Function
+    End Class
+
+    ''' <summary>Posts (table PostClass, see Mst.PostClass: PostClass, PostCode, PostName, PostSName, PostSName2, LimitStartDate, LimitEndDate, HospitalNo).</summary>
     Public Class Post
         Inherits ServerObject
 
         ''' <summary>
-        ''' Name, short name, second short name, start and end date of the post as it is on the date
+        ''' Name, short name, second short name, start and end date of the post valid on the date
         ''' (0: today); Nothing when the code names no post then.
         ''' </summary>
         Public Function GetMstPost(ByVal sessionId As String, ByVal moduleName As String, ByVal postCode As String, ByVal baseDate As Integer) As Syslist
-            Dim day As String = OnDay(baseDate)
-            Dim row As String() = Store.FindAll("MstPost", postCode).FirstOrDefault(Function(r) Covers(r, 4, day))
+            Dim row As String() = PostOn(postCode, baseDate)
             If row Is Nothing Then Return Nothing
-            Return Syslist.Of(row(1), row(2), row(3), CInt(row(4)), CInt(row(5)))
+            Return Syslist.Of(row(2), row(3), row(4), CInt(row(5)), CInt(row(6)))
         End Function
 
-        ''' <summary>The code that the post of the class has on the date (0: today); "" when it has none.</summary>
+        ''' <summary>
+        ''' The code of the session user's post (the staff member's assignment) when it is a post of the
+        ''' class (1 department, 2 ward) valid on the date (0: today); "" when it is not.
+        ''' </summary>
         Public Function GetTargetPostCode(ByVal sessionId As String, ByVal moduleName As String, ByVal postIdClass As Integer, ByVal baseDate As Integer) As String
+            Dim staff As String() = SessionUser(sessionId)
+            Dim row As String() = If(staff Is Nothing, Nothing, PostOn(staff(2), baseDate))
+            Return If(row IsNot Nothing AndAlso row(0) = CStr(postIdClass), row(1), "")
+        End Function
+
+        ''' <summary>The PostClass row of the code valid on the date (0: today), or Nothing.</summary>
+        Friend Shared Function PostOn(ByVal postCode As String, ByVal baseDate As Object) As String()
             Dim day As String = OnDay(baseDate)
-            Dim row As String() = Store.FindAll("MstPost").FirstOrDefault(Function(r) r(6) = CStr(postIdClass) AndAlso Covers(r, 4, day))
-            Return If(row Is Nothing, "", row(0))
+            Return Store.FindAll("PostClass", Nothing, If(postCode, "")).FirstOrDefault(Function(r) Covers(r, 5, day))
         End Function
     End Class
 

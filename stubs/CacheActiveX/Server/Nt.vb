@@ -6,6 +6,15 @@ Namespace Server.Nt
         Inherits ServerObject
 
         ''' <summary>
+        ''' The external system's code and document id of the document, tab-separated (table
+        ''' DocExternal: DocNo, SystemCode, SystemDocId); "" for a document from no other system.
+        ''' </summary>
+        Public Function GetDocInfoExternal(ByVal docNo As String, ByVal kind As Integer) As String
+            Dim row As String() = Store.Find("DocExternal", If(docNo, ""))
+            Return If(row Is Nothing, "", row(1) & vbTab & row(2))
+        End Function
+
+        ''' <summary>
         ''' Stores a document header from the 27 header fields (the caller's order: karte class, document
         ''' class, document number, parent, creator class, department code and name, title, display date and
         ''' time, revision date, patient id, name and kana, comment, end condition, date and time, terminal,

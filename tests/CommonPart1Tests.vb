@@ -5,7 +5,6 @@
 Public Class CommonPart1Tests
 
     ''' <summary>The seeded second session S0002 of user U0002 at terminal T0002.</summary>
-    Private Const SecondTerminal As String = "LoginSId=S0002&TerminalId=T0002&UserId=U0002&DeviceType=1"
     Private Const SignedOut As String = "LoginSId=S9999&TerminalId=T0001&UserId=U0001&DeviceType=1"
 
     Private Shared Function Common(Optional ByVal cookie As String = SignedIn) As CommonController
@@ -115,6 +114,7 @@ Public Class CommonPart1Tests
     Public Sub GetDayMoveDateSkipsClosedDays()
         Assert.Equal("20240507", Data(Common().GetDayMoveDate("P0002", "20240502", "Future", "1")))
         Assert.Equal("20240502", Data(Common().GetDayMoveDate("P0002", "20240507", "Before", "1")))
+        Assert.Equal("20240506", Data(Common().GetDayMoveDate("P0002", "20240507", "Before", "0")))
         Assert.Equal("20240510", Data(Common().GetDayMoveDate("P0001", "20240502", "Future", "2")))
     End Sub
 
@@ -128,7 +128,7 @@ Public Class CommonPart1Tests
     <Fact>
     Public Sub ConvertSeirkeiGivesTheSeirekiDate()
         Assert.Equal("20240131", Data(Common().ConvertSeirkei("T0001", "S0001", "令和6年1月31日", "0")))
-        Assert.Equal("平成31.04.30", Data(Common().ConvertSeirkei("T0001", "S0001", "H31.4.30", "1")))
+        Assert.Equal("令和01.05.01", Data(Common().ConvertSeirkei("T0001", "S0001", "H31.5.1", "1")))
         Assert.Equal("201905010000000000", Data(Common().ConvertSeirkei("T0001", "S0001", "令和元年5月1日", "2")))
     End Sub
 
@@ -152,16 +152,17 @@ Public Class CommonPart1Tests
 
     <Fact>
     Public Sub WriteUsageHistoryIsFoundOnBothSearchPaths()
-        ' ORD takes the "frequently" path (most used first, for the patient); DIS, excluded by the
-        ' settings, takes the plain one (the last used first, any patient).
-        For Each use In {"ORD O002 P0001", "ORD O001 P0001", "ORD O001 P0001", "ORD O002 P0002", "DIS D001 P0001", "DIS D002 P0001"}
+        ' ORD takes the "frequently" path (most used first, blank: any patient; the uses of an item for
+        ' the same patient, department and in/out class count once); DIS, excluded by the settings,
+        ' takes the plain one (the last used first, any patient).
+        For Each use In {"ORD O001 P0001", "ORD O001 P0001", "ORD O001 P0001", "ORD O002 P0001", "ORD O002 P0002", "DIS D001 P0001", "DIS D002 P0001"}
             Dim part As String() = use.Split(" "c)
             Assert.Equal(1, Data(Common().WriteUsageHistory("T0001", "S0001", "Test", "U0001", part(0), "Part1", part(1), part(2), "010", "1")))
         Next
 
-        Dim frequent As List(Of UsageHistoryResultModel) = Data(Common().SearchUsageHistory("T0001", "S0001", "Test", 1, "U0001", "ORD", "Part1", 0, "", Nothing, "P0001"))
-        Assert.Equal({"O001", "O002"}, frequent.Select(Function(item) item.ItemCode))
-        Assert.Equal("血液検査", frequent(0).ItemName)
+        Dim frequent As List(Of UsageHistoryResultModel) = Data(Common().SearchUsageHistory("T0001", "S0001", "Test", 1, "U0001", "ORD", "Part1", 0, "", Nothing, ""))
+        Assert.Equal({"O002", "O001"}, frequent.Select(Function(item) item.ItemCode))
+        Assert.Equal("血液検査", frequent(1).ItemName)
         Assert.Equal(2, frequent(1).RowCount)
 
         Dim plain As List(Of UsageHistoryResultModel) = Data(Common().SearchUsageHistory("T0001", "S0001", "Test", 1, "U0001", "DIS", "Part1", 20000101, "", Nothing, "P0002"))
@@ -175,7 +176,7 @@ Public Class CommonPart1Tests
         Assert.Equal("OK", patient.RetState)
         Assert.Equal({"スズキ イチロウ", "鈴木 一郎", "64歳1ヶ月", "64", "昭和35年4月5日", "1960/04/05", "男"},
                      {patient.PatientKanaName, patient.PatientKanjiName, patient.KaretAge, patient.Age, patient.KarteBirthDay, patient.BirthDay, patient.Sex})
-        Assert.Equal("/PatientPhoto/P0001.jpg", patient.PatientPhoto)
+        Assert.Equal("PatientPhoto/P0001.jpg", patient.PatientPhoto)
         Assert.Equal("A型 Rh(+)", patient.KarteBloodType)
         Assert.Equal("1", patient.BloodTypeClass)
         Assert.Empty(Data(Common().GetPatientBaseInfo("S0001", "T0001", "P0001", "1", "20240510")).PatientPhoto)
@@ -257,6 +258,7 @@ Public Class CommonPart1Tests
     <Fact>
     Public Sub ASessionThatIsNotSignedInIsRefused()
         Assert.Equal(2, Data(Common(SignedOut).GetMenuInfo("Test", "CmMessageEntry", "0")).LoginCheckResult.ErrorHandle)
+        Assert.Equal(2, Data(Common(Nothing).GetMenuInfo("Test", "CmMessageEntry", "0")).LoginCheckResult.ErrorHandle)
         Assert.Equal(2, Data(Common().SearchUsageHistory("T0001", "S9999", "Test", 1, "U0001", "DIS", "Part1", 0, "", Nothing, ""))(0).LoginCheckResult.ErrorHandle)
         Assert.Equal(0, Data(Common().SaveFormLayout("T0001", "S9999", "Part1Form", 1, 1, 1, 1, 0, "")))
         Assert.Equal("ERR", Data(Common().GetPatientBaseInfo("S9999", "T0001", "P0001")).RetState)

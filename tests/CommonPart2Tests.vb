@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The staff, master, printing, upload, stamp, viewer, log and Flutter jobs of CommonController.
-''' Writes use rows of this class's own (orders O0001 to O0004, patient P0001's photos, stamps of
+''' Writes use rows of this class's own (orders O0001 to O0004, patient P0001's photos and P0002's photo, stamps of
 ''' user U0001, Flutter keys "part2-…").
 ''' </summary>
 Public Class CommonPart2Tests
@@ -89,7 +89,7 @@ Public Class CommonPart2Tests
     <Fact>
     Public Sub SaveTpPrintCommonJnlJournalsThePrint()
         Assert.Equal(1, Data(Make(Of CommonController).SaveTpPrintCommonJnl("S0001", "T0001", "1", "U0001", "", "141", "part2-key", "p=1")))
-        Assert.Equal("p=1", Rows("PrintJnl", Nothing, "141", "part2-key").Single()(5))
+        Assert.Equal("p=1", Rows("PrintJnl", CacheActiveX.Store.AnyValue, "141", "part2-key").Single()(5))
     End Sub
 
     <Fact>
@@ -148,15 +148,15 @@ Public Class CommonPart2Tests
     Private Sub UploadsEachCameraMode(ByVal upload As Func(Of String, String, String, ActionResult), ByVal systemCode As String)
         Dim file As String = Guid.NewGuid().ToString("N")
 
-        Assert.Equal("0", Data(upload("1", "P0001", "p" & file)))
-        Assert.Equal("photos/p" & file, Rows("PatientPhoto", "P0001").Single()(1))
+        Assert.Equal("0", Data(upload("1", "P0002", "p" & file)))
+        Assert.Equal("photos/p" & file, Data(Make(Of CommonController).GetPatientBaseInfo("S0001", "T0001", "P0002")).PatientPhoto)
 
         Assert.Equal("0", Data(upload("0", "P0001", "m" & file)))
-        Assert.Equal("photos", Rows("MedicalImage", Nothing, "P0001").Single(Function(r) r(5) = "m" & file)(7))
+        Assert.Equal("photos", Rows("MedicalImage", CacheActiveX.Store.AnyValue, "P0001").Single(Function(r) r(5) = "m" & file)(7))
 
         Assert.Equal("0", Data(upload("2", "P0001", "r" & file)))
-        Dim image As String = Rows("MedicalImage", Nothing, "P0001").Single(Function(r) r(5) = "r" & file)(0)
-        Assert.Equal({"D100", "35.68", "139.76", "1", systemCode}, Rows("MedicalRecordImage", Nothing, image).Single().Skip(3).Take(5))
+        Dim image As String = Rows("MedicalImage", CacheActiveX.Store.AnyValue, "P0001").Single(Function(r) r(5) = "r" & file)(0)
+        Assert.Equal({"D100", "35.68", "139.76", "1", systemCode}, Rows("MedicalRecordImage", CacheActiveX.Store.AnyValue, image).Single().Skip(3).Take(5))
 
         Assert.Equal("0", Data(upload("3", "P0001", "d" & file)))
         Dim header As String() = Rows("DocCommonHeader").Single(Function(r) r(13) = "photos/d" & file)

@@ -117,9 +117,8 @@ Public Class MessageTests
     Public Sub GetDocInfoExternalGivesTheSystemIds()
         Dim doc As DocInfoExternal = Data(Make(Of MessageEntryController).GetDocInfoExternal("T0001", "S0001", "Cm", "D0001"))
         Assert.Equal({"TEAMS", "TD-0001"}, {doc.SystemCode, doc.SystemDocId})
-        Dim unknown As DocInfoExternal = Data(Make(Of MessageEntryController).GetDocInfoExternal("T0001", "S0001", "Cm", "D9999"))
-        Assert.Equal(99, unknown.MessageInfo.ErrorHandle)
-        Assert.Equal("99", unknown.MessageInfo.ErrMsgInfo.MsgId)
+        Dim plain As DocInfoExternal = Data(Make(Of MessageEntryController).GetDocInfoExternal("T0001", "S0001", "Cm", "D9999"))
+        Assert.Equal({"", ""}, {plain.SystemCode, plain.SystemDocId})
     End Sub
 
     ''' <summary>The names of the address groups of a class, in display order.</summary>
@@ -146,6 +145,14 @@ Public Class MessageTests
 
         Assert.Equal({"丁"}, Groups(8, 0).Select(Function(g) g.AddressGroupName))
         Assert.Equal({"丙:1", "丁:0"}, Groups(8, 1).Select(Function(g) g.AddressGroupName & ":" & g.DelFlg))
+    End Sub
+
+    <Fact>
+    Public Sub MyGroupsAreListedToTheirOwnerOnly()
+        Data(Make(Of MyGroupController).SetAddressGroup("", "己", 2, "", ""))
+        Assert.Contains("己", Groups(2, 0).Select(Function(g) g.AddressGroupName))
+        Dim other As List(Of AddressGroupResultModel) = Data(Make(Of MyGroupController)(SecondTerminal).GetAddressGroupList(2, 0))
+        Assert.DoesNotContain("己", other.Select(Function(g) g.AddressGroupName))
     End Sub
 
     <Fact>

@@ -3,6 +3,8 @@
 Public Module Store
 
     Public ReadOnly Gate As New Object
+    ''' <summary>A key that matches any value of its field; Nothing, a value the client did not send, matches only "".</summary>
+    Public ReadOnly AnyValue As New Object
     Private tables As Dictionary(Of String, List(Of String()))
 
     ''' <summary>The rows of a table; a table that has none yet is empty.</summary>
@@ -14,7 +16,7 @@ Public Module Store
         End SyncLock
     End Function
 
-    ''' <summary>The rows whose leading fields equal the keys, in order (a Nothing key matches any value).</summary>
+    ''' <summary>The rows whose leading fields equal the keys, in order (AnyValue matches any value).</summary>
     Public Function FindAll(ByVal name As String, ByVal ParamArray keys() As Object) As List(Of String())
         SyncLock Gate
             Return Table(name).Where(Function(row) Matches(row, keys)).ToList()
@@ -28,8 +30,8 @@ Public Module Store
 
     Private Function Matches(ByVal row As String(), ByVal keys() As Object) As Boolean
         For i As Integer = 0 To keys.Length - 1
-            If keys(i) Is Nothing Then Continue For
-            If i >= row.Length OrElse row(i) <> CStr(keys(i)) Then Return False
+            If keys(i) Is AnyValue Then Continue For
+            If i >= row.Length OrElse row(i) <> CStr(If(keys(i), "")) Then Return False
         Next
         Return True
     End Function

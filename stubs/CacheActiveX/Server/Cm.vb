@@ -108,7 +108,7 @@ Namespace Server.Cm
         End Function
 
         Protected Shared Function MedicalDataTitle(ByVal keyCode As String) As String
-            Dim data As String() = Store.Find("PatientMedicalData", Nothing, keyCode)
+            Dim data As String() = Store.Find("PatientMedicalData", Store.AnyValue, keyCode)
             Return If(data Is Nothing OrElse keyCode = "", "", data(4))
         End Function
     End Class
@@ -276,7 +276,8 @@ Namespace Server.Cm
         End Function
 
         ''' <summary>
-        ''' The next (dayMoveType "Future") or previous ("Before") open day from baseDate (yyyyMMdd).
+        ''' The next open day (dayMoveType "Future") or the previous closed day ("Before", weekends
+        ''' included) from baseDate (yyyyMMdd); with frontFlg "1" the next or previous open day both ways.
         ''' With frontFlg "2" the patient's nearest reservation that way comes first (table
         ''' PatientReserve: PatientId, ReserveDate). "" for a bad argument.
         ''' </summary>
@@ -291,7 +292,7 @@ Namespace Server.Cm
             End If
             Do
                 day = day.AddDays(If(forward, 1, -1))
-            Loop Until Mst.HospitalHoliday.IsOpenDay(day)
+            Loop Until Mst.HospitalHoliday.IsOpenDay(day) = (forward OrElse frontFlg = "1")
             Return day.ToString("yyyyMMdd")
         End Function
 
@@ -325,7 +326,7 @@ Namespace Server.Cm
             If day.ToString("yyyyMMdd") < era(3) Then Return ""
             Select Case convertType
                 Case "0" : Return day.ToString("yyyyMMdd")
-                Case "1" : Return era(0) & EraYear(day).ToString("00") & day.ToString(".MM.dd")
+                Case "1" : Return EraOf(day)(0) & EraYear(day).ToString("00") & day.ToString(".MM.dd")
                 Case "2" : Return day.ToString("yyyyMMddHHmmssffff")
             End Select
             Return ""
@@ -406,9 +407,6 @@ Namespace Server.Cm
     Public Class UsageHistoryFrequently
         Inherits ServerObject
 
-        ''' <summary>Uses kept for each user, item type and sub type.</summary>
-        Private Const Kept As Integer = 100
-
         ''' <summary>The items of the search, the most used first (see UsageHistory.Search).</summary>
         Public Function SearchUsageHistory(ByVal sessionId As String, ByVal moduleName As String, ByVal startRow As Integer,
                                            ByVal condition As Syslist, ByVal privateList As Syslist) As Rows
@@ -421,10 +419,11 @@ Namespace Server.Cm
             Return 1
         End Function
 
-        ''' <summary>Deletes the uses of the user, item type and sub type past the newest Kept. Returns 1.</summary>
+        ''' <summary>Deletes all but the newest use of the same user, item, patient, in/out class and department (the fields of WriteUsageHistory). Returns 1.</summary>
         Public Function DeleteSearchUsageHistory(ByVal sessionId As String, ByVal moduleName As String, ByVal data As Syslist) As Integer
             Dim item As String() = data.ToStrings()
-            For Each row In Enumerable.Reverse(Store.FindAll("UsageHistory", item(0), item(1), item(2))).OrderByDescending(Function(r) r(4)).Skip(Kept).ToList()
+            Dim same = Store.FindAll("UsageHistory", item(0), item(1), item(2), item(3), Store.AnyValue, item(5), item(6), item(7))
+            For Each row In Enumerable.Reverse(same).OrderByDescending(Function(r) r(4)).Skip(1).ToList()
                 Delete("UsageHistory", row)
             Next
             Return 1

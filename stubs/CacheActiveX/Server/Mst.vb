@@ -90,7 +90,7 @@ Namespace Server.Mst
         ''' <summary>The menus of the category, as columns MenuId and MenuContent.</summary>
         Public Function GetMenuContentByCategory(ByVal menuCategory As String) As Rows
             Dim result As New Rows("MenuId", "MenuContent")
-            For Each row In Store.FindAll("ContextMenu", Nothing, menuCategory)
+            For Each row In Store.FindAll("ContextMenu", Store.AnyValue, menuCategory)
                 result.Add({row(0), row(2)})
             Next
             Return result
@@ -134,7 +134,8 @@ Namespace Server.Mst
 
     ''' <summary>
     ''' Address groups, the destinations a message can go to (table AddressGroup: AddressGroupId,
-    ''' AddressGroupName, AddressGroupClass, DispNo, DelFlg, RevisionInfo; table AddressGroupDetail:
+    ''' AddressGroupName, AddressGroupClass, DispNo, DelFlg, RevisionInfo, OwnerUserId (the user who
+    ''' made it: a group of class 2, マイグループ, is theirs alone); table AddressGroupDetail:
     ''' AddressGroupId, AddressGroupClass, ItemClass (1 staff, 2 post), ItemCode).
     ''' </summary>
     Public Class AddressGroup
@@ -151,7 +152,7 @@ Namespace Server.Mst
             Dim dispNo As String = If(item(3) = "", CStr(Store.NextNumber("AddressGroup", 3)), item(3))
             Dim old As String() = Store.Find("AddressGroup", id)
             If old IsNot Nothing Then Delete("AddressGroup", old)
-            Insert("AddressGroup", id, item(1), Number(item(2)), dispNo, If(old Is Nothing, "0", old(4)), Revision(sessionId))
+            Insert("AddressGroup", id, item(1), Number(item(2)), dispNo, If(old Is Nothing, "0", old(4)), Revision(sessionId), If(old Is Nothing, SessionRow(sessionId)(2), old(6)))
             For Each row As String() In Store.FindAll("AddressGroupDetail", id)
                 Delete("AddressGroupDetail", row)
             Next
@@ -181,11 +182,15 @@ Namespace Server.Mst
             Return 1
         End Function
 
-        ''' <summary>The groups of the class in display order (deleted ones when includeDel is 1): AddressGroupId, AddressGroupName, DelFlg.</summary>
+        ''' <summary>
+        ''' The groups of the class in display order (deleted ones when includeDel is 1; of class 2 the
+        ''' session user's own only): AddressGroupId, AddressGroupName, DelFlg.
+        ''' </summary>
         Public Function GetData(ByVal sessionId As String, ByVal addressGroupClass As Integer, ByVal includeDel As Integer) As Rows
             Dim result As New Rows
-            For Each row As String() In Store.FindAll("AddressGroup", Nothing, Nothing, CStr(addressGroupClass)).OrderBy(Function(r) Val(r(3)))
-                If includeDel = 1 OrElse row(4) = "0" Then result.Add({row(0), row(1), row(4)})
+            Dim owner As String = SessionRow(sessionId)(2)
+            For Each row As String() In Store.FindAll("AddressGroup", Store.AnyValue, Store.AnyValue, CStr(addressGroupClass)).OrderBy(Function(r) Val(r(3)))
+                If (includeDel = 1 OrElse row(4) = "0") AndAlso (addressGroupClass <> 2 OrElse row(6) = owner) Then result.Add({row(0), row(1), row(4)})
             Next
             Return result
         End Function
@@ -194,7 +199,7 @@ Namespace Server.Mst
         Public Function GetDetailInfo(ByVal addressGroupId As String) As Rows
             Dim result As New Rows
             For Each row As String() In Store.FindAll("AddressGroupDetail", If(addressGroupId, ""))
-                Dim post As String() = Store.Find("PostClass", Nothing, row(3))
+                Dim post As String() = Store.Find("PostClass", Store.AnyValue, row(3))
                 Dim name As String = If(row(2) = "1", MasterName("Staff", row(3)), If(post Is Nothing, "", post(2)))
                 result.Add({row(1), row(2), MasterName("AddressItemClass", row(2)), row(3), name})
             Next
@@ -217,7 +222,7 @@ Namespace Server.Mst
         Public Function GetPostClass(ByVal sessionId As String, ByVal moduleName As String, ByVal startRow As Integer, ByVal conditions As Syslist) As Rows
             Dim item As String() = conditions.ToStrings()
             Dim result As New Rows
-            For Each row As String() In Store.FindAll("PostClass", If(item(0) = "", Nothing, item(0)))
+            For Each row As String() In Store.FindAll("PostClass", If(item(0) = "", Store.AnyValue, item(0)))
                 If (item(1) <> "" AndAlso Val(row(6)) < Val(item(1))) OrElse (item(2) <> "" AndAlso Val(row(5)) > Val(item(2))) Then Continue For
                 result.Add({CStr(result.Count + 1)}.Concat(row.Skip(1)).ToArray())
             Next
@@ -253,7 +258,7 @@ Namespace Server.Mst
         ''' <summary>The PostClass row of the code valid on the date (0: today), or Nothing.</summary>
         Friend Shared Function PostOn(ByVal postCode As String, ByVal baseDate As Object) As String()
             Dim day As String = OnDay(baseDate)
-            Return Store.FindAll("PostClass", Nothing, If(postCode, "")).FirstOrDefault(Function(r) Covers(r, 5, day))
+            Return Store.FindAll("PostClass", Store.AnyValue, If(postCode, "")).FirstOrDefault(Function(r) Covers(r, 5, day))
         End Function
     End Class
 
@@ -278,7 +283,7 @@ Namespace Server.Mst
         ''' <summary>The values of the item (blank: of every item) valid on the date (blank: today), tab-separated.</summary>
         Public Function GetHospitalInfo(ByVal itemId As String, ByVal targetDate As String) As String
             Dim day As String = OnDay(targetDate)
-            Dim rows = Store.FindAll("Hospital", If(String.IsNullOrEmpty(itemId), Nothing, itemId))
+            Dim rows = Store.FindAll("Hospital", If(String.IsNullOrEmpty(itemId), Store.AnyValue, itemId))
             Return String.Join(vbTab, rows.Where(Function(r) Covers(r, 1, day)).Select(Function(r) r(3)))
         End Function
     End Class

@@ -7,11 +7,11 @@ Namespace Server.Nt
 
         ''' <summary>
         ''' The external system's code and document id of the document, tab-separated (table
-        ''' DocExternal: DocNo, SystemCode, SystemDocId); "" for a document from no other system.
+        ''' DocExternal: DocNo, SystemCode, SystemDocId); both empty for a document from no other system.
         ''' </summary>
         Public Function GetDocInfoExternal(ByVal docNo As String, ByVal kind As Integer) As String
             Dim row As String() = Store.Find("DocExternal", If(docNo, ""))
-            Return If(row Is Nothing, "", row(1) & vbTab & row(2))
+            Return If(row Is Nothing, vbTab, row(1) & vbTab & row(2))
         End Function
 
         ''' <summary>
@@ -43,7 +43,7 @@ Namespace Server.Nt
         ''' <summary>Adds a history entry from [karte class, document class, header file name, progress code]: 1, or 0 for an unknown header.</summary>
         Public Function SetDocCommonHistory(ByVal sessionId As String, ByVal caller As String, ByVal mode As Integer, ByVal data As Syslist) As Integer
             Dim item As String() = data.ToStrings()
-            If Store.Find("DocCommonHeader", Nothing, item(2)) Is Nothing Then Return 0
+            If Store.Find("DocCommonHeader", Store.AnyValue, item(2)) Is Nothing Then Return 0
             Dim seq As Integer = Store.FindAll("DocCommonHistory", item(2)).Count + 1
             Insert("DocCommonHistory", item(2), CStr(seq), SessionRow(sessionId)(2), Now.ToString("yyyy-MM-dd HH:mm:ss"), item(3))
             Return 1
@@ -64,7 +64,7 @@ Namespace Server.Nt
         ''' </summary>
         Public Function SetMedicalImageToMedicalRecord(ByVal sessionId As String, ByVal moduleName As String, ByVal data As Syslist) As String
             Dim item As String() = data.ToStrings().Concat({"", ""}).ToArray()
-            Dim image As String() = Store.FindAll("MedicalImage", Nothing, item(0)).LastOrDefault(Function(r) r(5) = item(3) AndAlso r(7) = item(2))
+            Dim image As String() = Store.FindAll("MedicalImage", Store.AnyValue, item(0)).LastOrDefault(Function(r) r(5) = item(3) AndAlso r(7) = item(2))
             If image Is Nothing Then Return "1"
             SyncLock Store.Gate
                 Insert("MedicalRecordImage", CStr(Store.NextNumber("MedicalRecordImage")), image(0), item(0), item(5), item(6), item(7), item(8), item(9), item(10))
@@ -73,20 +73,15 @@ Namespace Server.Nt
         End Function
     End Class
 
-    ''' <summary>Note functions (table PatientPhoto: PatientId, Path, UserId).</summary>
+    ''' <summary>Note functions.</summary>
     Public Class Library
         Inherits ServerObject
 
-        ''' <summary>Sets the patient's photo to the path: 1, or 0 for an unknown patient.</summary>
+        ''' <summary>Sets the patient's photo (Patient.PhotoFile, see Pp.Library) to the path: 1, or 0 for an unknown patient.</summary>
         Public Function PutPatientPhote(ByVal sessionId As String, ByVal patientId As String, ByVal path As String) As Integer
-            If Store.Find("Patient", patientId) Is Nothing Then Return 0
-            Dim row As String() = Store.Find("PatientPhoto", patientId)
-            If row Is Nothing Then
-                Insert("PatientPhoto", patientId, path, SessionRow(sessionId)(2))
-            Else
-                SetField(row, 1, path)
-                SetField(row, 2, SessionRow(sessionId)(2))
-            End If
+            Dim row As String() = Store.Find("Patient", patientId)
+            If row Is Nothing Then Return 0
+            SetField(row, 8, path)
             Return 1
         End Function
     End Class

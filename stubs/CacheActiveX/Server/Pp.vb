@@ -27,7 +27,7 @@ Namespace Server.Pp
             Dim abo As String = row(5), rh As String = row(6), other As String = row(7)
             Dim rhText As String = If(rh = "", "", "Rh(" & rh & ")")
             Return String.Join(vbTab, row(2), row(1), (months \ 12) & "歳" & (months Mod 12) & "ヶ月", months \ 12, Cm.Library.Wareki(birth), birth.ToString("yyyy/MM/dd"),
-                               If(row(4) = "1", "男", If(row(4) = "2", "女", "")), If(natMode = 1 OrElse row(8) = "", "", "/PatientPhoto/" & row(8)),
+                               If(row(4) = "1", "男", If(row(4) = "2", "女", "")), If(natMode = 1, "", row(8)),
                                If(abo = "", "", abo & "型"), abo, rh, Trim(If(abo = "", "", abo & "型 ") & rhText), abo & rh, other,
                                If(abo <> "" AndAlso rh <> "", "確定", "未確定"), If(abo <> "" AndAlso rh <> "", "1", "0"), If(other = "", "0", "1"))
         End Function

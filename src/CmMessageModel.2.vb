@@ -82,8 +82,8 @@ Partial Public Class CmMessageModel
                 ' Field positions are fixed by the tab-separated record the server returns, with
                 ' 12 fields at indexes 0 to 11. Changing the order on either side shifts every
                 ' later property. If the record is shorter, the index throws and the error is
-                ' logged. The caller then gets a model holding the fields assigned so far, with no
-                ' login error set.
+                ' logged. The caller then gets a model holding the fields assigned so far, with
+                ' ErrorHandle 99 in LoginCheckResult.
                 .MessageNo = retValue.Split(ControlChars.Tab)(0)
                 .PatientId = retValue.Split(ControlChars.Tab)(1)
                 .PatientName = retValue.Split(ControlChars.Tab)(2)
@@ -99,6 +99,7 @@ Partial Public Class CmMessageModel
             End With
         Catch ex As Exception
             clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR, "CmMessageModel", "GetTargetMessageSendData", ex.ToString)
+            ret.LoginCheckResult = ExceptionCheckResult(clsCache, sessionId, terminalId, ex)
         Finally
             clsCache.ReleaseObject(objActiveX)
         End Try
@@ -151,6 +152,7 @@ Partial Public Class CmMessageModel
             End With
         Catch ex As Exception
             clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR, "CmMessageModel", "GetTargetWkMessageData", ex.ToString)
+            ret.LoginCheckResult = ExceptionCheckResult(clsCache, sessionId, terminalId, ex)
         Finally
             clsCache.ReleaseObject(objActiveX)
         End Try

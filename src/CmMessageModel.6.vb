@@ -272,7 +272,7 @@ Partial Public Class CmMessageModel
                 .CreationInfo = SetRevisionInfo(lstMessageList.Split(CChar(vbTab))(10))
                 ' The default of 0 stays when the record has no trailing limit-start field.
                 .LimitStartDate = 0
-                If lstMessageList.Split(CChar(vbTab)).Length > 12 Then
+                If lstMessageList.Split(CChar(vbTab)).Length > 13 Then
                     .LimitStartDate = CInt(lstMessageList.Split(CChar(vbTab))(13))
                 End If
             End With
@@ -321,8 +321,8 @@ Partial Public Class CmMessageModel
                 Dim receiveData As New MessageProcessDataResultModel()
                 With receiveData
                     .MessageNo = messageList(0)
-                    ' CType and CInt throw on non-numeric fields. The catch only logs, so the
-                    ' model comes back partly filled and carries no error handle.
+                    ' CType and CInt throw on non-numeric fields. The catch then marks the
+                    ' partly filled model with ErrorHandle 99.
                     .ProcessSeq = CType(messageList(1), Integer)
                     .ActivityType = CType(messageList(2), Integer)
                     .ActivityTypeName = messageList(3)
@@ -345,6 +345,7 @@ Partial Public Class CmMessageModel
         Catch ex As Exception
             lc.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERRORLOG, _
                                       Me.GetType().Name, "GetTargetMessageSendData", ex.ToString)
+            messageInfo.LoginCheckResult = ExceptionCheckResult(wFunc, sessionId, terminalId, ex)
         Finally
             wFunc.ReleaseObject(messageSendData)
             wFunc.ReleaseObject(rsReceiveResult)

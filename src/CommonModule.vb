@@ -642,4 +642,13 @@ Module CommonModule
         obj = piCacheFunction.Factory.Static("User.Test")
         GetProcessID = obj.GetProcessID()
     End Function
+    ''' <summary>
+    ''' The error of an exception that cut a read short, as LoginCheckResult carries it: ErrorHandle
+    ''' 99 and the master's message for it.
+    ''' </summary>
+    Public Function ExceptionCheckResult(ByVal cache As CacheFunction, ByVal sessionId As String, ByVal terminalId As String, ByVal ex As Exception) As LoginCheckResultModel
+        Dim messages As New MessageFunction(cache)
+        messages.GetMessage(sessionId, terminalId, "WebFunction", 99, ex.ToString)
+        Return New LoginCheckResultModel With {.ErrorHandle = 99, .ErrMsgInfo = messages.MessageInfo}
+    End Function
 End Module

@@ -186,6 +186,7 @@ Public Class MessageTests
         Dim whole As MessageSendDataListResultModel = Data(Make(Of MessageEntryController).GetTargetMessageData("999999"))
         Assert.Equal("", whole.PatientId)
         Assert.Empty(whole.ReceiveList)
+        Assert.Equal(99, whole.LoginCheckResult.ErrorHandle)
         Assert.Empty(Data(Make(Of MessageEntryController).GetMessageProcessDataList("999999")))
         Assert.Equal("", Data(Make(Of MessageBoardEntryController).GetTargetMessageReceiveData("999999", "U0001")).AddressId)
         Assert.Equal(0, Data(Make(Of MessageEntryController).UpdateReplyFlg("999999", 1)))

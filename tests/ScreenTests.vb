@@ -43,7 +43,7 @@ Public Class ScreenTests
 
     <Fact>
     Public Sub MyGroupScreensTakeTheQuery()
-        Assert.Equal(0, Opened(Of MyGroupController)(Query("4"), Function(c) c.MyGroupEdit()).ViewData("MobileMode"))
+        Assert.Equal(1, Opened(Of MyGroupController)(Query("4"), Function(c) c.MyGroupEdit()).ViewData("MobileMode"))
         Opened(Of MyGroupController)(Query("4"), Function(c) c.MyGroupSelection())
         Assert.IsType(Of ViewResult)(Make(Of MyGroupController)().MyGroupRegister())
         Assert.IsType(Of ViewResult)(Make(Of MyGroupController)().MyGroupSort())

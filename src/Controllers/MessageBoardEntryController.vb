@@ -26,7 +26,7 @@ Namespace Controllers
                 If (Me.Request.QueryString(0) IsNot Nothing) Then
                     strQval = Me.Request.QueryString(0)
                 End If
-                If (Me.Request.QueryString(1) IsNot Nothing) Then
+                If (Me.Request.QueryString.Count > 1 AndAlso Me.Request.QueryString(1) IsNot Nothing) Then
                     strQdata = Me.Request.QueryString(1)
                 End If
 
@@ -39,7 +39,7 @@ Namespace Controllers
                 Dim comModel As CommonModel
                 Dim retHashTable As System.Collections.Hashtable
 
-                If (strQdata IsNot Nothing) Then
+                If (strQdata <> "") Then
                     ' デバイスタイプ取得のためクエリ文字列を復号化
                     comModel = New CommonModel()
                     retHashTable = New System.Collections.Hashtable()

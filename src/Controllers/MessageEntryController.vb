@@ -18,7 +18,7 @@ Namespace Controllers
                 If Not Request.QueryString.Item(0) Is Nothing Then
                     getVal = Request.QueryString.Item(0)
                 End If
-                If Not Request.QueryString.Item(1) Is Nothing Then
+                If Request.QueryString.Count > 1 AndAlso Not Request.QueryString.Item(1) Is Nothing Then
                     getData = Request.QueryString.Item(1)
                 End If
 
@@ -98,7 +98,7 @@ Namespace Controllers
                 If Not Request.QueryString.Item(0) Is Nothing Then
                     getVal = Request.QueryString.Item(0)
                 End If
-                If Not Request.QueryString.Item(1) Is Nothing Then
+                If Request.QueryString.Count > 1 AndAlso Not Request.QueryString.Item(1) Is Nothing Then
                     getData = Request.QueryString.Item(1)
                 End If
 
@@ -121,7 +121,7 @@ Namespace Controllers
                 If Not Request.QueryString.Item(0) Is Nothing Then
                     getVal = Request.QueryString.Item(0)
                 End If
-                If Not Request.QueryString.Item(1) Is Nothing Then
+                If Request.QueryString.Count > 1 AndAlso Not Request.QueryString.Item(1) Is Nothing Then
                     getData = Request.QueryString.Item(1)
                 End If
 
@@ -146,7 +146,7 @@ Namespace Controllers
                 If Not Request.QueryString.Item(0) Is Nothing Then
                     getVal = Request.QueryString.Item(0)
                 End If
-                If Not Request.QueryString.Item(1) Is Nothing Then
+                If Request.QueryString.Count > 1 AndAlso Not Request.QueryString.Item(1) Is Nothing Then
                     getData = Request.QueryString.Item(1)
                 End If
 
@@ -169,7 +169,7 @@ Namespace Controllers
                 If Not Request.QueryString.Item(0) Is Nothing Then
                     getVal = Request.QueryString.Item(0)
                 End If
-                If Not Request.QueryString.Item(1) Is Nothing Then
+                If Request.QueryString.Count > 1 AndAlso Not Request.QueryString.Item(1) Is Nothing Then
                     getData = Request.QueryString.Item(1)
                 End If
 

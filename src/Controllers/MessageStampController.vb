@@ -21,7 +21,7 @@ Namespace Controllers
                 If Not Request.QueryString(0) Is Nothing Then
                     QVal = Request.QueryString(0)
                 End If
-                If Not Request.QueryString(1) Is Nothing Then
+                If Request.QueryString.Count > 1 AndAlso Not Request.QueryString(1) Is Nothing Then
                     QData = Request.QueryString(1)
                 End If
                 ViewData("Qval") = QVal
@@ -29,7 +29,7 @@ Namespace Controllers
 
                 objDecryptRtn = New Hashtable
                 DeviceType = CMModeType.WebCm
-                If Not QData Is Nothing Then
+                If QData <> "" Then
                     objCommonModel = New CommonModel
                     ' As in MyGroupEdit, the first two query values are read by position, QVal
                     ' must be a whole number for CInt, and the decrypted table must hold

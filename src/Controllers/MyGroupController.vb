@@ -21,14 +21,13 @@ Namespace Controllers
             Dim objCommonModel As CommonModel
 
             ' Qval and Qdata are taken from the first and second query string values by position,
-            ' not by key, so callers must send them in that order. Once any value is present, a
-            ' second one must be there too, because index 1 is read without a count check.
+            ' not by key, so callers must send them in that order.
             If Request.QueryString.Count > 0 Then
                 QVal = String.Empty : QData = String.Empty
                 If Not Request.QueryString(0) Is Nothing Then
                     QVal = Request.QueryString(0)
                 End If
-                If Not Request.QueryString(1) Is Nothing Then
+                If Request.QueryString.Count > 1 AndAlso Not Request.QueryString(1) Is Nothing Then
                     QData = Request.QueryString(1)
                 End If
                 ViewData("Qval") = QVal
@@ -38,7 +37,7 @@ Namespace Controllers
                     '端末種別の取得
                     objDecryptRtn = New Hashtable
                     DeviceType = CMModeType.WebCm
-                    If Not QData Is Nothing Then
+                    If QData <> "" Then
                         objCommonModel = New CommonModel
                         ' QVal goes through CInt, so it must be a whole number, and the decrypted
                         ' table must hold a DeviceType entry; otherwise this line or the next one
@@ -60,7 +59,6 @@ Namespace Controllers
                 ViewData("MobileMode") = 0
             End If
 
-            ViewData("MobileMode") = 0
             Return View()
         End Function
 
@@ -90,7 +88,7 @@ Namespace Controllers
                 If Not Request.QueryString(0) Is Nothing Then
                     QVal = Request.QueryString(0)
                 End If
-                If Not Request.QueryString(1) Is Nothing Then
+                If Request.QueryString.Count > 1 AndAlso Not Request.QueryString(1) Is Nothing Then
                     QData = Request.QueryString(1)
                 End If
                 ViewData("Qval") = QVal

@@ -99,7 +99,7 @@ Partial Public Class CmMessageModel
             End With
         Catch ex As Exception
             clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR, "CmMessageModel", "GetTargetMessageSendData", ex.ToString)
-            ret.LoginCheckResult = ExceptionCheckResult(clsCache, sessionId, terminalId, ex)
+            ret.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)
         Finally
             clsCache.ReleaseObject(objActiveX)
         End Try
@@ -152,7 +152,7 @@ Partial Public Class CmMessageModel
             End With
         Catch ex As Exception
             clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR, "CmMessageModel", "GetTargetWkMessageData", ex.ToString)
-            ret.LoginCheckResult = ExceptionCheckResult(clsCache, sessionId, terminalId, ex)
+            ret.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)
         Finally
             clsCache.ReleaseObject(objActiveX)
         End Try

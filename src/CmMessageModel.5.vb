@@ -533,6 +533,8 @@ Partial Public Class CmMessageModel
         Catch ex As Exception
             logWriter.WriteLog(terminalId, LogFileFunction.LogType.ErrorLog, "CmMessageModel" _
             , "GetMessageSendDetailDataList", ex.ToString())
+            ' The error goes first, where a failed connect puts it, ahead of the rows read so far.
+            listInstance.Insert(0, New MessageSendDetailDataListResultModel With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
         Finally
             factory.ReleaseObject(dispModelParam)
             factory.ReleaseObject(resultSet)
@@ -633,6 +635,7 @@ Partial Public Class CmMessageModel
         Catch ex As Exception
             logWriter.WriteLog(terminalId, LogFileFunction.LogType.ErrorLog, "CmMessageModel" _
             , "GetPatientMedicalDataList", ex.ToString())
+            listInstance.Insert(0, New PatientMedicalDataListResultModel With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
         Finally
             factory.ReleaseObject(dispModelParam)
             factory.ReleaseObject(resultSet)

@@ -345,7 +345,7 @@ Partial Public Class CmMessageModel
         Catch ex As Exception
             lc.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERRORLOG, _
                                       Me.GetType().Name, "GetTargetMessageSendData", ex.ToString)
-            messageInfo.LoginCheckResult = ExceptionCheckResult(wFunc, sessionId, terminalId, ex)
+            messageInfo.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)
         Finally
             wFunc.ReleaseObject(messageSendData)
             wFunc.ReleaseObject(rsReceiveResult)

@@ -90,6 +90,8 @@ Partial Public Class CommonModel
                 Return ret
             End If
         Catch ex As Exception
+            ret.ErrMsgInfo.Message = ex.ToString
+            ret.ErrorHandle = 99
         Finally
             ' The check only opens a connection with the session ID. Finally closes it on both the
             ' success and the failure return, so no connection stays open after the check.
@@ -330,6 +332,8 @@ Partial Public Class CommonModel
                 End If
             End If
         Catch ex As Exception
+            ret.ErrMsgInfo.Message = ex.ToString
+            ret.ErrorHandle = 99
         Finally
             CacheObject.DisConnectCache(TerminalId)
         End Try

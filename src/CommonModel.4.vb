@@ -182,6 +182,8 @@ Partial Public Class CommonModel
         Catch ex As Exception
             '例外が発生した時の処理
             logfun.WriteLog(terminalId, 0, "GetPostModel", "GetPost", ex.ToString())
+            ' The error goes first, where a failed connect puts it, ahead of the rows read so far.
+            resultList.Insert(0, New PostClassResultModel With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
         Finally
 
             '後片付け
@@ -196,8 +198,7 @@ Partial Public Class CommonModel
             End If
         End Try
 
-        ' An exception is only logged, so the caller gets the rows read so far with no error flag;
-        ' an empty list can mean either no data or a failure.
+        ' After an exception the first element carries ErrorHandle 99 in LoginCheckResult.
         Return resultList
 
     End Function

@@ -643,12 +643,11 @@ Module CommonModule
         GetProcessID = obj.GetProcessID()
     End Function
     ''' <summary>
-    ''' The error of an exception that cut a read short, as LoginCheckResult carries it: ErrorHandle
-    ''' 99 and the master's message for it.
+    ''' The error of an exception that cut a read short (CommonModel.GetExceptionErrorMessage), as
+    ''' LoginCheckResult carries it.
     ''' </summary>
-    Public Function ExceptionCheckResult(ByVal cache As CacheFunction, ByVal sessionId As String, ByVal terminalId As String, ByVal ex As Exception) As LoginCheckResultModel
-        Dim messages As New MessageFunction(cache)
-        messages.GetMessage(sessionId, terminalId, "WebFunction", 99, ex.ToString)
-        Return New LoginCheckResultModel With {.ErrorHandle = 99, .ErrMsgInfo = messages.MessageInfo}
+    Public Function ExceptionCheckResult(ByVal sessionId As String, ByVal terminalId As String, ByVal ex As Exception) As LoginCheckResultModel
+        Dim errorInfo As MessageInfoModel = New CommonModel().GetExceptionErrorMessage(sessionId, terminalId, ex.ToString)
+        Return New LoginCheckResultModel With {.ErrorHandle = errorInfo.ErrorHandle, .ErrMsgInfo = errorInfo.ErrMsgInfo}
     End Function
 End Module

@@ -59,6 +59,11 @@ Public Class CommonTests
         Assert.Equal(0, done.ErrorHandle)
         Assert.Equal("localhost", CacheActiveX.Store.Find("Session", "S0001")(3))
 
+        ' A form field binds the untyped parameter as an array of strings: the change fails, and says so.
+        Dim formPosted As ProcessingResultModel = Data(Make(Of CommonController).ChangeAPServer(New String() {"127.0.0.1"}))
+        Assert.Equal(99, formPosted.ErrorHandle)
+        Assert.Equal("localhost", CacheActiveX.Store.Find("Session", "S0001")(3))
+
         Dim refused As ProcessingResultModel = Data(Make(Of CommonController).ChangeAPServer("10.0.0.99"))
         Assert.Equal(3, refused.ErrorHandle)
         Assert.Equal("3", refused.ErrMsgInfo.MsgId)

@@ -429,6 +429,8 @@ Namespace Controllers
 
             Catch ex As Exception
                 oLogFileRW.WriteLog(strTerminal, [Enum].LogType.ERR, "CommonController", "ChangeAPServer", ex.ToString)
+                oProcessingResultModel.ErrMsgInfo = oCommonModel.GetExceptionErrorMessage(strSession, strTerminal, ex.ToString).ErrMsgInfo
+                oProcessingResultModel.ErrorHandle = 99
             Finally
                 oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "ChangeAPServer", "終了")
 

@@ -222,8 +222,8 @@ Partial Public Class CmMessageModel
 
             cacheData = cache.Factory.Static("St.MessageStampData")
             ' The reply is one tab-separated string with fields 0 to 9. With fewer fields, the
-            ' first missing index throws, and the catch only logs it. Fields assigned before that
-            ' point stay set. For example, a 9-field reply fills StampId through ReadRequestFlg
+            ' first missing index throws, and the catch logs it and sets ErrorHandle 99. Fields
+            ' assigned before that point stay set. For example, a 9-field reply fills StampId through ReadRequestFlg
             ' and leaves RevisionInfo at its default.
             resultSetData = cacheData.GetTargetData(stampId)
 
@@ -242,8 +242,8 @@ Partial Public Class CmMessageModel
 
 
         Catch ex As Exception
-            ' No error marker is set here, so the caller gets the model as filled so far.
             log.WriteLog(terminalId, LogFileFunction.LogType.Debug, "CmMessageModel", "GetTargetMessageStampData", ex.ToString)
+            result.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)
         Finally
             cache.ReleaseObject(cacheData)
         End Try

@@ -63,6 +63,8 @@ Partial Public Class CmMessageModel
                 cache.DisConnectCache(terminalId)
                 'クラスファクトリオブジェクト破棄・後処理
                 cache.ReleaseObject(factoryClass)
+                cache.ReleaseObject(cacheSyslist)
+                cache.ReleaseObject(resultList)
             End If
             log = Nothing
             cache = Nothing

@@ -287,7 +287,7 @@ Partial Public Class CommonModel
 
         'キャッシュ機能
         Dim productFunc As New CacheActiveX.Syslist
-        Dim inPra As CacheActiveX.Syslist
+        Dim inPra As CacheActiveX.Syslist = Nothing
         Dim cache As New WebFunction.CacheFunction
 
         Try
@@ -327,6 +327,10 @@ Partial Public Class CommonModel
 
             If productFunc IsNot Nothing Then
                 cache.ReleaseObject(productFunc)
+            End If
+
+            If inPra IsNot Nothing Then
+                cache.ReleaseObject(inPra)
             End If
 
             logFunc = Nothing

@@ -414,8 +414,9 @@ Partial Public Class CommonModel
             Dim parameters = decryptData.Split("&")
 
             For index As Integer = 0 To parameters.Length - 1
-                Dim keyData = parameters(index).Split("=")
-                ' Each piece needs an '='. Hashtable.Add throws on a key that appears twice.
+                Dim keyData = parameters(index).Split({"="c}, 2)
+                ' Each piece needs an '='; the value runs from the first one to the end of the
+                ' piece. Hashtable.Add throws on a key that appears twice.
                 decryptList.Add(keyData(0), keyData(1))
             Next
 

@@ -310,6 +310,7 @@ Partial Public Class CommonModel
                 Next
             End If
             _hmCache = _cacheControl.Factory.Static("Mst.HospitalHoliday")
+            _cacheControl.ReleaseObject(_retSys)
             _retSys = _hmCache.GetCalendarInfo(sessionId, moduleName, terminalId, userId, BaseMonth, piThreeMonthFlg, _syslist)
 
             ' The returned Syslist is also 1-based, so the loop runs from 1 to Count. Each row

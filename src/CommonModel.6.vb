@@ -61,6 +61,7 @@ Partial Public Class CommonModel
             '----------------------------'
             ' 入力データ一段目（基本）のリスト検索用ｵﾌﾞｼﾞｪｸﾄ作成
             '----------------------------'
+            cache.ReleaseObject(retList)
             retList = New CacheActiveX.Syslist
             ' An empty stampList sends an empty Syslist. A Nothing list throws here and is
             ' reported through the Catch as error 99.
@@ -71,6 +72,7 @@ Partial Public Class CommonModel
             '----------------------------'
             ' 入力データ二段目（詳細）のリスト検索用ｵﾌﾞｼﾞｪｸﾄ作成
             '----------------------------'
+            cache.ReleaseObject(retDetailList)
             retDetailList = New CacheActiveX.Syslist
             For detailCnt As Integer = 0 To detailList.Count - 1
                 retDetailList.Add(detailList(detailCnt))

@@ -589,7 +589,7 @@ Partial Public Class CommonModel
         Dim wCacheFunction As New WebFunction.CacheFunction
         Dim wModule As Object = Nothing
         Dim wSyslist As Syslist = Nothing
-        Dim wResultSet As CacheActiveX.ResultSet
+        Dim wResultSet As CacheActiveX.ResultSet = Nothing
 
         Try
 
@@ -666,6 +666,10 @@ Partial Public Class CommonModel
 
             If Not wModule Is Nothing Then
                 wCacheFunction.ReleaseObject(wModule)
+            End If
+
+            If Not wResultSet Is Nothing Then
+                wCacheFunction.ReleaseObject(wResultSet)
             End If
 
             wLogFileFunction = Nothing

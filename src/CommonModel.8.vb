@@ -413,8 +413,9 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
 
-            ' Any failure, including a bad split, is reported only as the "-1" pair and is not
-            ' logged, so callers cannot tell an error from "no movement found".
+            ' Any failure, including a bad split, is logged and reported to callers only as the
+            ' "-1" pair, the same as "no movement found".
+            logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERROR_LOG, "CommonModel", "getRatestMoveKey", ex.ToString)
             rtKey = New List(Of String)
             rtKey.Add("-1")
             rtKey.Add("-1")

@@ -488,7 +488,7 @@ Partial Public Class CommonModel
 
             ' When this branch is skipped, strPostName stays empty and the empty name is still
             ' written as the creator's department name.
-            If piDepertmentCode = "" Or piDepertmentCode IsNot Nothing Then
+            If piDepertmentCode <> "" AndAlso piDepertmentCode IsNot Nothing Then
                 objPostName = objCommonModel.GetPostName(piSessionId, piModuleName, piTerminalId, piDepertmentCode, "")
                 strPostName = objPostName.PostName
             End If

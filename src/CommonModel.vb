@@ -123,13 +123,15 @@ Partial Public Class CommonModel
 
             Dim iMessanegeFunction As New MessageFunction(iCacheFunction)
 
-            ' If GetMessage throws, the empty Catch drops the exception without logging and the
-            ' default result from above is returned.
+            ' If GetMessage throws, the Catch logs the exception and the default result from
+            ' above is returned.
             iMessanegeFunction.GetMessage(sessionId, terminalId, subId, msgId, changeString)
             ' The message is read from the MessageInfo property after GetMessage has run.
             returnMessageInfo = iMessanegeFunction.MessageInfo
 
         Catch ex As Exception
+            Dim logFunction As New LogFileFunction
+            logFunction.WriteLog(terminalId, LogFileFunction.LogType.ERROR_LOG, "CommonModel", "GetMessageInfo", ex.ToString)
         Finally
 
             '--------------------------------------------------------------------------

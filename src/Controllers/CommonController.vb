@@ -2186,7 +2186,8 @@ Namespace Controllers
             Dim strPackageVersion As String
             Dim oXmlFileRW As WebFunction.XmlFileFunction = New WebFunction.XmlFileFunction
             Dim strAppName As String = String.Empty
-            resultList = New List(Of String)
+            ' Name, version and a blank, each "" until read.
+            resultList = New List(Of String) From {"", "", ""}
 
 
             Try
@@ -2201,14 +2202,14 @@ Namespace Controllers
                         Dim appName As String = strPackageVersion.Split(ControlChars.Tab)(0)
                         Dim appVersion As String = strPackageVersion.Split(ControlChars.Tab)(1)
                         If appName.Length > 0 Then
-                            resultList.Insert(0, appName)
+                            resultList(0) = appName
                         End If
                         If appVersion.Length > 0 Then
-                            resultList.Insert(1, appVersion)
+                            resultList(1) = appVersion
                         End If
                     End If
                 End If
-                resultList.Insert(2, "")
+                resultList(2) = ""
 
             Catch ex As Exception
                 resultList = New List(Of String)

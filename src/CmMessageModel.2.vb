@@ -377,8 +377,8 @@ Partial Public Class CmMessageModel
         Dim retModelList As New List(Of MessageSendDataListResultModel)
         Dim retData() As String
         clsCache = New WebFunction.CacheFunction
-        ' Connection failure returns a list with a single element holding the error. An empty list
-        ' therefore means no rows, or a failure logged while reading, and never a login error.
+        ' Connection failure returns a list with a single element holding the error, and a failure
+        ' while reading puts an element holding ErrorHandle 99 first. An empty list means no rows.
         If (clsCache.ConnectCache(sessionId, terminalId, True) = False) Then
             retModel = New MessageSendDataListResultModel
             With retModel.LoginCheckResult
@@ -435,9 +435,9 @@ Partial Public Class CmMessageModel
             'Resource release
             objResultSet.Close()
         Catch ex As Exception
-            ' Rows read before an exception stay in the list and are returned with no error
-            ' marker.
+            ' Rows read before an exception stay in the list, after the error.
             clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR, "CmMessageModel", "GetMessageSendDataList", ex.ToString)
+            retModelList.Insert(0, New MessageSendDataListResultModel With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
         Finally
             ' Both objects are released here whether or not Close ran.
             clsCache.ReleaseObject(objList)

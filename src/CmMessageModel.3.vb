@@ -216,6 +216,7 @@ Partial Public Class CmMessageModel
                         "CmMessageModel",
                         "GetMessageSendDataListSort",
                          ex.ToString)
+            resultList.Insert(0, New MessageSendDataListResultModel With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
         Finally
             ' Every COM object made above is released here, whether or not the query
             ' succeeded.

@@ -380,13 +380,14 @@ Partial Public Class CmMessageModel
                 resultList.Insert(index - 1, resultData)
             End While
             ' Close is reached only when the loop finishes. After an exception, only the Finally
-            ' release runs, and the rows read so far are returned.
+            ' release runs, and the rows read so far are returned after the error.
             resultSet.Close()
 
         Catch ex As Exception
-            ' A failure partway through returns the rows already added with no error element,
-            ' unlike the connection failure above.
+            ' A failure partway through returns the rows already added after an error element,
+            ' as the connection failure above returns one.
             log.WriteLog(terminalId, LogFileFunction.LogType.Debug, "CmMessageModel", "GetMessageProcessStampDataList", ex.ToString)
+            resultList.Insert(0, New MessageProcessStampDataResultModel With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
         Finally
             cache.ReleaseObject(resultSet)
         End Try

@@ -126,7 +126,7 @@ Partial Public Class CmMessageModel
                     .AddressGroupId = dataArray(0)
                     .AddressGroupName = dataArray(1)
                     ' A non-numeric DelFlg throws here. The catch then returns the groups read
-                    ' before it.
+                    ' before it, after an error entry.
                     .DelFlg = CType(dataArray(2), Integer)
                 End With
                 ' increment - 1 equals the current count, so this Insert appends.
@@ -138,6 +138,7 @@ Partial Public Class CmMessageModel
         Catch ex As Exception
             logWriter.WriteLog(terminalId, LogFileFunction.LogType.ErrorLog, "CmMessageModel" _
             , "GetAddressGroupList", ex.ToString())
+            listInstance.Insert(0, New AddressGroupResultModel With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
         Finally
             factory.ReleaseObject(resultSet)
         End Try
@@ -199,7 +200,7 @@ Partial Public Class CmMessageModel
                 addressGroupDetailResultModel = New AddressGroupDetailResultModel()
                 With addressGroupDetailResultModel
                     ' A non-numeric class value ends the loop through the catch, which keeps the
-                    ' rows read so far.
+                    ' rows read so far after an error entry.
                     .AddressGroupClass = CType(dataArray(0), Integer)
                     .ItemClass = dataArray(1)
                     .ItemClassName = dataArray(2)
@@ -215,6 +216,7 @@ Partial Public Class CmMessageModel
         Catch ex As Exception
             logWriter.WriteLog(terminalId, LogFileFunction.LogType.ErrorLog, "CmMessageModel" _
             , "GetAddressGroupDetailList", ex.ToString())
+            listInstance.Insert(0, New AddressGroupDetailResultModel With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
         Finally
             factory.ReleaseObject(resultSet)
         End Try

@@ -95,6 +95,7 @@ Partial Public Class CmMessageModel
 
                 ' Reached for any useFlg other than "0". A Nothing useFlg throws, which lands in
                 ' the catch with error 99.
+                wFunc.ReleaseObject(slayoutSys)
                 slayoutSys = New CacheActiveX.Syslist
                 slayoutSys.Add("CmMessageBoardList")
                 slayoutSys.Add(0)
@@ -116,6 +117,7 @@ Partial Public Class CmMessageModel
                     setPatientDestinationValue = layoutArray(1)
                 End If
                 '指定されたソート順で患者に対するメッセージの一覧を取得
+                wFunc.ReleaseObject(lsys)
                 lsys = New CacheActiveX.Syslist
                 lsys.Add("1") '名寄せフラグ
                 lsys.Add(piPatientId) '患者ID

@@ -148,6 +148,7 @@ Partial Public Class CommonModel
         Dim objLib As New CacheActiveX.Syslist
         Dim getData As String
         Try
+            wkCacheObject.ReleaseObject(objLib)
             objLib = New CacheActiveX.Syslist
             objFact = wkCacheObject.Factory.Static("Pp.Library")
             '患者状態取得
@@ -467,6 +468,7 @@ Partial Public Class CommonModel
 
         Try
             ' 返却用データの定義(CPntListを作成する)
+            cacheObject.ReleaseObject(syslist)
             syslist = New CacheActiveX.Syslist
             ' The entries are positional: program, class, layout code, name, control, top, left,
             ' height, width, status, other info. Cm.Layout.SetData reads them in this order, so
@@ -536,6 +538,7 @@ Partial Public Class CommonModel
             For Each mdl As LayOutModel In lstLayoutModel
 
                 ' 返却用データの定義(CPntListを作成する)
+                cacheObject.ReleaseObject(syslist)
                 syslist = New CacheActiveX.Syslist
                 syslist.Add(mdl.programId)
                 syslist.Add(mdl.admitClass)
@@ -549,6 +552,7 @@ Partial Public Class CommonModel
                 syslist.Add(mdl.windowStatus)
                 syslist.Add(mdl.otherInfo)
 
+                cacheObject.ReleaseObject(obj)
                 obj = cacheObject.Factory.Static("Cm.Layout")
                 obj.SetData(sessionId, syslist)
             Next

@@ -410,8 +410,9 @@ Partial Public Class CommonModel
             Dim num As Integer = decryptData.Length - decryptData.Replace("&", "").Length
 
             ' Pairs are split on half-width '&', so the values must not contain one;
-            ' GetEncryptQueryString turns them into full-width '＆'.
-            Dim parameters = decryptData.Split("&")
+            ' GetEncryptQueryString turns them into full-width '＆'. The empty text of an empty
+            ' dictionary has no pairs.
+            Dim parameters = decryptData.Split({"&"c}, StringSplitOptions.RemoveEmptyEntries)
 
             For index As Integer = 0 To parameters.Length - 1
                 Dim keyData = parameters(index).Split({"="c}, 2)
@@ -482,6 +483,9 @@ Partial Public Class CommonModel
             End With
             ' The error item is the only element of the list.
             resultDataList.Insert(rowCount, resultdata)
+            cacheFunction.ReleaseObject(syslistSetting)
+            cacheFunction.ReleaseObject(syslistResultSet)
+            cacheFunction.ReleaseObject(cacheResult)
 
             Return resultDataList
 

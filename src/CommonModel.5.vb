@@ -296,6 +296,7 @@ Partial Public Class CommonModel
                 .ErrMsgInfo = _cacheControl.ErrorMessageInfo
             End With
             _retList.Insert(i, classCalendar)
+            _cacheControl.ReleaseObject(_syslist)
             Return _retList
         End If
         Dim guid2 As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
@@ -316,7 +317,7 @@ Partial Public Class CommonModel
             ' The returned Syslist is also 1-based, so the loop runs from 1 to Count. Each row
             ' must hold at least three tab-separated fields. For example, "x<TAB>y<TAB>z"
             ' becomes ClassCalendarInfo("x", "y", "z"). A row with fewer fields throws, and
-            ' the exception is caught below.
+            ' the exception is caught below, which puts an error entry first.
             For index = 1 To _retSys.Count
                 Dim _parts As String() = _retSys(index).ToString.Split(vbTab)
                 ' Inserting at i and then incrementing i is the same as appending, so the list
@@ -326,6 +327,7 @@ Partial Public Class CommonModel
             Next
         Catch ex As Exception
             _logWriter.WriteLog(terminalId, LogFileFunction.LogType.FUNCTION_LOG, "CommonModel", "GetCalendarInfo", ex.ToString())
+            _retList.Insert(0, New ClassCalendarInfo(String.Empty, String.Empty, String.Empty) With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
         Finally
             _cacheControl.ReleaseObject(_retSys)
 

@@ -220,8 +220,8 @@ Partial Public Class CommonModel
         Dim data() As String
 
 
-        ' An exception in here is only logged. The partly filled returnData is still returned,
-        ' with ErrorHandle left at 0.
+        ' An exception in here is logged, and the partly filled returnData is returned with
+        ' ErrorHandle 99.
         Try
             '--------------------------------------------------------------------------
             '　マスタスタティックファンクションインスタンス取得
@@ -303,6 +303,7 @@ Partial Public Class CommonModel
         Catch ex As Exception
             '例外が発生した時の処理
             lcLogFile.WriteLog(terminalId, LogFileFunction.LogType.Summary, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.ToString)
+            returnData.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)
 
         Finally
             '--------------------------------------------------------------------------

@@ -148,7 +148,7 @@ Namespace Controllers
                                    "MessageBoardEntryController", _
                                    "GetTargetMessageSendData", _
                                    "開始 : SessionId = " & sessionId)
-                ' If this throws, resModel stays Nothing and that is what gets returned.
+                ' If this throws, the catch answers a model that carries only the error.
                 resModel = msgModel.GetTargetMessageSendData(terminalId, sessionId, messageNo)
 
             Catch ex As Exception
@@ -157,6 +157,7 @@ Namespace Controllers
                                    "MessageBoardEntryController", _
                                    "GetTargetMessageSendData", _
                                    ex.ToString)
+                resModel = New MessageSendDataResultModel With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)}
 
             Finally
                 logAccess.WriteLog(terminalId, _
@@ -196,8 +197,7 @@ Namespace Controllers
                                    "MessageBoardEntryController", _
                                    "GetTargetMessageReceiveData", _
                                    "開始 : SessionId = " & sessionId)
-                ' As with sent data, a failure leaves resModel as Nothing, and it is returned as
-                ' is.
+                ' As with sent data, a failure answers a model that carries only the error.
                 resModel = msgModel.GetTargetMessageReceiveData(terminalId, sessionId, messageNo, addressId)
 
             Catch ex As Exception
@@ -206,6 +206,7 @@ Namespace Controllers
                                    "MessageBoardEntryController", _
                                    "GetTargetMessageReceiveData", _
                                    ex.ToString)
+                resModel = New MessageReceiveDataResultModel With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)}
 
             Finally
                 logAccess.WriteLog(terminalId, _

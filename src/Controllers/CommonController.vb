@@ -2186,8 +2186,8 @@ Namespace Controllers
             Dim strPackageVersion As String
             Dim oXmlFileRW As WebFunction.XmlFileFunction = New WebFunction.XmlFileFunction
             Dim strAppName As String = String.Empty
-            ' Name, version and a blank, each "" until read.
-            resultList = New List(Of String) From {"", "", ""}
+            ' Name and version, each "" until read; a blank follows them.
+            resultList = New List(Of String) From {"", ""}
 
 
             Try
@@ -2209,7 +2209,7 @@ Namespace Controllers
                         End If
                     End If
                 End If
-                resultList(2) = ""
+                resultList.Insert(2, "")
 
             Catch ex As Exception
                 resultList = New List(Of String)

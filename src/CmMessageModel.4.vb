@@ -223,8 +223,8 @@ Partial Public Class CmMessageModel
             cacheData = cache.Factory.Static("St.MessageStampData")
             ' The reply is one tab-separated string with fields 0 to 9. With fewer fields, the
             ' first missing index throws, and the catch logs it and sets ErrorHandle 99. Fields
-            ' assigned before that point stay set. For example, a 9-field reply fills StampId through ReadRequestFlg
-            ' and leaves RevisionInfo at its default.
+            ' assigned before that point stay set. For example, a 9-field reply fills StampId
+            ' through ReadRequestFlg and leaves RevisionInfo at its default.
             resultSetData = cacheData.GetTargetData(stampId)
 
             With result

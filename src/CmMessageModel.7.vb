@@ -7,8 +7,8 @@ Partial Public Class CmMessageModel
     ''' </summary>
     Public Function GetMessageReciveInfo(ByVal sessionId As String, ByVal terminalId As String, _
                                         ByVal moduleName As String, ByVal paraList As List(Of String)) As List(Of MessageReciveInfo)
-        ' Stays empty if the connection fails or an error occurs before any row is read, so
-        ' callers cannot tell a failure from a message with no recipients.
+        ' Stays empty if the connection fails, so callers cannot tell that failure from a
+        ' message with no recipients.
         Dim returnList As New List(Of MessageReciveInfo)
         Dim cache As WebFunction.CacheFunction = Nothing
         Dim log As WebFunction.LogFileFunction = Nothing
@@ -53,9 +53,9 @@ Partial Public Class CmMessageModel
                 wkInfo = Nothing
             Next
         Catch ex As Exception
-            ' The error is logged and swallowed. Rows added before the failure stay in
-            ' returnList, so a partial list can be returned.
+            ' The error goes first; rows added before the failure follow it.
             log.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERRLOG, "CmMessageModel", "GetMessageReciveInfo", ex.ToString)
+            returnList.Insert(0, New MessageReciveInfo With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
         Finally
             ' Finally also runs after Exit Try on a failed connect. If the failure happened
             ' before the Static call, factoryClass is still Nothing here.

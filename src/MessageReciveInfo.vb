@@ -23,6 +23,10 @@ Public Class MessageReciveInfo
 	''' 確認時間
 	''' </summary>
 	Public Property ReadDateTime As String
+	''' <summary>
+	''' 共通チェック処理結果 (an exception's error on the first element; Nothing on the rows)
+	''' </summary>
+	Public Property LoginCheckResult As LoginCheckResultModel
 
 	''' <summary>
 	''' ReadFlg and ReadDateTime are strings and start empty. An unread or unset row therefore holds

@@ -27,7 +27,7 @@ Namespace Controllers
                 'クエリ文字列をハッシュテーブルに格納
                 Dim htQueryString As Hashtable = New Hashtable
                 Dim piDeviceType As String = 1
-                If Not getData Is Nothing Then
+                If getData <> "" Then
                     'クエリー文字列の中に端末IDがあった場合SessionIdとセットで返す。
                     Dim piModel As CommonModel = New CommonModel
                     'クエリー文字列を取得する
@@ -53,7 +53,7 @@ Namespace Controllers
                 Dim objMsg As New LogFileFunction
                 Dim objCommon As New CommonModel
                 Dim setUp As String = String.Empty
-                Dim htResult As Hashtable = objCommon.GetDcryptQueryString(getVal, getData)
+                Dim htResult As Hashtable = If(getData <> "", objCommon.GetDcryptQueryString(getVal, getData), New Hashtable)
                 Dim strTerminalId As String = htResult("TerminalId")
                 Dim strLoginSId As String = htResult("LoginSId")
                 Try

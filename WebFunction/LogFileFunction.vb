@@ -6,25 +6,14 @@ Public Class LogFileFunction
 
     Public Enum LogType
         ERR = 0
-        ERR_LOG = 0
-        ERRLOG = 0
-        ERROR_LOG = 0
-        ERRORLOG = 0
-        [ERROR] = 0
-        LOG_ERROR = 0
         DEBUG = 1
-        Trc = 2
-        TraceLog = 2
+        TRACE = 2
         INFO = 3
-        INFOR = 3
-        LOG_INFO = 3
         FUNCTION_LOG = 4
         EXCEPTION = 5
-        Summary = 6
-        A = 7
     End Enum
 
-    Private Shared ReadOnly TypeNames As String() = {"ERROR", "DEBUG", "TRACE", "INFO", "FUNCTION", "EXCEPTION", "SUMMARY", "A"}
+    Private Shared ReadOnly TypeNames As String() = {"ERROR", "DEBUG", "TRACE", "INFO", "FUNCTION", "EXCEPTION"}
     Private Shared ReadOnly Gate As New Object
 
     Public Sub WriteLog(ByVal terminalId As String, ByVal logType As LogType, ByVal className As String,

@@ -39,7 +39,7 @@ Partial Public Class CmMessageModel
             ' An exception after TransactionStart rolls back and forces the result to 0, so a
             ' partial server update is never committed.
             clsCache.Factory.TransactionRollBack()
-            clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR, "CmMessageModel", "UpdateProcessFlg", ex.ToString)
+            clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CmMessageModel", "UpdateProcessFlg", ex.ToString)
             ret = 0
         Finally
             clsCache.ReleaseObject(objActiveX)
@@ -98,7 +98,7 @@ Partial Public Class CmMessageModel
                 .RevisionInfo = SetRevisionInfo(retValue.Split(ControlChars.Tab)(11))
             End With
         Catch ex As Exception
-            clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR, "CmMessageModel", "GetTargetMessageSendData", ex.ToString)
+            clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CmMessageModel", "GetTargetMessageSendData", ex.ToString)
             ret.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)
         Finally
             clsCache.ReleaseObject(objActiveX)
@@ -151,7 +151,7 @@ Partial Public Class CmMessageModel
                 .AddressGroupName = retValue(14)
             End With
         Catch ex As Exception
-            clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR, "CmMessageModel", "GetTargetWkMessageData", ex.ToString)
+            clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CmMessageModel", "GetTargetWkMessageData", ex.ToString)
             ret.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)
         Finally
             clsCache.ReleaseObject(objActiveX)
@@ -208,7 +208,7 @@ Partial Public Class CmMessageModel
                 .RevisionInfo = SetRevisionInfo(retValue.Split(ControlChars.Tab)(16))
             End With
         Catch ex As Exception
-            clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR, "CmMessageModel", "GetTargetMessageReceiveData", ex.ToString)
+            clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CmMessageModel", "GetTargetMessageReceiveData", ex.ToString)
         Finally
             clsCache.ReleaseObject(objActiveX)
         End Try
@@ -260,7 +260,7 @@ Partial Public Class CmMessageModel
                 .RevisionInfo = SetRevisionInfo(retValue.Split(ControlChars.Tab)(12))
             End With
         Catch ex As Exception
-            clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR, "CmMessageModel", "GetTargetMessageProcessData", ex.ToString)
+            clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CmMessageModel", "GetTargetMessageProcessData", ex.ToString)
         Finally
             clsCache.ReleaseObject(objActiveX)
         End Try
@@ -306,7 +306,7 @@ Partial Public Class CmMessageModel
                 .EmergencyCount = setEmergencyCount
             End With
         Catch ex As Exception
-            clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR, "CmMessageModel", "GetMessageCount", ex.ToString)
+            clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CmMessageModel", "GetMessageCount", ex.ToString)
         Finally
             clsCache.ReleaseObject(objActiveX)
         End Try
@@ -350,7 +350,7 @@ Partial Public Class CmMessageModel
                 .EmergencyCount = setEmergencyCount
             End With
         Catch ex As Exception
-            clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR, "CmMessageModel", "GetNewMessageCount", ex.ToString)
+            clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CmMessageModel", "GetNewMessageCount", ex.ToString)
         Finally
             clsCache.ReleaseObject(objActiveX)
         End Try
@@ -436,7 +436,7 @@ Partial Public Class CmMessageModel
             objResultSet.Close()
         Catch ex As Exception
             ' Rows read before an exception stay in the list, after the error.
-            clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR, "CmMessageModel", "GetMessageSendDataList", ex.ToString)
+            clsLogFile.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CmMessageModel", "GetMessageSendDataList", ex.ToString)
             retModelList.Insert(0, New MessageSendDataListResultModel With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
         Finally
             ' Both objects are released here whether or not Close ran.

@@ -212,7 +212,7 @@ Partial Public Class CmMessageModel
 
 
         Catch ex As Exception
-            log.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR_LOG,
+            log.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR,
                         "CmMessageModel",
                         "GetMessageSendDataListSort",
                          ex.ToString)
@@ -362,7 +362,7 @@ Partial Public Class CmMessageModel
 
         Catch ex As Exception
 
-            log.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR_LOG,
+            log.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR,
                     "CmMessageModel",
                     "GetMessageReceiveDataList",
                      ex.ToString)
@@ -550,7 +550,7 @@ Partial Public Class CmMessageModel
 
         Catch ex As Exception
 
-            log.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR_LOG,
+            log.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR,
                     "CmMessageModel",
                     "GetMessageReceiveDataListSort",
                      ex.ToString)
@@ -647,7 +647,7 @@ Partial Public Class CmMessageModel
 
         Catch ex As Exception
 
-            log.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR_LOG,
+            log.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR,
                     "CmMessageModel",
                     "GetMessageProcessDataList",
                      ex.ToString)
@@ -749,7 +749,7 @@ Partial Public Class CmMessageModel
         Catch ex As Exception
             cache.Factory.TransactionRollBack()
 
-            log.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERROR_LOG,
+            log.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR,
                         "CmMessageModel",
                         "SetMessageStampData",
                          ex.ToString)

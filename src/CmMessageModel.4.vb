@@ -70,7 +70,7 @@ Partial Public Class CmMessageModel
 
         Catch ex As Exception
             cache.Factory.TransactionRollBack()
-            log.WriteLog(terminalId, LogFileFunction.LogType.Debug, "CmMessageModel", "SetMessageProcessStampData", ex.ToString)
+            log.WriteLog(terminalId, LogFileFunction.LogType.DEBUG, "CmMessageModel", "SetMessageProcessStampData", ex.ToString)
             result = CommonConst.Result.NG
         Finally
             ' Both objects are released even when the commit path succeeded, because they are only
@@ -127,7 +127,7 @@ Partial Public Class CmMessageModel
 
         Catch ex As Exception
             cache.Factory.TransactionRollBack()
-            log.WriteLog(terminalId, LogFileFunction.LogType.Debug, "CmMessageModel", "DeleteMessageStampData", ex.ToString)
+            log.WriteLog(terminalId, LogFileFunction.LogType.DEBUG, "CmMessageModel", "DeleteMessageStampData", ex.ToString)
             result = CommonConst.Result.NG
         Finally
             cache.ReleaseObject(cacheData)
@@ -178,7 +178,7 @@ Partial Public Class CmMessageModel
 
         Catch ex As Exception
             cache.Factory.TransactionRollBack()
-            log.WriteLog(terminalId, LogFileFunction.LogType.Debug, "CmMessageModel", "DeleteMessageProcessStampData", ex.ToString)
+            log.WriteLog(terminalId, LogFileFunction.LogType.DEBUG, "CmMessageModel", "DeleteMessageProcessStampData", ex.ToString)
             result = CommonConst.Result.NG
         Finally
             cache.ReleaseObject(cacheData)
@@ -242,7 +242,7 @@ Partial Public Class CmMessageModel
 
 
         Catch ex As Exception
-            log.WriteLog(terminalId, LogFileFunction.LogType.Debug, "CmMessageModel", "GetTargetMessageStampData", ex.ToString)
+            log.WriteLog(terminalId, LogFileFunction.LogType.DEBUG, "CmMessageModel", "GetTargetMessageStampData", ex.ToString)
             result.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)
         Finally
             cache.ReleaseObject(cacheData)
@@ -305,7 +305,7 @@ Partial Public Class CmMessageModel
         Catch ex As Exception
             ' As with the stamp read, a short or failed reply leaves the later fields at their
             ' defaults with nothing but a log entry.
-            log.WriteLog(terminalId, LogFileFunction.LogType.Debug, "CmMessageModel", "GetTargetMessageProcessStampData", ex.ToString)
+            log.WriteLog(terminalId, LogFileFunction.LogType.DEBUG, "CmMessageModel", "GetTargetMessageProcessStampData", ex.ToString)
         Finally
             cache.ReleaseObject(cacheData)
         End Try
@@ -386,7 +386,7 @@ Partial Public Class CmMessageModel
         Catch ex As Exception
             ' A failure partway through returns the rows already added after an error element,
             ' as the connection failure above returns one.
-            log.WriteLog(terminalId, LogFileFunction.LogType.Debug, "CmMessageModel", "GetMessageProcessStampDataList", ex.ToString)
+            log.WriteLog(terminalId, LogFileFunction.LogType.DEBUG, "CmMessageModel", "GetMessageProcessStampDataList", ex.ToString)
             resultList.Insert(0, New MessageProcessStampDataResultModel With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
         Finally
             cache.ReleaseObject(resultSet)
@@ -455,7 +455,7 @@ Partial Public Class CmMessageModel
             resultSet.Close()
 
         Catch ex As Exception
-            log.WriteLog(terminalId, LogFileFunction.LogType.Debug, "CmMessageModel", "GetRelativeDateList", ex.ToString)
+            log.WriteLog(terminalId, LogFileFunction.LogType.DEBUG, "CmMessageModel", "GetRelativeDateList", ex.ToString)
         Finally
             cache.ReleaseObject(resultSet)
         End Try
@@ -497,7 +497,7 @@ Partial Public Class CmMessageModel
             result = cacheData.GetRelativeDateName(relativeDateCode, relativeDate)
 
         Catch ex As Exception
-            log.WriteLog(terminalId, LogFileFunction.LogType.Debug, "CmMessageModel", "GetRelativeDateName", ex.ToString)
+            log.WriteLog(terminalId, LogFileFunction.LogType.DEBUG, "CmMessageModel", "GetRelativeDateName", ex.ToString)
             result = String.Empty
         Finally
             cache.ReleaseObject(cacheData)
@@ -541,7 +541,7 @@ Partial Public Class CmMessageModel
             End If
 
         Catch ex As Exception
-            log.WriteLog(terminalId, LogFileFunction.LogType.Debug, "CmMessageModel", "GetDestinationName", ex.ToString)
+            log.WriteLog(terminalId, LogFileFunction.LogType.DEBUG, "CmMessageModel", "GetDestinationName", ex.ToString)
             result = String.Empty
         Finally
             cache.ReleaseObject(cacheData)
@@ -612,7 +612,7 @@ Partial Public Class CmMessageModel
             ' Errors here are logged with the terminal id only, and the caller sees NG with no
             ' further detail.
             cache.Factory.TransactionRollBack()
-            log.WriteLog(terminalId, LogFileFunction.LogType.Debug, "CmMessageModel", "SetAddressGroup", ex.ToString)
+            log.WriteLog(terminalId, LogFileFunction.LogType.DEBUG, "CmMessageModel", "SetAddressGroup", ex.ToString)
             result = CommonConst.Result.NG
         Finally
             cache.ReleaseObject(cacheList)
@@ -662,7 +662,7 @@ Partial Public Class CmMessageModel
 
         Catch ex As Exception
             cache.Factory.TransactionRollBack()
-            log.WriteLog(terminalId, LogFileFunction.LogType.Debug, "CmMessageModel", "DeleteAddressGroup", ex.ToString)
+            log.WriteLog(terminalId, LogFileFunction.LogType.DEBUG, "CmMessageModel", "DeleteAddressGroup", ex.ToString)
             result = CommonConst.Result.NG
         Finally
             cache.ReleaseObject(cacheData)

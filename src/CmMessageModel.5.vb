@@ -54,7 +54,7 @@ Partial Public Class CmMessageModel
             ' ロールバック
             factory.Factory.TransactionRollBack()
 
-            logWriter.WriteLog(terminalId, LogFileFunction.LogType.ErrorLog, "CmMessageModel", "UpdateAddressGroupDispNo", ex.ToString)
+            logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel", "UpdateAddressGroupDispNo", ex.ToString)
             ' 0 is shared by connect failure and exceptions, and can also come back from the
             ' server call. The caller cannot tell these apart.
             methodResult = 0
@@ -136,7 +136,7 @@ Partial Public Class CmMessageModel
             resultSet.Close()
 
         Catch ex As Exception
-            logWriter.WriteLog(terminalId, LogFileFunction.LogType.ErrorLog, "CmMessageModel" _
+            logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel" _
             , "GetAddressGroupList", ex.ToString())
             listInstance.Insert(0, New AddressGroupResultModel With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
         Finally
@@ -214,7 +214,7 @@ Partial Public Class CmMessageModel
             resultSet.Close()
 
         Catch ex As Exception
-            logWriter.WriteLog(terminalId, LogFileFunction.LogType.ErrorLog, "CmMessageModel" _
+            logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel" _
             , "GetAddressGroupDetailList", ex.ToString())
             listInstance.Insert(0, New AddressGroupDetailResultModel With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
         Finally
@@ -533,7 +533,7 @@ Partial Public Class CmMessageModel
             resultSet.Close()
 
         Catch ex As Exception
-            logWriter.WriteLog(terminalId, LogFileFunction.LogType.ErrorLog, "CmMessageModel" _
+            logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel" _
             , "GetMessageSendDetailDataList", ex.ToString())
             ' The error goes first, where a failed connect puts it, ahead of the rows read so far.
             listInstance.Insert(0, New MessageSendDetailDataListResultModel With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
@@ -635,7 +635,7 @@ Partial Public Class CmMessageModel
             resultSet.Close()
 
         Catch ex As Exception
-            logWriter.WriteLog(terminalId, LogFileFunction.LogType.ErrorLog, "CmMessageModel" _
+            logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel" _
             , "GetPatientMedicalDataList", ex.ToString())
             listInstance.Insert(0, New PatientMedicalDataListResultModel With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
         Finally
@@ -706,7 +706,7 @@ Partial Public Class CmMessageModel
             ' ロールバック
             factory.Factory.TransactionRollBack()
 
-            logWriter.WriteLog(terminalId, LogFileFunction.LogType.ErrorLog, "CmMessageModel", "DeleteSendMessage", ex.ToString)
+            logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel", "DeleteSendMessage", ex.ToString)
             methodResult = 0
         Finally
             factory.ReleaseObject(cmMessageData)

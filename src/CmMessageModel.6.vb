@@ -168,7 +168,7 @@ Partial Public Class CmMessageModel
         Catch ex As Exception
             ' Both lists keep any rows read before the failure. ErrorHandle 99 tells the caller
             ' the result is incomplete.
-            lc.WriteLog(piComParameter.TerminalId, WebFunction.LogFileFunction.LogType.ERRORLOG, _
+            lc.WriteLog(piComParameter.TerminalId, WebFunction.LogFileFunction.LogType.ERR, _
                                       Me.GetType().Name, "GetMessageTabInfo", ex.Message + ex.ToString)
             Dim wMessageFunction As New WebFunction.MessageFunction(wFunc)
             wMessageFunction.GetMessage(piComParameter.SessionId, piComParameter.TerminalId, "WebFunction", 99, ex.Message + ex.ToString)
@@ -345,7 +345,7 @@ Partial Public Class CmMessageModel
             rsProcessResult.Close()
 
         Catch ex As Exception
-            lc.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERRORLOG, _
+            lc.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, _
                                       Me.GetType().Name, "GetTargetMessageSendData", ex.ToString)
             messageInfo.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)
         Finally
@@ -380,7 +380,7 @@ Partial Public Class CmMessageModel
 
         Try
             If CFunc.ConnectCache(piComParameter.SessionId, piComParameter.TerminalId) = False Then
-                lc.WriteLog(piComParameter.TerminalId, WebFunction.LogFileFunction.LogType.ERRORLOG, _
+                lc.WriteLog(piComParameter.TerminalId, WebFunction.LogFileFunction.LogType.ERR, _
                             Me.GetType().Name, "CheckPatientAdmitClass", "接続エラー")
                 ' A connection failure is only logged. The caller sees the empty result and no
                 ' error details.
@@ -392,7 +392,7 @@ Partial Public Class CmMessageModel
             lstrResultValue = UsageHistory.CheckPatientAdmitClass(piComParameter.SessionId, piComParameter.ModuleName, _
                                                                     piPatientId, piCheckDate)
         Catch ex As Exception
-            lc.WriteLog(piComParameter.TerminalId, WebFunction.LogFileFunction.LogType.ERRORLOG, _
+            lc.WriteLog(piComParameter.TerminalId, WebFunction.LogFileFunction.LogType.ERR, _
                         Me.GetType().Name, "CheckPatientAdmitClass", ex.ToString())
         Finally
             CFunc.DisConnectCache(piComParameter.TerminalId)
@@ -456,7 +456,7 @@ Partial Public Class CmMessageModel
             End With
 
         Catch ex As Exception
-            lc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERRORLOG, _
+            lc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, _
                                  Me.GetType().Name, "GetDocInfoExternal", ex.ToString)
             Dim wMessageFunction As New WebFunction.MessageFunction(CFunc)
             wMessageFunction.GetMessage(piSessionId, piTerminalId, "WebFunction", 99, ex.ToString)

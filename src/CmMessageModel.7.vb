@@ -54,7 +54,7 @@ Partial Public Class CmMessageModel
             Next
         Catch ex As Exception
             ' The error goes first; rows added before the failure follow it.
-            log.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERRLOG, "CmMessageModel", "GetMessageReciveInfo", ex.ToString)
+            log.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CmMessageModel", "GetMessageReciveInfo", ex.ToString)
             returnList.Insert(0, New MessageReciveInfo With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
         Finally
             ' Finally also runs after Exit Try on a failed connect. If the failure happened

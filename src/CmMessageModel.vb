@@ -80,7 +80,7 @@ Partial Public Class CmMessageModel
 			' Any exception after connecting lands here, including one from TransactionStart
 			' or the relative date lookup, and the result becomes "0".
 			factory.Factory.TransactionRollBack()
-			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERROR_LOG, "CmMessageModel", "SetMessageSendData", objException.ToString)
+			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel", "SetMessageSendData", objException.ToString)
 			response = CStr(0)
 		Finally
 			' This runs on both success and failure. objSyslist or ins may still be Nothing if
@@ -144,7 +144,7 @@ Partial Public Class CmMessageModel
 			End If
 		Catch objException As Exception
 			factory.Factory.TransactionRollBack()
-			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERROR_LOG, "CmMessageModel", "SetMessageReceiveData", objException.ToString)
+			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel", "SetMessageReceiveData", objException.ToString)
 			response = 0
 		Finally
 			factory.ReleaseObject(objSyslist)
@@ -201,7 +201,7 @@ Partial Public Class CmMessageModel
 			End If
 		Catch objException As Exception
 			factory.Factory.TransactionRollBack()
-			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERROR_LOG, "CmMessageModel", "SetMessageProcessData", objException.ToString)
+			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel", "SetMessageProcessData", objException.ToString)
 			response = 0
 		Finally
 			factory.ReleaseObject(objSyslist)
@@ -269,7 +269,7 @@ Partial Public Class CmMessageModel
 			End If
 		Catch objException As Exception
 			factory.Factory.TransactionRollBack()
-			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERROR_LOG, "CmMessageModel", "SetWkMessageSendData", objException.ToString)
+			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel", "SetWkMessageSendData", objException.ToString)
 			response = CStr(0)
 		Finally
 			factory.ReleaseObject(objSyslist)
@@ -318,7 +318,7 @@ Partial Public Class CmMessageModel
 			End If
 		Catch objException As Exception
 			factory.Factory.TransactionRollBack()
-			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERROR_LOG, "CmMessageModel", "DeleteMessageSendData", objException.ToString)
+			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel", "DeleteMessageSendData", objException.ToString)
 			response = 0
 		Finally
 			factory.ReleaseObject(ins)
@@ -357,7 +357,7 @@ Partial Public Class CmMessageModel
 			End If
 		Catch objException As Exception
 			factory.Factory.TransactionRollBack()
-			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERROR_LOG, "CmMessageModel", "DeleteWkMessageSendData", objException.ToString)
+			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel", "DeleteWkMessageSendData", objException.ToString)
 			response = CStr(0)
 		Finally
 			factory.ReleaseObject(ins)
@@ -397,7 +397,7 @@ Partial Public Class CmMessageModel
 			End If
 		Catch objException As Exception
 			factory.Factory.TransactionRollBack()
-			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERROR_LOG, "CmMessageModel", "UpdateReadFlg", objException.ToString)
+			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel", "UpdateReadFlg", objException.ToString)
 			response = 0
 		Finally
 			factory.ReleaseObject(ins)
@@ -440,7 +440,7 @@ Partial Public Class CmMessageModel
 			End If
 		Catch objException As Exception
 			factory.Factory.TransactionRollBack()
-			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERROR_LOG, "CmMessageModel", "UpdateReadFlgByAddressId", objException.ToString)
+			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel", "UpdateReadFlgByAddressId", objException.ToString)
 			response = 0
 		Finally
 			factory.ReleaseObject(ins)
@@ -482,7 +482,7 @@ Partial Public Class CmMessageModel
 			End If
 		Catch objException As Exception
 			factory.Factory.TransactionRollBack()
-			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERROR_LOG, "CmMessageModel", "UpdateDelFlg", objException.ToString)
+			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel", "UpdateDelFlg", objException.ToString)
 			response = 0
 		Finally
 			factory.ReleaseObject(ins)
@@ -522,7 +522,7 @@ Partial Public Class CmMessageModel
 			End If
 		Catch objException As Exception
 			factory.Factory.TransactionRollBack()
-			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERROR_LOG, "CmMessageModel", "UpdateArchiveFlg", objException.ToString)
+			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel", "UpdateArchiveFlg", objException.ToString)
 			response = 0
 		Finally
 			factory.ReleaseObject(ins)
@@ -562,7 +562,7 @@ Partial Public Class CmMessageModel
 			End If
 		Catch objException As Exception
 			factory.Factory.TransactionRollBack()
-			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERROR_LOG, "CmMessageModel", "UpdateReplyFlg", objException.ToString)
+			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel", "UpdateReplyFlg", objException.ToString)
 			response = 0
 		Finally
 			factory.ReleaseObject(ins)
@@ -603,7 +603,7 @@ Partial Public Class CmMessageModel
 			End If
 		Catch objException As Exception
 			factory.Factory.TransactionRollBack()
-			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERROR_LOG, "CmMessageModel", "UpdateForwardFlg", objException.ToString)
+			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel", "UpdateForwardFlg", objException.ToString)
 			response = 0
 		Finally
 			factory.ReleaseObject(ins)

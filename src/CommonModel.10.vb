@@ -22,7 +22,7 @@ Partial Public Class CommonModel
 
         Try
 
-            wkLogFunction.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.LOG_INFO, "GroupChatModel", "GetDocumentNo", "新規文書番号取得 開始")
+            wkLogFunction.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.INFO, "GroupChatModel", "GetDocumentNo", "新規文書番号取得 開始")
 
             ' The library object comes from the caller's connection and must be released
             ' before that connection is closed.
@@ -30,11 +30,11 @@ Partial Public Class CommonModel
 
             wkDocNo = wkCmLibraryClass.GetDocumentNo(piSessionId, "GetDocumentNo", 1)
 
-            wkLogFunction.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.LOG_INFO, "GroupChatModel", "GetDocumentNo", "新規文書番号取得 終了")
+            wkLogFunction.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.INFO, "GroupChatModel", "GetDocumentNo", "新規文書番号取得 終了")
 
         Catch ex As Exception
 
-            wkLogFunction.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.LOG_ERROR, "GroupChatModel", "GetDocumentNo", ex.ToString)
+            wkLogFunction.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "GroupChatModel", "GetDocumentNo", ex.ToString)
 
         Finally
 
@@ -152,7 +152,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
 
-            wkLogFunction.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.LOG_ERROR, "CommonModel", "GetViewCParameter", ex.Message & ex.ToString)
+            wkLogFunction.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "GetViewCParameter", ex.Message & ex.ToString)
 
             Dim wkMessageFunction = New WebFunction.MessageFunction(wkCacheFunction)
             wkMessageFunction.GetMessage(piSessionId, piTerminalId, "WebFunction", 99, ex.ToString)
@@ -219,7 +219,7 @@ Partial Public Class CommonModel
             '2019/02/12 WG リプレイスシステム ビルド対応(ActiveX固定バッファオーバーラン対応)START
         Catch ex As Exception
 
-            wkLogFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.LOG_ERROR, "CommonModel", "CheckCanMakeOrder", ex.ToString)
+            wkLogFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "CheckCanMakeOrder", ex.ToString)
             'ERROR
             canMakeOrder = -2
             '2019/02/12 WG リプレイスシステム ビルド対応(ActiveX固定バッファオーバーラン対応)END
@@ -311,7 +311,7 @@ Partial Public Class CommonModel
 
             '2019/02/12 WG リプレイスシステム ビルド対応(ActiveX固定バッファオーバーラン対応)START
         Catch ex As Exception
-            wkLogFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.LOG_ERROR, "CommonModel", "WriteAccessLog", ex.ToString)
+            wkLogFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "WriteAccessLog", ex.ToString)
 
             'ERROR
             result.Result = 1
@@ -357,7 +357,7 @@ Partial Public Class CommonModel
         Try
             '接続
             If cacheFunc.ConnectCache(piSessionId, piTerminalId) = False Then
-                cf.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.LOG_ERROR, "CommonModel", "AutoOutcomeDisease", "接続エラー")
+                cf.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "AutoOutcomeDisease", "接続エラー")
                 Exit Try
             End If
 
@@ -369,7 +369,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
 
-            cf.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.LOG_ERROR, "CommonModel", "AutoOutcomeDisease", ex.Message & ex.ToString)
+            cf.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "AutoOutcomeDisease", ex.Message & ex.ToString)
 
         Finally
             '接続断
@@ -442,7 +442,7 @@ Partial Public Class CommonModel
 
 
         Catch ex As Exception
-            wkLogFunction.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.LOG_ERROR, piModuleName, "GetHttpAddress", ex.ToString)
+            wkLogFunction.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, piModuleName, "GetHttpAddress", ex.ToString)
 
         Finally
             If cacheSts IsNot Nothing Then cf.ReleaseObject(cacheSts)
@@ -479,7 +479,7 @@ Partial Public Class CommonModel
 
             '接続
             If cf.ConnectCache(piSessionId, piTerminalId) = False Then
-                logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.LOG_ERROR, "MstMaterialImportModel", "GetProgressImfo", "DB接続エラー")
+                logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "MstMaterialImportModel", "GetProgressImfo", "DB接続エラー")
                 Exit Try
             End If
 
@@ -500,7 +500,7 @@ Partial Public Class CommonModel
         Finally
 
             cf.DisConnectCache(piTerminalId)
-            logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.LOG_INFO, "CommonModel", "ImportStop", "取込中止処理 終了")
+            logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.INFO, "CommonModel", "ImportStop", "取込中止処理 終了")
             If method IsNot Nothing Then cf.ReleaseObject(method)
             method = Nothing
             logFunc = Nothing
@@ -528,7 +528,7 @@ Partial Public Class CommonModel
         Dim GeneralReturnDataValue As GeneralReturnData = Nothing
 
         Try
-            lf.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.LOG_INFO, "CommonModel", "GetInPatientDepartment", "患者入院診療科取得開始")
+            lf.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.INFO, "CommonModel", "GetInPatientDepartment", "患者入院診療科取得開始")
 
             ' On connect failure the list stays empty and only MessageInfo is set.
             If cf.ConnectCache(piSessionId, piTerminalId) = False Then
@@ -569,12 +569,12 @@ Partial Public Class CommonModel
                 GeneralReturnDataList.GeneralReturnDataList.Add(GeneralReturnDataValue)
             End If
 
-            lf.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.LOG_INFO, "CommonModel", "GetInPatientDepartment", "患者入院診療科取得終了")
+            lf.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.INFO, "CommonModel", "GetInPatientDepartment", "患者入院診療科取得終了")
 
         Catch ex As Exception
             ' A null result or a missing entry lands here and is reported as error 99 with no
             ' list item.
-            lf.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.LOG_ERROR, "CommonModel", "GetInPatientDepartment", ex.ToString)
+            lf.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "GetInPatientDepartment", ex.ToString)
 
             Dim wkMessageFunction = New WebFunction.MessageFunction(cf)
             wkMessageFunction.GetMessage(piSessionId, piTerminalId, "WebFunction", 99, ex.ToString)
@@ -648,8 +648,8 @@ Partial Public Class CommonModel
         Catch ex As Exception
             ' The parameters are logged separately, so the failing patient and class can be
             ' traced.
-            logger.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.LOG_ERROR, "CommonModel", "GetPatientClass", "パラメータ:" & patientId & " " & convExc)
-            logger.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.LOG_ERROR, "CommonModel", "GetPatientClass", ex.ToString & " " & ex.Message)
+            logger.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "GetPatientClass", "パラメータ:" & patientId & " " & convExc)
+            logger.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "GetPatientClass", ex.ToString & " " & ex.Message)
 
         Finally
 

@@ -28,7 +28,7 @@ Partial Public Class CommonModel
             ' too.
             If Not cache.ConnectCache(sessionId, terminalId, True) Then
                 'ログファイルに書き込み
-                logFunc.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.Err, "CommonModel", "GetAdmissiondata", "接続エラー")
+                logFunc.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "GetAdmissiondata", "接続エラー")
                 Exit Try
             End If
 
@@ -42,7 +42,7 @@ Partial Public Class CommonModel
             End With
         Catch ex As Exception
             'ログファイルに書き込み
-            logFunc.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.Err, "CommonModel", "GetAdmissiondata", ex.Message & ex.ToString)
+            logFunc.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "GetAdmissiondata", ex.Message & ex.ToString)
 
         Finally
             cache.DisConnectCache(terminalId)
@@ -135,7 +135,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             'ログファイルに書き込み
-            logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.Err, "CommonModel", "MakeMyProfileDispItem", ex.ToString())
+            logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "MakeMyProfileDispItem", ex.ToString())
             With ret
                 ' The exception path forces Result to "0" so callers check one failure value for
                 ' both cases.
@@ -194,7 +194,7 @@ Partial Public Class CommonModel
             ' paired with ImDisConnectCache in Finally.
             If Not cache.ImConnectCache(piSessionId, piTerminalId) Then
                 'ログファイルに書き込み
-                logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.Err, "CommonModel", "GetAllFacility", "接続エラー")
+                logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "GetAllFacility", "接続エラー")
                 Exit Try
             End If
             wkMasterLib = cache.ImFactory.Static("Im.CommonLibrary")
@@ -209,7 +209,7 @@ Partial Public Class CommonModel
             ' as having no facilities.
             retList = New List(Of String)
             'ログファイルに書き込み
-            logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.Err, "CommonModel", "GetAllFacility", ex.Message & ex.ToString)
+            logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "GetAllFacility", ex.Message & ex.ToString)
 
         Finally
             cache.ImDisConnectCache(piTerminalId)
@@ -264,7 +264,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             'エラーログファイルへの書き込み
-            logFunc.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.Err, "CommonModel", "SaveFlutterWorkData", ex.ToString)
+            logFunc.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "SaveFlutterWorkData", ex.ToString)
             resInt = 0
         Finally
             ' 終了処理
@@ -294,7 +294,7 @@ Partial Public Class CommonModel
 
             If Not cache.ConnectCache(piSessionId, piTerminalId) Then
                 'ログファイルに書き込み
-                logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.Err, "CommonModel", "GetFlutterWorkData", "接続エラー")
+                logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "GetFlutterWorkData", "接続エラー")
                 Exit Try
             End If
 
@@ -317,7 +317,7 @@ Partial Public Class CommonModel
             ' On error the caller gets an empty list, not a partial one.
             retList = New List(Of String)
             'ログファイルに書き込み
-            logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.Err, "CommonModel", "GetFlutterWorkData", ex.Message & ex.ToString)
+            logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "GetFlutterWorkData", ex.Message & ex.ToString)
 
         Finally
             cache.DisConnectCache(piTerminalId)
@@ -376,7 +376,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             'エラーログファイルへの書き込み
-            logFunc.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.Err, "CommonModel", "SaveFlutterWorkData", ex.ToString)
+            logFunc.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "SaveFlutterWorkData", ex.ToString)
             resInt = 0
         Finally
             ' 終了処理
@@ -413,7 +413,7 @@ Partial Public Class CommonModel
 
             If Not cache.ConnectCache(piSessionId, piTerminalId) Then
                 'ログファイルに書き込み
-                logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.Err, "CommonModel", "GetFlutterWorkData", "接続エラー")
+                logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "GetFlutterWorkData", "接続エラー")
                 Exit Try
             End If
 
@@ -424,7 +424,7 @@ Partial Public Class CommonModel
         Catch ex As Exception
             retList = New List(Of String)
             'ログファイルに書き込み
-            logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.Err, "CommonModel", "GetFlutterWorkData", ex.Message & ex.ToString)
+            logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "GetFlutterWorkData", ex.Message & ex.ToString)
 
         Finally
             cache.DisConnectCache(piTerminalId)
@@ -496,7 +496,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             'ログファイルに書き込み
-            logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.Err, "CommonModel", "GetMstCSS", ex.ToString)
+            logFunc.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "GetMstCSS", ex.ToString)
         Finally
             cache.ReleaseObject(objCSSLibrary)
             cache.ReleaseObject(resSet)
@@ -535,7 +535,7 @@ Partial Public Class CommonModel
             returnData = objListLibrary.GetEnvironmentSetupData(subId, processId, sectionId, ItemId, valueNumber)
         Catch ex As Exception
             'ログファイルに書き込み
-            logFunc.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.Err, "CommonModel", "ElecPreGetEnvironmentSetupData", ex.ToString)
+            logFunc.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "ElecPreGetEnvironmentSetupData", ex.ToString)
         Finally
             ' Only the library object is released here; the connection stays with the caller.
             piCacheFunction.ReleaseObject(objListLibrary)

@@ -34,7 +34,7 @@ Partial Public Class CommonModel
             result = obj.GetEnvironmentSetupAllValueData(obj2)
 
         Catch ex As Exception
-            log.WriteLog(terminalId, LogFileFunction.LogType.ErrLog, "CommonModel", "ElecPreGetEnvironmentSetupAllData", ex.ToString())
+            log.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CommonModel", "ElecPreGetEnvironmentSetupAllData", ex.ToString())
         Finally
             ' Only the proxy objects are released here; the caller's connection stays open.
             piCacheFunction.ReleaseObject(obj2)
@@ -132,7 +132,7 @@ Partial Public Class CommonModel
             Return sendPresResultModel
 
         Catch ex As Exception
-            log.WriteLog(piTerminalId, LogFileFunction.LogType.ErrLog, "CommonModel", "PrintElecPrescription", ex.ToString())
+            log.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "PrintElecPrescription", ex.ToString())
 
             Dim msgInfoModel As MessageInfoModel = sendPresResultModel.MessageInfo
 
@@ -186,7 +186,7 @@ Partial Public Class CommonModel
             ' On connection failure the order is treated as not printable; the Finally still calls
             ' DisConnectCache.
             If cache.ConnectCache(piSessionId, piTerminalId, True) = False Then
-                log.WriteLog(piTerminalId, LogFileFunction.LogType.ErrLog, "CommonModel", "isTargetPrintElecPrescription", "Cache接続エラー")
+                log.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "isTargetPrintElecPrescription", "Cache接続エラー")
                 Return False
             End If
 
@@ -208,7 +208,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
 
-            log.WriteLog(piTerminalId, LogFileFunction.LogType.ErrLog, "CommonModel", "isTargetPrintElecPrescription", ex.ToString)
+            log.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "isTargetPrintElecPrescription", ex.ToString)
 
         Finally
 
@@ -242,7 +242,7 @@ Partial Public Class CommonModel
         Try
 
             If cache.ConnectCache(piSessionId, piTerminalId, True) = False Then
-                log.WriteLog(piTerminalId, LogFileFunction.LogType.ErrLog, "CommonModel", "isCooperationPrescription", "Cache接続エラー")
+                log.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "isCooperationPrescription", "Cache接続エラー")
                 Return False
             End If
 
@@ -259,7 +259,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
 
-            log.WriteLog(piTerminalId, LogFileFunction.LogType.ErrLog, "CommonModel", "isCooperationPrescription", ex.ToString)
+            log.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "isCooperationPrescription", ex.ToString)
 
         Finally
 
@@ -308,7 +308,7 @@ Partial Public Class CommonModel
             result = rtn
 
         Catch ex As Exception
-            log.WriteLog(terminalId, LogFileFunction.LogType.ErrLog, "CommonModel", "GetElecPreIssueFormData", ex.ToString())
+            log.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetElecPreIssueFormData", ex.ToString())
         Finally
             cache.ReleaseObject(obj)
 
@@ -343,7 +343,7 @@ Partial Public Class CommonModel
         Try
 
             If cache.ConnectCache(piSessionId, piTerminalId, True) = False Then
-                log.WriteLog(piTerminalId, LogFileFunction.LogType.ErrLog, "CommonModel", "GetElecPrescriptionPrintParameter", "Cache接続エラー")
+                log.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetElecPrescriptionPrintParameter", "Cache接続エラー")
                 Return String.Empty
             End If
 
@@ -358,7 +358,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
 
-            log.WriteLog(piTerminalId, LogFileFunction.LogType.ErrLog, "CommonModel", "GetElecPrescriptionPrintParameter", ex.ToString)
+            log.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetElecPrescriptionPrintParameter", ex.ToString)
 
         Finally
 
@@ -395,7 +395,7 @@ Partial Public Class CommonModel
         Try
 
             If cache.ConnectCache(piSessionId, piTerminalId, True) = False Then
-                log.WriteLog(piTerminalId, LogFileFunction.LogType.ErrLog, "CommonModel", "GetElecPrescriptionPrintOrderNo", "Cache接続エラー")
+                log.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetElecPrescriptionPrintOrderNo", "Cache接続エラー")
                 Return String.Empty
             End If
 
@@ -409,7 +409,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
 
-            log.WriteLog(piTerminalId, LogFileFunction.LogType.ErrLog, "CommonModel", "GetElecPrescriptionPrintOrderNo", ex.ToString)
+            log.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetElecPrescriptionPrintOrderNo", ex.ToString)
 
         Finally
 
@@ -450,12 +450,12 @@ Partial Public Class CommonModel
 
         Try
 
-            log.WriteLog(piTerminalId, LogFileFunction.LogType.TraceLog, piModuleName, "UpdateOrderPrintFlg", "印刷フラグ更新:開始  帳票ID：" & piPrintId)
+            log.WriteLog(piTerminalId, LogFileFunction.LogType.TRACE, piModuleName, "UpdateOrderPrintFlg", "印刷フラグ更新:開始  帳票ID：" & piPrintId)
 
             cache = New CacheFunction
 
             If cache.ConnectCache(piSessionId, piTerminalId) = False Then
-                log.WriteLog(piTerminalId, LogFileFunction.LogType.ErrLog, piModuleName, "UpdateOrderPrintFlg", "Cache接続に失敗しました。")
+                log.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, piModuleName, "UpdateOrderPrintFlg", "Cache接続に失敗しました。")
                 Return result
             End If
 
@@ -475,19 +475,19 @@ Partial Public Class CommonModel
 
             result = RetInt
             If RetInt <> 1 Then
-                log.WriteLog(piTerminalId, LogFileFunction.LogType.ErrLog, piModuleName, "UpdateOrderPrintFlg", "印刷フラグ更新エラー：" & piOrderNo)
+                log.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, piModuleName, "UpdateOrderPrintFlg", "印刷フラグ更新エラー：" & piOrderNo)
 
             End If
 
         Catch ex As Exception
             result = -1
-            log.WriteLog(piTerminalId, LogFileFunction.LogType.ErrLog, piModuleName, "UpdateOrderPrintFlg", "印刷フラグ更新例外エラー：" & ex.Message)
+            log.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, piModuleName, "UpdateOrderPrintFlg", "印刷フラグ更新例外エラー：" & ex.Message)
 
         Finally
 
             ' Written on every exit, including a failed connection, so each start trace has a
             ' matching end trace.
-            log.WriteLog(piTerminalId, LogFileFunction.LogType.TraceLog, piModuleName, "UpdateOrderPrintFlg", "印刷フラグ更新:終了")
+            log.WriteLog(piTerminalId, LogFileFunction.LogType.TRACE, piModuleName, "UpdateOrderPrintFlg", "印刷フラグ更新:終了")
 
             ' Called even when the connection attempt failed.
             cache.DisConnectCache(piTerminalId)

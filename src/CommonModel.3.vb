@@ -76,7 +76,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             'エラー処理
-            logFileFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR_LOG, "CommonModel", "GetLayout", ex.ToString)
+            logFileFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "GetLayout", ex.ToString)
         Finally
             '------------------------------------------------------------------------------------
             ' キャッシュオブジェクトの解放 
@@ -152,7 +152,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             'エラー処理
-            logFileFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR_LOG, "CommonModel", "GetLayout", ex.ToString)
+            logFileFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "GetLayout", ex.ToString)
         Finally
             '------------------------------------------------------------------------------------
             ' キャッシュオブジェクトの解放 
@@ -219,7 +219,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             'エラー処理
-            logFileFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR_LOG, "CommonModel", "SaveFormLayout", ex.ToString)
+            logFileFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "SaveFormLayout", ex.ToString)
             ' The error is logged here and a plain Integer is returned, so a caller gets no
             ' message details.
             returnValue = 1
@@ -308,7 +308,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             'エラー処理
-            logFileFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR_LOG, "CommonModel", "GetFormLayout", ex.ToString)
+            logFileFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "GetFormLayout", ex.ToString)
 
         Finally
 
@@ -536,7 +536,7 @@ Partial Public Class CommonModel
             cacheResult.Close()
         Catch ex As Exception
             'エラー処理
-            logFileFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR_LOG, "CommonModel", "SearchUsageHistory", ex.ToString)
+            logFileFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "SearchUsageHistory", ex.ToString)
         Finally
             '------------------------------------------------------------------------------------
             ' キャッシュオブジェクトの解放 
@@ -649,7 +649,7 @@ Partial Public Class CommonModel
             cacheResult.Close()
         Catch ex As Exception
             'エラー処理
-            logFileFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR_LOG, "CommonModel", "SearchUsageHistoryFrequently", ex.ToString)
+            logFileFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "SearchUsageHistoryFrequently", ex.ToString)
         Finally
             '------------------------------------------------------------------------------------
             ' キャッシュオブジェクトの解放 
@@ -736,7 +736,7 @@ Partial Public Class CommonModel
             factory.DeleteSearchUsageHistory(sessionId, moduleName, syslistSave)
         Catch ex As Exception
             'エラー処理
-            logFileFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR_LOG, "CommonModel", "WriteUsageHistoryFrequently", ex.ToString)
+            logFileFunction.WriteLog(terminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "WriteUsageHistoryFrequently", ex.ToString)
             ' The entry may already be written when the delete fails, and 0 is still returned.
             cacheReturnValue = 0
         Finally

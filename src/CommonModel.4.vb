@@ -65,7 +65,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             '例外が発生した時の処理
-            logfun.WriteLog(terminalId, 0, "CommonModel", "WriteUsageHistory", ex.ToString())
+            logfun.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CommonModel", "WriteUsageHistory", ex.ToString())
             '失敗の場合
             result = 0
         Finally
@@ -181,7 +181,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             '例外が発生した時の処理
-            logfun.WriteLog(terminalId, 0, "GetPostModel", "GetPost", ex.ToString())
+            logfun.WriteLog(terminalId, LogFileFunction.LogType.ERR, "GetPostModel", "GetPost", ex.ToString())
             ' The error goes first, where a failed connect puts it, ahead of the rows read so far.
             resultList.Insert(0, New PostClassResultModel With {.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)})
         Finally
@@ -243,7 +243,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             '例外が発生した時の処理
-            logFn.WriteLog(piTerminalId, 0, "CommonModel", "GetExceptionErrorMessage", ex.ToString())
+            logFn.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetExceptionErrorMessage", ex.ToString())
             ' Fallback when the message lookup itself throws; the text carries a <br> tag for HTML
             ' display, followed by the raw exception text.
             errMsg.ErrMsgInfo.MsgId = 99
@@ -316,7 +316,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             '例外が発生した時の処理
-            logFn.WriteLog(piTerminalId, 0, "CommonModel", "GetClassItemList", ex.Message + ex.ToString())
+            logFn.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetClassItemList", ex.Message + ex.ToString())
 
             Dim msg As New WebFunction.MessageFunction(cm)
             msg.GetMessage(piSessionId, piTerminalId, "WebFunction", 99, ex.Message + ex.ToString())
@@ -388,7 +388,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             '例外が発生した時の処理
-            logFn.WriteLog(piTerminalId, 0, "CommonModel", "GetClassItemList", ex.Message + ex.ToString())
+            logFn.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetClassItemList", ex.Message + ex.ToString())
 
             Dim msg As New WebFunction.MessageFunction(piCacheFunction)
             msg.GetMessage(piSessionId, piTerminalId, "WebFunction", 99, ex.Message + ex.ToString())
@@ -479,7 +479,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             returnCode = 0
-            logFn.WriteLog(piTerminalId, 0, "CommonModel", "Lock", ex.Message + ex.ToString())
+            logFn.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "Lock", ex.Message + ex.ToString())
             Dim msgFn As New WebFunction.MessageFunction(cacheFunc)
             msgFn.GetMessage(piSessionId, piTerminalId, "WebFunction", 99, ex.Message + ex.ToString())
             errMsg.ErrMsgInfo = msgFn.MessageInfo
@@ -558,7 +558,7 @@ exit_procedure:
 
         Catch ex As Exception
             returnCode = 0
-            logFn.WriteLog(piTerminalId, 0, "CommonModel", "ImLock", ex.Message + ex.ToString())
+            logFn.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "ImLock", ex.Message + ex.ToString())
             ' The message is built here instead of being looked up through the connection, with
             ' one OK button and the raw exception text.
             errMsg.ErrorHandle = 99

@@ -98,7 +98,7 @@ Partial Public Class CommonModel
             End If
         Catch ex As Exception
             ' エラーログ出力
-            logFunc.WriteLog(terminalId, 0, "StampModel", "SaveStamp", ex.ToString)
+            logFunc.WriteLog(terminalId, LogFileFunction.LogType.ERR, "StampModel", "SaveStamp", ex.ToString)
 
             ' 例外エラーならば
             With result
@@ -159,7 +159,7 @@ Partial Public Class CommonModel
             '接続
             If oCacheFunc.ConnectCache(piSessionId, piTerminalId) = False Then
                 ' 接続エラーならば
-                oLogFunc.WriteLog(piTerminalId, 0, "CommonModel", "GetPostName", "接続エラー")
+                oLogFunc.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetPostName", "接続エラー")
 
                 With oResultModel.LoginCheckResult
                     .ErrorHandle = oCacheFunc.ErrorHandle
@@ -215,7 +215,7 @@ Partial Public Class CommonModel
             End If
 
         Catch ex As Exception
-            oLogFunc.WriteLog(piTerminalId, 0, "CommonModel", "GetPostName", ex.Message & ex.ToString())
+            oLogFunc.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetPostName", ex.Message & ex.ToString())
             'エラーメッセージの取得
             Dim oMsg As New MessageFunction(oCacheFunc)
             oMsg.GetMessage(piSessionId, piTerminalId, "WebFunction", 99, ex.Message & ex.ToString())
@@ -270,7 +270,7 @@ Partial Public Class CommonModel
             '接続
             If oCacheFunc.ConnectCache(piSessionId, piTerminalId) = False Then
                 ' 接続エラーならば
-                oLogFunc.WriteLog(piTerminalId, 0, "CommonModel", "GetTargetPostCode", "接続エラー")
+                oLogFunc.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetTargetPostCode", "接続エラー")
                 ' This method only logs its errors. On a connection failure or an exception
                 ' the caller gets an empty string.
                 Exit Try
@@ -287,7 +287,7 @@ Partial Public Class CommonModel
             rtnVal = result.ToString()
 
         Catch ex As Exception
-            oLogFunc.WriteLog(piTerminalId, 0, "CommonModel", "GetTargetPostCode", ex.Message & ex.ToString())
+            oLogFunc.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetTargetPostCode", ex.Message & ex.ToString())
 
         Finally
             oCacheFunc.DisConnectCache(piTerminalId)
@@ -339,7 +339,7 @@ Partial Public Class CommonModel
             '接続
             If oCacheFunc.ConnectCache(piSessionId, piTerminalId) = False Then
                 ' 接続エラーならば
-                oLogFunc.WriteLog(piTerminalId, 0, "CommonModel", "GetInsurancePattern", "接続エラー")
+                oLogFunc.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetInsurancePattern", "接続エラー")
 
                 ' The connection error is copied from CacheFunction into MessageInfo. The Exit
                 ' Try below still disconnects in the Finally block.
@@ -379,7 +379,7 @@ Partial Public Class CommonModel
             oResultSet.Close()
 
         Catch ex As Exception
-            oLogFunc.WriteLog(piTerminalId, 0, "CommonModel", "GetInsurancePattern", ex.Message & ex.ToString())
+            oLogFunc.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetInsurancePattern", ex.Message & ex.ToString())
             'エラーメッセージの取得
             Dim oMsg As New MessageFunction(oCacheFunc)
             oMsg.GetMessage(piSessionId, piTerminalId, "WebFunction", 99, ex.Message & ex.ToString())
@@ -434,7 +434,7 @@ Partial Public Class CommonModel
             '接続
             If oCacheFunc.ConnectCache(piSessionId, piTerminalId) = False Then
                 ' 接続エラーならば
-                oLogFunc.WriteLog(piTerminalId, 0, "CommonModel", "GetInsuranceMaster", "接続エラー")
+                oLogFunc.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetInsuranceMaster", "接続エラー")
 
                 With oMasterList.MessageInfo
                     .ErrorHandle = oCacheFunc.ErrorHandle
@@ -476,7 +476,7 @@ Partial Public Class CommonModel
             oResultSet.Close()
 
         Catch ex As Exception
-            oLogFunc.WriteLog(piTerminalId, 0, "CommonModel", "GetInsuranceMaster", ex.Message & ex.ToString())
+            oLogFunc.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetInsuranceMaster", ex.Message & ex.ToString())
             'エラーメッセージの取得
             Dim oMsg As New MessageFunction(oCacheFunc)
             oMsg.GetMessage(piSessionId, piTerminalId, "WebFunction", 99, ex.Message & ex.ToString())
@@ -586,7 +586,7 @@ Partial Public Class CommonModel
             oMasterList.ProblemDispNoListDispFlg = oObject.GetProblemNoListFlgForDocument(oInData)
 
         Catch ex As Exception
-            oLogFunc.WriteLog(piTerminalId, 0, "CommonModel", "GetProblemNoListForDocument", ex.ToString)
+            oLogFunc.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetProblemNoListForDocument", ex.ToString)
             'エラーメッセージの取得
             Dim oMsg As New MessageFunction(oCacheFunc)
             ' This method looks up its messages under "Common", not under "WebFunction" as the
@@ -647,7 +647,7 @@ Partial Public Class CommonModel
             '接続
             If oCacheFunc.ConnectCache(piSessionId, piTerminalId) = False Then
                 ' 接続エラーならば
-                oLogFunc.WriteLog(piTerminalId, 0, "CommonModel", "GetPostName", "接続エラー")
+                oLogFunc.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetPostName", "接続エラー")
 
                 Exit Try
             End If
@@ -676,7 +676,7 @@ Partial Public Class CommonModel
                                                   iBaseDateInt, _
                                                   oResultSet)
         Catch ex As Exception
-            oLogFunc.WriteLog(piTerminalId, 0, "CommonModel", "GetPostName", ex.Message & ex.ToString())
+            oLogFunc.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetPostName", ex.Message & ex.ToString())
         Finally
             oCacheFunc.DisConnectCache(piTerminalId)
             If oObject IsNot Nothing Then

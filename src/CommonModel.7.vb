@@ -28,7 +28,7 @@ Partial Public Class CommonModel
         Try
             '内部プログラム共通、前処理()
             If Not wCacheFunction.ConnectCache(piSessionId, piTerminalId) Then '接続失敗
-                wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.A, "CommonModel", "GetPostName", "接続エラー")
+                wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetPostName", "接続エラー")
                 ' Exit Try still runs the Finally block, so DisConnectCache is called even though
                 ' no connection was made.
                 Exit Try
@@ -60,7 +60,7 @@ Partial Public Class CommonModel
                                              wBaseDate,
                                              wSyslist)
         Catch ex As Exception
-            wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.A, "CommonModel", "GetPostName", ex.Message & ex.ToString)
+            wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetPostName", ex.Message & ex.ToString)
         Finally
             '内部プログラム共通、後処理()
             wCacheFunction.DisConnectCache(piTerminalId)
@@ -111,7 +111,7 @@ Partial Public Class CommonModel
             ' キャッシュ接続
             If Not wCacheFunction.ConnectCache(piSessionId, piTerminalId) Then
                 'エラーログ出力
-                wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.A, "CommonModel",
+                wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel",
                                           "GetDepartmentRight", "接続エラー")
                 Exit Try
             End If
@@ -154,7 +154,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             'エラーログ出力
-            wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.A, "CommonModel",
+            wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel",
                                       "GetDepartmentRight", ex.Message + ex.ToString)
             wResultModel.MessageInfo.ErrorHandle = 99
             ' This lookup also uses wCacheFunction and runs before Finally disconnects it. The
@@ -213,7 +213,7 @@ Partial Public Class CommonModel
             ' キャッシュ接続
             If Not wCacheFunction.ConnectCache(piSessionId, piTerminalId) Then
                 'エラーログ出力
-                wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.A, "CommonModel",
+                wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel",
                                           "GetTransRight", "接続エラー")
                 Exit Try
             End If
@@ -254,7 +254,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             'エラーログ出力
-            wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.A, "CommonModel",
+            wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel",
                                       "GetTransRight", ex.Message + ex.ToString)
             wResultModel.MessageInfo.ErrorHandle = 99
             ' Runs before Finally disconnects the connection this lookup uses.
@@ -310,7 +310,7 @@ Partial Public Class CommonModel
             ' キャッシュ接続
             If Not wCacheFunction.ConnectCache(piSessionId, piTerminalId) Then
                 'エラーログ出力
-                wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.A, "CommonModel",
+                wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel",
                                           "GetFuncRight", "接続エラー")
                 Exit Try
             End If
@@ -353,7 +353,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             'エラーログ出力
-            wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.A, "CommonModel",
+            wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel",
                                       "GetFuncRight", ex.Message + ex.ToString)
             wResultModel.MessageInfo.ErrorHandle = 99
             Dim wMessageFunction As New WebFunction.MessageFunction(wCacheFunction)
@@ -445,7 +445,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             'エラーログ出力
-            wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.A, "CommonModel",
+            wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel",
                                       "GetFuncRight", ex.Message + ex.ToString)
             wResultModel.MessageInfo.ErrorHandle = 99
             Dim wMessageFunction As New WebFunction.MessageFunction(piCacheFunction)
@@ -500,7 +500,7 @@ Partial Public Class CommonModel
             ' キャッシュ接続
             If Not wCacheFunction.ConnectCache(piSessionId, piTerminalId) Then
                 'エラーログ出力
-                wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.A, "CommonModel",
+                wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel",
                                           "GetFuncRightWithDep", "接続エラー")
                 Exit Try
             End If
@@ -543,7 +543,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             'エラーログ出力
-            wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.A, "CommonModel",
+            wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel",
                                       "GetFuncRightWithDep", ex.Message + ex.ToString)
             wResultModel.MessageInfo.ErrorHandle = 99
             Dim wMessageFunction As New WebFunction.MessageFunction(wCacheFunction)
@@ -596,7 +596,7 @@ Partial Public Class CommonModel
             ' キャッシュ接続
             If Not wCacheFunction.ConnectCache(piSessionId, piTerminalId) Then
                 'エラーログ出力
-                wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.A, "CommonModel",
+                wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel",
                                           "GetFuncRight", "接続エラー")
                 Exit Try
             End If
@@ -645,7 +645,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             'エラーログ出力
-            wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.A, "CommonModel",
+            wLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel",
                                       "GetFuncRightAll", ex.Message + ex.ToString)
             ' RightFuncList may already be partly filled at this point, so callers should check
             ' ErrorHandle rather than the list's count.

@@ -57,7 +57,7 @@ Partial Public Class CommonModel
         Catch ex As Exception
             'ログファイルへの書き込み
             logger.WriteLog(piTerminalId, _
-                            LogFileFunction.LogType.ERROR_LOG, _
+                            LogFileFunction.LogType.ERR, _
                             "CommonModel", _
                             "GetCountUnReceived", _
                             ex.Message + ex.ToString)
@@ -124,7 +124,7 @@ Partial Public Class CommonModel
 
         Try
             If cache.ConnectCache(piSessionId, piTerminalId) = False Then
-                logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERROR_LOG, _
+                logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, _
                               "CommonModel", "CheckDoctorCategory", "接続エラー")
                 Exit Try
             End If
@@ -142,7 +142,7 @@ Partial Public Class CommonModel
                                                        psList))
 
         Catch ex As Exception
-            logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERROR_LOG,
+            logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERR,
                             "CommonModel", "CheckDoctorCategory", ex.Message + ex.ToString)
         Finally
             cache.DisConnectCache(piTerminalId)
@@ -185,7 +185,7 @@ Partial Public Class CommonModel
 
         Try
             If cache.ConnectCache(piSessionId, piTerminalId) = False Then
-                logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERROR_LOG, _
+                logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, _
                               "CommonModel", "GetPostName", "接続エラー")
                 ' Finally still runs after this Return and disconnects, even though no connection
                 ' was made.
@@ -207,7 +207,7 @@ Partial Public Class CommonModel
             End If
         Catch ex As Exception
             'ログファイルへの書き込み
-            logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERROR_LOG, _
+            logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, _
                             "CommonModel", "GetPostName", ex.Message + ex.ToString)
 
             'メッセージ管理クラスのインスタンス生成
@@ -281,7 +281,7 @@ Partial Public Class CommonModel
             End If
         Catch ex As Exception
             'ログファイルへの書き込み
-            logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERROR_LOG, _
+            logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, _
                             "CommonModel", "GetPostName", ex.Message + ex.ToString)
 
             'メッセージ管理クラスのインスタンス生成
@@ -341,7 +341,7 @@ Partial Public Class CommonModel
             Catch ex As Exception
                 ' Decrypt or lookup failures are only logged here. rtn keeps the empty value it
                 ' had before the failure.
-                logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERROR_LOG, _
+                logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, _
                                 "CommonModel", "GetUserPassword", ex.Message & ex.ToString)
             End Try
         Finally
@@ -378,7 +378,7 @@ Partial Public Class CommonModel
 
         Try
             If cache.ConnectCache(piSessionId, piTerminalId) = False Then
-                logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERROR_LOG, _
+                logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, _
                               "CommonModel", "getRatestMoveKey", "接続エラー")
 
                 Return Nothing
@@ -415,7 +415,7 @@ Partial Public Class CommonModel
 
             ' Any failure, including a bad split, is logged and reported to callers only as the
             ' "-1" pair, the same as "no movement found".
-            logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERROR_LOG, "CommonModel", "getRatestMoveKey", ex.ToString)
+            logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "getRatestMoveKey", ex.ToString)
             rtKey = New List(Of String)
             rtKey.Add("-1")
             rtKey.Add("-1")
@@ -502,7 +502,7 @@ Partial Public Class CommonModel
                 End With
             Catch ex As Exception
                 'ログファイルへの書き込み
-                logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERROR_LOG, _
+                logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, _
                                 "CommonModel", "UpdateAuthentication", ex.ToString)
 
                 'メッセージ管理クラスのインスタンス生成
@@ -573,7 +573,7 @@ Partial Public Class CommonModel
                 End With
             Catch ex As Exception
                 'ログファイルへの書き込み
-                logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERROR_LOG, _
+                logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, _
                                 "CommonModel", "DeleteAuthentication", ex.ToString)
 
                 'メッセージ管理クラスのインスタンス生成
@@ -647,7 +647,7 @@ Partial Public Class CommonModel
                 End With
             Catch ex As Exception
                 'ログファイルへの書き込み
-                logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERROR_LOG, _
+                logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, _
                                 "CommonModel", "GetAuthentication", ex.ToString)
 
                 'メッセージ管理クラスのインスタンス生成

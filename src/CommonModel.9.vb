@@ -46,7 +46,7 @@ Partial Public Class CommonModel
             End If
 
         Catch ex As Exception
-            objLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERRORLOG, "CommonModel", "GetSelectPatientInfo", ex.ToString())
+            objLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetSelectPatientInfo", ex.ToString())
 
             ' Every exception here is reported with error handle 99. The message for that handle
             ' is looked up with the exception text appended in angle brackets.
@@ -94,7 +94,7 @@ Partial Public Class CommonModel
             'Cacheの接続開始
             If Not objCacheFunction.ConnectCache(piSessionId, piTerminalId) Then
                 'ログの出力
-                objLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERRORLOG, "CommonModel", "GetHospitalInfo", "接続エラー")
+                objLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetHospitalInfo", "接続エラー")
                 ' Exit Try jumps to Finally, which still calls DisConnectCache. The method then
                 ' returns an empty string, as it also does after an exception.
                 Exit Try
@@ -104,7 +104,7 @@ Partial Public Class CommonModel
             End If
 
         Catch ex As Exception
-            objLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERRORLOG, "CommonModel", "GetHospitalInfo", ex.Message + ex.ToString())
+            objLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetHospitalInfo", ex.Message + ex.ToString())
             Dim objMessageFunction As New MessageFunction(objCacheFunction)
             objMessageFunction.GetMessage(piSessionId, piTerminalId, "WebFunction", 99, ex.Message + ex.ToString())
         Finally
@@ -151,7 +151,7 @@ Partial Public Class CommonModel
             'Cacheの接続開始
             If Not objCacheFunction.ConnectCache(piSessionId, piTerminalId) Then
                 'ログの出力
-                objLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERRORLOG, "CommonModel", "GetExplanatoryNoteURL", "接続エラー")
+                objLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetExplanatoryNoteURL", "接続エラー")
                 ' Exit Try jumps to Finally, which still calls DisConnectCache. The method then
                 ' returns an empty string, as it does after an exception.
                 Exit Try
@@ -161,7 +161,7 @@ Partial Public Class CommonModel
             End If
 
         Catch ex As Exception
-            objLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERRORLOG, "CommonModel", "GetExplanatoryNoteURL", ex.Message + ex.ToString())
+            objLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetExplanatoryNoteURL", ex.Message + ex.ToString())
             Dim objMessageFunction As New MessageFunction(objCacheFunction)
             objMessageFunction.GetMessage(piSessionId, piTerminalId, "WebFunction", 99, ex.Message + ex.ToString())
         Finally
@@ -226,7 +226,7 @@ Partial Public Class CommonModel
             Return retDataCount
         Catch ex As Exception
             ' After an exception the method returns -9999, the same value as a failed connection.
-            objLogFunction.WriteLog(terminalId, 0, "CommonModel", "WritePerformanceLog", ex.ToString())
+            objLogFunction.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CommonModel", "WritePerformanceLog", ex.ToString())
         Finally
             objCacheFunction.ReleaseObject(objFacade)
             objCacheFunction.ReleaseObject(objPerformanceObj)
@@ -295,7 +295,7 @@ Partial Public Class CommonModel
             androidFilePath.SaveDate = imageCategory.Split(vbTab)(5)
 
         Catch ex As Exception
-            objLogFunction.WriteLog(terminalId, 0, "CommonModel", "GetSmartPhoneFolderPath", ex.ToString())
+            objLogFunction.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetSmartPhoneFolderPath", ex.ToString())
         Finally
             objCacheFunction.ReleaseObject(objFacade)
             objCacheFunction.ReleaseObject(objSystemPara)
@@ -356,7 +356,7 @@ Partial Public Class CommonModel
             End If
 
         Catch ex As Exception
-            objLogFunction.WriteLog(terminalId, 0, "CommonModel", "SetPatientPhoto", ex.ToString())
+            objLogFunction.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CommonModel", "SetPatientPhoto", ex.ToString())
             intSetPhoto = 1
         Finally
 
@@ -436,7 +436,7 @@ Partial Public Class CommonModel
             End If
 
         Catch ex As Exception
-            objLogFunction.WriteLog(terminalId, 0, "CommonModel", "SetMedicalPhoto", ex.ToString())
+            objLogFunction.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CommonModel", "SetMedicalPhoto", ex.ToString())
         Finally
             'リソースの解放
             If Not objCacheFunction Is Nothing Then
@@ -552,7 +552,7 @@ Partial Public Class CommonModel
             If retSetDocumentCommonLatestManager = 0 Then
                 '異常終了
                 objCacheFunction.Factory.TransactionRollBack()
-                objLogFileFunction.WriteLog(piTerminalId, 0, "WinClientFunction", "SaveDocAndroid", "文書情報作成に失敗しました。")
+                objLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "WinClientFunction", "SaveDocAndroid", "文書情報作成に失敗しました。")
                 Return intResult
             End If
             ' The header list is released and replaced so the history call gets only its own four
@@ -580,7 +580,7 @@ Partial Public Class CommonModel
             ' objects and disconnects.
             If retSetDocumentCommonHistoryManager = 0 Then
                 objCacheFunction.Factory.TransactionRollBack()
-                objLogFileFunction.WriteLog(piTerminalId, 0, "WinClientFunction", "SaveDocAndroid", "文書情報作成に失敗しました。")
+                objLogFileFunction.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "WinClientFunction", "SaveDocAndroid", "文書情報作成に失敗しました。")
                 Return intResult
             End If
 
@@ -593,7 +593,7 @@ Partial Public Class CommonModel
             objCacheFunction.Factory.TransactionRollBack()
             ' Unlike the failure logs above, the exception log goes under the terminal ID with
             ' "ErrorLog_" in front.
-            objLogFileFunction.WriteLog("ErrorLog_" + piTerminalId, 0, "CommonModel", "SaveDocAndroid", ex.ToString())
+            objLogFileFunction.WriteLog("ErrorLog_" + piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "SaveDocAndroid", ex.ToString())
         Finally
             objCacheFunction.ReleaseObject(objFacade)
             objCacheFunction.ReleaseObject(objSystemPara)

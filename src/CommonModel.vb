@@ -46,7 +46,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             '例外が発生した時の処理
-            lcLogFile.WriteLog(terminalId, LogFileFunction.LogType.Summary, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.ToString)
+            lcLogFile.WriteLog(terminalId, LogFileFunction.LogType.ERR, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.ToString)
             ' The Finally still runs after this Return, so the cache object is released and the
             ' connection closed on the error path too.
             Return 1
@@ -131,7 +131,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             Dim logFunction As New LogFileFunction
-            logFunction.WriteLog(terminalId, LogFileFunction.LogType.ERROR_LOG, "CommonModel", "GetMessageInfo", ex.ToString)
+            logFunction.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetMessageInfo", ex.ToString)
         Finally
 
             '--------------------------------------------------------------------------
@@ -302,7 +302,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             '例外が発生した時の処理
-            lcLogFile.WriteLog(terminalId, LogFileFunction.LogType.Summary, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.ToString)
+            lcLogFile.WriteLog(terminalId, LogFileFunction.LogType.ERR, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.ToString)
             returnData.LoginCheckResult = ExceptionCheckResult(sessionId, terminalId, ex)
 
         Finally
@@ -372,7 +372,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             '例外が発生した時の処理
-            lcLogFile.WriteLog(terminalId, LogFileFunction.LogType.Summary, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.ToString)
+            lcLogFile.WriteLog(terminalId, LogFileFunction.LogType.ERR, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.ToString)
 
         Finally
             '--------------------------------------------------------------------------
@@ -430,7 +430,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             '例外が発生した時の処理
-            lcLogFile.WriteLog(terminalId, LogFileFunction.LogType.Summary, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.ToString)
+            lcLogFile.WriteLog(terminalId, LogFileFunction.LogType.ERR, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.ToString)
 
         Finally
             '--------------------------------------------------------------------------
@@ -496,7 +496,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             '例外が発生した時の処理
-            lcLogFile.WriteLog(terminalId, LogFileFunction.LogType.Summary, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.ToString)
+            lcLogFile.WriteLog(terminalId, LogFileFunction.LogType.ERR, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.ToString)
 
         Finally
             '--------------------------------------------------------------------------
@@ -553,7 +553,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             '例外が発生した時の処理
-            lcLogFile.WriteLog(terminalId, LogFileFunction.LogType.Summary, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.ToString)
+            lcLogFile.WriteLog(terminalId, LogFileFunction.LogType.ERR, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.ToString)
 
         Finally
             '--------------------------------------------------------------------------
@@ -623,7 +623,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             '例外が発生した時の処理
-            lcLogFile.WriteLog(terminalId, LogFileFunction.LogType.Summary, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.ToString)
+            lcLogFile.WriteLog(terminalId, LogFileFunction.LogType.ERR, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.ToString)
 
         Finally
             '--------------------------------------------------------------------------
@@ -694,7 +694,7 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
             '例外が発生した時の処理
-            lcLogFile.WriteLog(terminalId, LogFileFunction.LogType.Summary, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.ToString)
+            lcLogFile.WriteLog(terminalId, LogFileFunction.LogType.ERR, Me.GetType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.ToString)
 
         Finally
             '--------------------------------------------------------------------------

@@ -623,7 +623,7 @@ Module CommonModule
             ' Logged under terminalId, which may be the dummy id. piPrjName appears only in the
             ' log text, to name the view.
             logFunction.WriteLog(terminalId,
-                 LogFileFunction.LogType.ERROR_LOG,
+                 LogFileFunction.LogType.ERR,
                  "CommonModule",
                  "GetStatusColor",
                  "環境設定マスタからステータス色情報が取得できません。【ｷｰ情報 Cm,Setting,StatusColor,Key】" &

@@ -4,7 +4,6 @@ Imports System.Web.Mvc
 Imports System.Xml
 Imports WebFunction
 Imports WebFunction.LogFileFunction
-Imports [Enum] = WebFunction.LogFileFunction
 Imports CmMessageEntry.Models
 Imports System.Runtime.Serialization.Json
 
@@ -33,15 +32,15 @@ Namespace Controllers
             oCommonModel = New CommonModel
 
             Try
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "SaveUserMsgChecked",
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "SaveUserMsgChecked",
                     "開始 : msgId = " & msgId & " subId = " & subId)
 
                 nRetValue = oCommonModel.SaveUserMsgChecked(strTerminal, strSession, subId, msgId)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.ERR, "CommonController", "SaveUserMsgChecked", ex.ToString)
+                oLogFileRW.WriteLog(strTerminal, LogType.ERR, "CommonController", "SaveUserMsgChecked", ex.ToString)
             Finally
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "SaveUserMsgChecked", "終了")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "SaveUserMsgChecked", "終了")
 
                 If Not oLogFileRW Is Nothing Then
                     oLogFileRW = Nothing
@@ -90,16 +89,16 @@ Namespace Controllers
             Dim oMessageInfo As WebFunction.MessageInfo = New WebFunction.MessageInfo
 
             Try
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "GetMessageInfo",
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "GetMessageInfo",
                 "開始 : subId||msgId = " & subId & "||" & msgId)
 
                 oMessageInfo = oCommonModel.GetMessageInfo(strTerminal, strSession, subId, msgId, changeString)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.ERR, "CommonController", "GetMessageInfo",
+                oLogFileRW.WriteLog(strTerminal, LogType.ERR, "CommonController", "GetMessageInfo",
                 "例外発生 : subId||msgId = " & subId & "||" & msgId & "ex=" & ex.ToString)
             Finally
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "GetMessageInfo",
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "GetMessageInfo",
                 "終了 : subId||msgId = " & subId & "||" & msgId)
 
                 If Not oLogFileRW Is Nothing Then
@@ -140,13 +139,13 @@ Namespace Controllers
             Dim oMenuResultModel As MenuResultModel = New MenuResultModel
 
             Try
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "GetMenuInfo", _
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "GetMenuInfo", _
                                     "開始 : moduleName = " & moduleName & " / programId = " & programId & " / allFlag = " & allFlag)
                 oMenuResultModel = oCommonModel.GetMenuInfo(strTerminal, strSession, moduleName, strDevice, programId, allFlag)
             Catch ex As Exception
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.ERR, "CommonController", "GetMenuInfo", ex.ToString())
+                oLogFileRW.WriteLog(strTerminal, LogType.ERR, "CommonController", "GetMenuInfo", ex.ToString())
             Finally
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "GetMenuInfo", "終了")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "GetMenuInfo", "終了")
 
                 If Not oLogFileRW Is Nothing Then
                     oLogFileRW = Nothing
@@ -191,15 +190,15 @@ Namespace Controllers
 
             Try
 
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "SaveFormLayout",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "SaveFormLayout",
                                         "開始 : prgId = " & prgId)
 
                 nRetValue = oCommonModel.SaveFormLayout(terminalId, sessionId, prgId, formTop, formLeft, formHeight, formWidth, formState, otherInfo)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.ERR, "CommonController", "SaveFormLayout", ex.ToString)
+                oLogFileRW.WriteLog(terminalId, LogType.ERR, "CommonController", "SaveFormLayout", ex.ToString)
             Finally
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "SaveFormLayout",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "SaveFormLayout",
                                        "終了")
 
                 If Not oLogFileRW Is Nothing Then
@@ -231,15 +230,15 @@ Namespace Controllers
             Dim oFormLayoutResultModel As FormLayoutResultModel = New FormLayoutResultModel
             Try
 
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "GetFormLayout",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "GetFormLayout",
                                         "開始 : prgId = " & prgId)
 
                 oFormLayoutResultModel = oCommonModel.GetFormLayout(terminalId, sessionId, prgId)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.ERR, "CommonController", "GetFormLayout", ex.ToString)
+                oLogFileRW.WriteLog(terminalId, LogType.ERR, "CommonController", "GetFormLayout", ex.ToString)
             Finally
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "GetFormLayout",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "GetFormLayout",
                                        "終了")
 
                 If Not oLogFileRW Is Nothing Then
@@ -274,7 +273,7 @@ Namespace Controllers
             Dim oLogFileRW As WebFunction.LogFileFunction = New WebFunction.LogFileFunction
             Dim retValue As Integer = 0
 
-            oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "WriteDebugLog", message)
+            oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "WriteDebugLog", message)
 
 
             If Not oLogFileRW Is Nothing Then
@@ -305,12 +304,12 @@ Namespace Controllers
             Dim oPatientBaseInfoResultModel As PatientBaseInfoResultModel = New PatientBaseInfoResultModel
 
             Try
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "GetPatientBaseInfo", "開始")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "GetPatientBaseInfo", "開始")
                 oPatientBaseInfoResultModel = oCommonModel.GetPatientBaseInfo(strSession, strTerminal, piPatientId, piNatMode, piBaseDate)
             Catch ex As Exception
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.ERR, "CommonController", "GetPatientBaseInfo", ex.ToString())
+                oLogFileRW.WriteLog(strTerminal, LogType.ERR, "CommonController", "GetPatientBaseInfo", ex.ToString())
             Finally
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "GetPatientBaseInfo", "終了")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "GetPatientBaseInfo", "終了")
 
                 If Not oLogFileRW Is Nothing Then
                     oLogFileRW = Nothing
@@ -423,16 +422,16 @@ Namespace Controllers
             Dim oProcessingResultModel As ProcessingResultModel = New ProcessingResultModel
 
             Try
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "ChangeAPServer", "開始")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "ChangeAPServer", "開始")
 
                 oProcessingResultModel = oCommonModel.ChangeAPServer(strSession, strTerminal, apServerAddress)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.ERR, "CommonController", "ChangeAPServer", ex.ToString)
+                oLogFileRW.WriteLog(strTerminal, LogType.ERR, "CommonController", "ChangeAPServer", ex.ToString)
                 oProcessingResultModel.ErrMsgInfo = oCommonModel.GetExceptionErrorMessage(strSession, strTerminal, ex.ToString).ErrMsgInfo
                 oProcessingResultModel.ErrorHandle = 99
             Finally
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "ChangeAPServer", "終了")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "ChangeAPServer", "終了")
 
                 If Not oLogFileRW Is Nothing Then
                     oLogFileRW = Nothing
@@ -726,14 +725,14 @@ Namespace Controllers
             Dim oResult As ClassItemListResultModel = New ClassItemListResultModel
 
             Try
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.DEBUG, "CommonController", "GetCalendarInfo", _
+                oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "GetCalendarInfo", _
                                     "開始 sessionId=" & piSessionId & " TerminalId=" & piTerminalId & " piClassCode=" & piClassCode)
                 oResult = oCommonModel.GetClassItemList(piSessionId, piTerminalId, piClassCode)
             Catch ex As Exception
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.ERR, "CommonController", "GetClassItemList", _
+                oLogFileRW.WriteLog(piTerminalId, LogType.ERR, "CommonController", "GetClassItemList", _
                                      ex.ToString)
             Finally
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.DEBUG, "CommonController", "GetClassItemList", _
+                oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "GetClassItemList", _
                                     "終了sessionId=" & piSessionId & " TerminalId=" & piTerminalId & " piClassCode=" & piClassCode)
 
                 If Not oLogFileRW Is Nothing Then
@@ -878,12 +877,12 @@ Namespace Controllers
             Dim strResult As String = String.Empty
 
             Try
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "GetServerDateTime", "開始")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "GetServerDateTime", "開始")
                 strResult = oCommonModel.GetServerDateTime(strTerminal, strSession)
             Catch ex As Exception
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.ERR, "CommonController", "GetServerDateTime", ex.ToString())
+                oLogFileRW.WriteLog(strTerminal, LogType.ERR, "CommonController", "GetServerDateTime", ex.ToString())
             Finally
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "GetServerDateTime", "終了")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "GetServerDateTime", "終了")
 
                 If Not oLogFileRW Is Nothing Then
                     oLogFileRW = Nothing
@@ -920,12 +919,12 @@ Namespace Controllers
             Dim strResult As String = String.Empty
 
             Try
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "ChangeDate", "開始")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "ChangeDate", "開始")
                 strResult = oCommonModel.ChangeDate(strTerminal, strSession, baseDate, interval, changeValue)
             Catch ex As Exception
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.ERR, "CommonController", "ChangeDate", ex.ToString())
+                oLogFileRW.WriteLog(strTerminal, LogType.ERR, "CommonController", "ChangeDate", ex.ToString())
             Finally
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "ChangeDate", "終了")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "ChangeDate", "終了")
 
                 If Not oLogFileRW Is Nothing Then
                     oLogFileRW = Nothing
@@ -962,12 +961,12 @@ Namespace Controllers
             Dim strResult As String = String.Empty
 
             Try
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "GetDayMoveDate", "開始")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "GetDayMoveDate", "開始")
                 strResult = oCommonModel.GetDayMoveDate(strTerminal, strSession, patientId, baseDate, dayMoveType, frontFlg)
             Catch ex As Exception
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.ERR, "CommonController", "GetDayMoveDate", ex.ToString())
+                oLogFileRW.WriteLog(strTerminal, LogType.ERR, "CommonController", "GetDayMoveDate", ex.ToString())
             Finally
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "GetDayMoveDate", "終了")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "GetDayMoveDate", "終了")
 
                 If Not oLogFileRW Is Nothing Then
                     oLogFileRW = Nothing
@@ -1004,12 +1003,12 @@ Namespace Controllers
             Dim oReturnModel As ResultModel = New ResultModel
 
             Try
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "ChangeDate", "開始")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "ChangeDate", "開始")
                 oReturnModel = oCommonModel.SaveStamp(strTerminal, strSession, moduleName, pathFlg, stampList, detailList)
             Catch ex As Exception
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.ERR, "CommonController", "ChangeDate", ex.ToString())
+                oLogFileRW.WriteLog(strTerminal, LogType.ERR, "CommonController", "ChangeDate", ex.ToString())
             Finally
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "ChangeDate", "終了")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "ChangeDate", "終了")
 
                 If Not oLogFileRW Is Nothing Then
                     oLogFileRW = Nothing
@@ -1048,15 +1047,15 @@ Namespace Controllers
 
             Try
 
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "SaveScreenLayout",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "SaveScreenLayout",
                                         "開始 : prgId = " & programId)
 
                 nRetValue = oCommonModel.SetLayout(terminalId, sessionId, programId, admitClass, layoutCode, layoutName, ctrl, topLocation, leftLocation, height, width, windowStatus, otherInfo)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.ERR, "CommonController", "SaveScreenLayout", ex.ToString)
+                oLogFileRW.WriteLog(terminalId, LogType.ERR, "CommonController", "SaveScreenLayout", ex.ToString)
             Finally
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "SaveScreenLayout",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "SaveScreenLayout",
                                        "終了")
 
                 If Not oLogFileRW Is Nothing Then
@@ -1087,15 +1086,15 @@ Namespace Controllers
 
             Try
 
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "GetScreenLayout",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "GetScreenLayout",
                                         "開始 : prgId = " & programId)
 
                 oLayoutResultModel = oCommonModel.GetLayout(terminalId, sessionId, programId, admitClass, layoutCode, ctrl)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.ERR, "CommonController", "GetScreenLayout", ex.ToString)
+                oLogFileRW.WriteLog(terminalId, LogType.ERR, "CommonController", "GetScreenLayout", ex.ToString)
             Finally
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "GetScreenLayout",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "GetScreenLayout",
                                        "終了")
 
                 If Not oLogFileRW Is Nothing Then
@@ -1127,13 +1126,13 @@ Namespace Controllers
             Dim strSession As String = oCommn.SessionId
             Dim strTerminal As String = oCommn.TerminalId
             Try
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "GetStaffTagValue", "開始")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "GetStaffTagValue", "開始")
                 lstModel = oCommonModel.GetStaffTagValue(strSession, strTerminal, piUserId, piTagName, piTargetDate)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.ERR, "CommonController", "GetStaffTagValue", ex.ToString)
+                oLogFileRW.WriteLog(strTerminal, LogType.ERR, "CommonController", "GetStaffTagValue", ex.ToString)
             Finally
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "GetStaffTagValue", "終了")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "GetStaffTagValue", "終了")
 
                 If Not oLogFileRW Is Nothing Then
                     oLogFileRW = Nothing
@@ -1392,13 +1391,13 @@ Namespace Controllers
             Dim strTerminal As String = oCommon.TerminalId
 
             Try
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "WritePerformanceLog", "開始")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "WritePerformanceLog", "開始")
                 nResult = oCommonModel.WritePerformanceLog(strSession, strTerminal, piTerminalName, piIpAddress, piProgramId, piSeq)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.ERR, "CommonController", "WritePerformanceLog", ex.ToString)
+                oLogFileRW.WriteLog(strTerminal, LogType.ERR, "CommonController", "WritePerformanceLog", ex.ToString)
             Finally
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "WritePerformanceLog", "終了")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "WritePerformanceLog", "終了")
 
 
                 If Not oLogFileRW Is Nothing Then
@@ -1713,15 +1712,15 @@ Namespace Controllers
             Dim oModel As ViewCParameterModel = New ViewCParameterModel
 
             Try
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.DEBUG, "CommonController", "GetViewCParameter", "開始")
+                oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "GetViewCParameter", "開始")
 
                 oModel = oCommonModel.GetViewCParameter(piSessionId, piTerminalId, piPatientId, piOrderNo,
                                                         piOrderType, piEnforcedDate, piModality, piGoGlobalMode, piNatMode, piEndFlg)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.ERR, "CommonController", "GetViewCParameter", ex.ToString)
+                oLogFileRW.WriteLog(piTerminalId, LogType.ERR, "CommonController", "GetViewCParameter", ex.ToString)
             Finally
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.DEBUG, "CommonController", "GetViewCParameter", "終了")
+                oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "GetViewCParameter", "終了")
 
                 If Not oLogFileRW Is Nothing Then
                     oLogFileRW = Nothing
@@ -1755,14 +1754,14 @@ Namespace Controllers
             Dim strTargetPostId As String = String.Empty
 
             Try
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.DEBUG, "CommonController", "GetTargetPostCode", "開始")
+                oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "GetTargetPostCode", "開始")
 
                 strTargetPostId = oCommonModel.GetTargetPostCode(piSessionId, piModuleName, piTerminalId, piPostIdClass, piBaseDate)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.ERR, "CommonController", "GetTargetPostCode", ex.ToString)
+                oLogFileRW.WriteLog(piTerminalId, LogType.ERR, "CommonController", "GetTargetPostCode", ex.ToString)
             Finally
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.DEBUG, "CommonController", "GetTargetPostCode", "終了")
+                oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "GetTargetPostCode", "終了")
 
                 If Not oLogFileRW Is Nothing Then
                     oLogFileRW = Nothing
@@ -1793,7 +1792,7 @@ Namespace Controllers
             Dim nResult As Integer
             Dim strPara As String = "terminalId=" & terminalId & " sessionId=" & sessionId & " moduleName=" & moduleName & " patientId=" & patientId
 
-            oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "CheckCanMakeOrder", "開始:" & strPara)
+            oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "CheckCanMakeOrder", "開始:" & strPara)
             oCommonModel = New CommonModel
             nResult = 1
 
@@ -1801,10 +1800,10 @@ Namespace Controllers
                 nResult = oCommonModel.CheckCanMakeOrder(terminalId, sessionId, moduleName, patientId)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.ERR, "CommonController", "CheckCanMakeOrder", "例外発生:" & strPara & "ex=" & ex.ToString)
+                oLogFileRW.WriteLog(terminalId, LogType.ERR, "CommonController", "CheckCanMakeOrder", "例外発生:" & strPara & "ex=" & ex.ToString)
                 nResult = -2
             Finally
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "CheckCanMakeOrder", "終了")
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "CheckCanMakeOrder", "終了")
 
                 If Not oLogFileRW Is Nothing Then
                     oLogFileRW = Nothing
@@ -2029,7 +2028,7 @@ Namespace Controllers
             Dim oResult As GeneralReturnDataModel = New GeneralReturnDataModel
             oCommonModel = New CommonModel
 
-            oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.DEBUG, "CommonController", "GetInPatientDepartment", "開始")
+            oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "GetInPatientDepartment", "開始")
 
             Try
                 If piTime = "9999" Then
@@ -2039,7 +2038,7 @@ Namespace Controllers
                 Return Json(oResult)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.ERR, "CommonController", "GetInPatientDepartment", ex.ToString)
+                oLogFileRW.WriteLog(piTerminalId, LogType.ERR, "CommonController", "GetInPatientDepartment", ex.ToString)
                 Dim obj As New CommonModel
                 oResult.MessageInfo = obj.GetExceptionErrorMessage(piSessionId, piTerminalId, ex.ToString)
                 oResult.MessageInfo.ErrorHandle = 99
@@ -2048,7 +2047,7 @@ Namespace Controllers
                 End If
                 Return Json(oResult)
             Finally
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.DEBUG, "CommonController", "GetInPatientDepartment", "終了")
+                oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "GetInPatientDepartment", "終了")
 
                 oLogFileRW = Nothing
             End Try
@@ -2066,14 +2065,14 @@ Namespace Controllers
             Dim strTerminal As String = oCommon.TerminalId
 
             Try
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "AutoOutcomeDisease", "開始")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "AutoOutcomeDisease", "開始")
 
                 strResult = oCommonModel.AutoOutcomeDisease(strSession, "CommonController", strTerminal, piPatientId)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.ERR, "CommonController", "AutoOutcomeDisease", ex.ToString)
+                oLogFileRW.WriteLog(strTerminal, LogType.ERR, "CommonController", "AutoOutcomeDisease", ex.ToString)
             Finally
-                oLogFileRW.WriteLog(strTerminal, [Enum].LogType.DEBUG, "CommonController", "AutoOutcomeDisease", "終了")
+                oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "AutoOutcomeDisease", "終了")
 
                 If Not oLogFileRW Is Nothing Then
                     oLogFileRW = Nothing
@@ -2242,7 +2241,7 @@ Namespace Controllers
 
             Try
 
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "GetPatientClass",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "GetPatientClass",
                         "開始 patientId=" & patientId & " convExc=" & convExc)
                 oCommonModel = New CommonModel
                 If Not oCommonModel.GetPatientClass(terminalId, sessionId, moduleName, patientId, convExc, strResult) Then
@@ -2250,9 +2249,9 @@ Namespace Controllers
                 End If
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.ERR, "CommonController", "GetPatientClass", ex.ToString + " " + ex.Message)
+                oLogFileRW.WriteLog(terminalId, LogType.ERR, "CommonController", "GetPatientClass", ex.ToString + " " + ex.Message)
             Finally
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "GetPatientClass", "終了LoginSid=" & sessionId & " TerminalId=" & terminalId)
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "GetPatientClass", "終了LoginSid=" & sessionId & " TerminalId=" & terminalId)
 
 
                 If Not IsNothing(oLogFileRW) Then
@@ -2282,17 +2281,17 @@ Namespace Controllers
             Dim patientId As String = piParameterList(6)
 
             Try
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "LockPatientData",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "LockPatientData",
                                     "開始 LoginSid=" & sessionId & " TerminalId=" & terminalId & "patientId=" + patientId)
                 oCommonModel = New CommonModel
 
                 strResult = oCommonModel.LockPatientData(piParameterList)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.ERR, "CommonController", "LockPatientData",
+                oLogFileRW.WriteLog(terminalId, LogType.ERR, "CommonController", "LockPatientData",
                                         ex.ToString + " " + ex.Message)
             Finally
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "LockPatientData",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "LockPatientData",
                                                     "終了LoginSid=" & sessionId & " TerminalId=" & terminalId)
 
                 If Not IsNothing(oLogFileRW) Then
@@ -2321,17 +2320,17 @@ Namespace Controllers
             Dim facilityId As String = piParameterList(3)
 
             Try
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "LockMultiPatientData",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "LockMultiPatientData",
                                     "開始 LoginSid=" & sessionId & " TerminalId=" & terminalId)
                 oCommonModel = New CommonModel
 
                 strResult = oCommonModel.LockMultiPatientData(piParameterList, piIdKeyList, piPatientIdList)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.ERR, "CommonController", "LockMultiPatientData",
+                oLogFileRW.WriteLog(terminalId, LogType.ERR, "CommonController", "LockMultiPatientData",
                                         ex.ToString + " " + ex.Message)
             Finally
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "LockMultiPatientData",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "LockMultiPatientData",
                                                     "終了LoginSid=" & sessionId & " TerminalId=" & terminalId)
 
                 If Not IsNothing(oLogFileRW) Then
@@ -2368,17 +2367,17 @@ Namespace Controllers
             Dim patientId As String = piParameterList(6)
 
             Try
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "UnLockPatientData",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "UnLockPatientData",
                                     "開始 LoginSid=" & sessionId & " TerminalId=" & terminalId & "patientId=" + patientId)
                 oCommonModel = New CommonModel
 
                 strResult = oCommonModel.UnLockPatientData(piParameterList)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.ERR, "CommonController", "UnLockPatientData",
+                oLogFileRW.WriteLog(terminalId, LogType.ERR, "CommonController", "UnLockPatientData",
                                         ex.ToString + " " + ex.Message)
             Finally
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "UnLockPatientData",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "UnLockPatientData",
                                                     "終了LoginSid=" & sessionId & " TerminalId=" & terminalId)
 
                 If Not IsNothing(oLogFileRW) Then
@@ -2407,17 +2406,17 @@ Namespace Controllers
             Dim facilityId As String = piParameterList(3)
 
             Try
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "UnLockMultiPatientData",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "UnLockMultiPatientData",
                                     "開始 LoginSid=" & sessionId & " TerminalId=" & terminalId)
                 oCommonModel = New CommonModel
 
                 strResult = oCommonModel.UnLockMultiPatientData(piParameterList, piIdKeyList, piPatientIdList)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.ERR, "CommonController", "UnLockMultiPatientData",
+                oLogFileRW.WriteLog(terminalId, LogType.ERR, "CommonController", "UnLockMultiPatientData",
                                         ex.ToString + " " + ex.Message)
             Finally
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "UnLockMultiPatientData",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "UnLockMultiPatientData",
                                                     "終了LoginSid=" & sessionId & " TerminalId=" & terminalId)
 
                 If Not IsNothing(oLogFileRW) Then
@@ -2454,17 +2453,17 @@ Namespace Controllers
             Dim patientId As String = piParameterList(4)
 
             Try
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "GetConversionId",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "GetConversionId",
                                     "開始 LoginSid=" & sessionId & " TerminalId=" & terminalId & "patientId=" + patientId)
                 oCommonModel = New CommonModel
 
                 strResult = oCommonModel.GetConversionId(piParameterList)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.ERR, "CommonController", "GetConversionId",
+                oLogFileRW.WriteLog(terminalId, LogType.ERR, "CommonController", "GetConversionId",
                                         ex.ToString + " " + ex.Message)
             Finally
-                oLogFileRW.WriteLog(terminalId, [Enum].LogType.DEBUG, "CommonController", "GetConversionId",
+                oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "GetConversionId",
                                                     "終了LoginSid=" & sessionId & " TerminalId=" & terminalId)
 
                 If Not IsNothing(oLogFileRW) Then
@@ -2499,16 +2498,16 @@ Namespace Controllers
 
             Try
 
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.DEBUG, "CommonController", "ConvertWareki",
+                oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "ConvertWareki",
                         "開始 LoginSid=" & piSessionId & " TerminalId=" & piTerminalId)
 
                 strResult = oCommonModel.ConvertWareki(piTerminalId, piSessionId, piModuleName, piUserId, piSeireki, piConvertType)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.ERR, "CommonController", "ConvertWareki",
+                oLogFileRW.WriteLog(piTerminalId, LogType.ERR, "CommonController", "ConvertWareki",
                             ex.ToString)
             Finally
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.DEBUG, "CommonController", "ConvertWareki",
+                oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "ConvertWareki",
                         "終了LoginSid=" & piSessionId & " TerminalId=" & piTerminalId)
 
                 If Not oLogFileRW Is Nothing Then
@@ -2544,15 +2543,15 @@ Namespace Controllers
                     lstLayoutModel = DirectCast(objSerializer.ReadObject(ms), List(Of LayOutModel))
                 End Using
 
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.DEBUG, "CommonController", "SaveScreenLayoutList",
+                oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "SaveScreenLayoutList",
                                         "開始 : prgId = " & piProgramId)
 
                 nRetValue = oCommonModel.SetLayoutList(piTerminalId, piSsessionId, piProgramId, lstLayoutModel)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.ERR, "CommonController", "SaveScreenLayoutList", ex.ToString)
+                oLogFileRW.WriteLog(piTerminalId, LogType.ERR, "CommonController", "SaveScreenLayoutList", ex.ToString)
             Finally
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.DEBUG, "CommonController", "SaveScreenLayoutList",
+                oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "SaveScreenLayoutList",
                                        "終了")
 
                 If Not oLogFileRW Is Nothing Then
@@ -2623,16 +2622,16 @@ Namespace Controllers
 
             Try
 
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.DEBUG, "CommonController", "ConvertSeirkei",
+                oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "ConvertSeirkei",
                         "開始 LoginSid=" & piSessionId & " TerminalId=" & piTerminalId)
 
                 strResult = oCommonModel.ConvertSeirkei(piTerminalId, piSessionId, piWareki, piConvertType)
 
             Catch ex As Exception
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.ERR, "CommonController", "ConvertSeirkei",
+                oLogFileRW.WriteLog(piTerminalId, LogType.ERR, "CommonController", "ConvertSeirkei",
                             ex.ToString)
             Finally
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.DEBUG, "CommonController", "ConvertSeirkei",
+                oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "ConvertSeirkei",
                         "終了LoginSid=" & piSessionId & " TerminalId=" & piTerminalId)
 
                 If Not oLogFileRW Is Nothing Then
@@ -2910,16 +2909,16 @@ Namespace Controllers
             Dim strDeviceType As String = oCommon.DeviceType
             Dim oCommonModel As CommonModel = New CommonModel
             Dim nReturn As Integer = 0
-            oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.DEBUG, "CommonController", "UpdateOrderPrintFlg",
+            oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "UpdateOrderPrintFlg",
                                    "開始")
             Try
                 nReturn = oCommonModel.UpdateOrderPrintFlg(piSessionId, piTerminalId, piModuleName, piUserId,
                                                            piOrderNo, piPrintId, piOtherInfo)
             Catch ex As Exception
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.ERR, "CommonController", "UpdateOrderPrintFlg", ex.ToString)
+                oLogFileRW.WriteLog(piTerminalId, LogType.ERR, "CommonController", "UpdateOrderPrintFlg", ex.ToString)
                 Return Json(nReturn)
             Finally
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.DEBUG, "CommonController", "UpdateOrderPrintFlg", "終了")
+                oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "UpdateOrderPrintFlg", "終了")
 
                 oLogFileRW = Nothing
                 If Not oCommonModel Is Nothing Then
@@ -3009,7 +3008,7 @@ Namespace Controllers
             Dim retValue As String = "1"
 
             Try
-                oLogFileRW.WriteLog(piTerminalId, [Enum].LogType.INFO, "CommonController", "DebugLog", piMsg)
+                oLogFileRW.WriteLog(piTerminalId, LogType.INFO, "CommonController", "DebugLog", piMsg)
             Catch ex As Exception
             Finally
                 oLogFileRW = Nothing

@@ -92,7 +92,7 @@ Namespace Controllers
                 ' Entries from this action are logged under the name
                 ' "CmMessageBoardListController".
                 logAccess.WriteLog(terminalId, _
-                                   WebFunction.LogFileFunction.LogType.INFOR, _
+                                   WebFunction.LogFileFunction.LogType.INFO, _
                                    "CmMessageBoardListController", _
                                    "GetDestinationName", _
                                    "開始 : SessionId = " & sessionId)
@@ -110,7 +110,7 @@ Namespace Controllers
                 ' This runs on success and on failure alike, so every start entry gets a matching
                 ' end entry.
                 logAccess.WriteLog(terminalId, _
-                                   WebFunction.LogFileFunction.LogType.INFOR, _
+                                   WebFunction.LogFileFunction.LogType.INFO, _
                                    "CmMessageBoardListController", _
                                    "GetDestinationName", _
                                    "終了")
@@ -144,7 +144,7 @@ Namespace Controllers
             Dim msgModel As New CmMessageModel()
             Try
                 logAccess.WriteLog(terminalId, _
-                                   WebFunction.LogFileFunction.LogType.INFOR, _
+                                   WebFunction.LogFileFunction.LogType.INFO, _
                                    "MessageBoardEntryController", _
                                    "GetTargetMessageSendData", _
                                    "開始 : SessionId = " & sessionId)
@@ -161,7 +161,7 @@ Namespace Controllers
 
             Finally
                 logAccess.WriteLog(terminalId, _
-                                   WebFunction.LogFileFunction.LogType.INFOR, _
+                                   WebFunction.LogFileFunction.LogType.INFO, _
                                    "MessageBoardEntryController", _
                                    "GetTargetMessageSendData", _
                                    "終了")
@@ -193,7 +193,7 @@ Namespace Controllers
             Dim msgModel As New CmMessageModel()
             Try
                 logAccess.WriteLog(terminalId, _
-                                   WebFunction.LogFileFunction.LogType.INFOR, _
+                                   WebFunction.LogFileFunction.LogType.INFO, _
                                    "MessageBoardEntryController", _
                                    "GetTargetMessageReceiveData", _
                                    "開始 : SessionId = " & sessionId)
@@ -210,7 +210,7 @@ Namespace Controllers
 
             Finally
                 logAccess.WriteLog(terminalId, _
-                                   WebFunction.LogFileFunction.LogType.INFOR, _
+                                   WebFunction.LogFileFunction.LogType.INFO, _
                                    "MessageBoardEntryController", _
                                    "GetTargetMessageReceiveData", _
                                    "終了")
@@ -243,7 +243,7 @@ Namespace Controllers
 
             Try
                 logAccess.WriteLog(terminalId, _
-                                   WebFunction.LogFileFunction.LogType.INFOR, _
+                                   WebFunction.LogFileFunction.LogType.INFO, _
                                    "MessageBoardEntryController", _
                                    "DeleteSendMessage", _
                                    "開始 : SessionId = " & sessionId)
@@ -259,7 +259,7 @@ Namespace Controllers
 
             Finally
                 logAccess.WriteLog(terminalId, _
-                                   WebFunction.LogFileFunction.LogType.INFOR, _
+                                   WebFunction.LogFileFunction.LogType.INFO, _
                                    "MessageBoardEntryController", _
                                    "DeleteSendMessage", _
                                    "終了")
@@ -293,7 +293,7 @@ Namespace Controllers
 
             Try
                 logAccess.WriteLog(terminalId, _
-                                   WebFunction.LogFileFunction.LogType.INFOR, _
+                                   WebFunction.LogFileFunction.LogType.INFO, _
                                    "MessageBoardEntryController", _
                                    "UpdateReadFlgByAddressId", _
                                    "開始 : SessionId = " & sessionId)
@@ -310,7 +310,7 @@ Namespace Controllers
 
             Finally
                 logAccess.WriteLog(terminalId, _
-                                   WebFunction.LogFileFunction.LogType.INFOR, _
+                                   WebFunction.LogFileFunction.LogType.INFO, _
                                    "MessageBoardEntryController", _
                                    "UpdateReadFlgByAddressId", _
                                    "終了")

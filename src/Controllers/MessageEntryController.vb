@@ -67,7 +67,7 @@ Namespace Controllers
                     End If
                 Catch ex As Exception
                     ' エラーの場合はログ書き込みを行う
-                    objMsg.WriteLog(strTerminalId, LogFileFunction.LogType.Err, "MessageEntryController", "MessageEntry", ex.ToString)
+                    objMsg.WriteLog(strTerminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "MessageEntry", ex.ToString)
                 Finally
                     If Not objMsg Is Nothing Then
                         objMsg = Nothing
@@ -202,17 +202,17 @@ Namespace Controllers
             Dim model As New CmMessageModel
 
             Try
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetRelativeDateList", "開始")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetRelativeDateList", "開始")
 
                 'モデルクラスの処理を呼び出し
                 result = model.GetRelativeDateList(terminalId, sessionId)
 
             Catch ex As Exception
 
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Err, "MessageEntryController", "GetRelativeDateList", ex.ToString)
+                logger.WriteLog(terminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "GetRelativeDateList", ex.ToString)
 
             Finally
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetRelativeDateList", "終了")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetRelativeDateList", "終了")
 
                 If Not logger Is Nothing Then
                     logger = Nothing
@@ -268,7 +268,7 @@ Namespace Controllers
             Dim model As New CmMessageModel
 
             Try
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "SetMessageStampData", "開始")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "SetMessageStampData", "開始")
 
                 'モデルクラスの処理を呼び出し
                 result = model.SetMessageStampData(terminalId, sessionId, stampId, importance, subject, bodyText, relativeDateCode, relativeDate,
@@ -276,10 +276,10 @@ Namespace Controllers
 
             Catch ex As Exception
 
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Err, "MessageEntryController", "SetMessageStampData", ex.ToString)
+                logger.WriteLog(terminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "SetMessageStampData", ex.ToString)
 
             Finally
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "SetMessageStampData", "終了")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "SetMessageStampData", "終了")
 
                 If Not logger Is Nothing Then
                     logger = Nothing
@@ -313,17 +313,17 @@ Namespace Controllers
             Dim model As New CommonModel
 
             Try
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetPost", "開始")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetPost", "開始")
 
                 'モデルクラスの処理を呼び出し
                 result = model.GetPost(terminalId, sessionId, moduleName, startRow, postClass, String.Empty, String.Empty)
 
             Catch ex As Exception
 
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Err, "MessageEntryController", "GetPost", ex.ToString)
+                logger.WriteLog(terminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "GetPost", ex.ToString)
 
             Finally
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetPost", "終了")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetPost", "終了")
 
                 If Not logger Is Nothing Then
                     logger = Nothing
@@ -370,17 +370,17 @@ Namespace Controllers
             Dim model As New CmMessageModel
 
             Try
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetPatientMedicalDataList", "開始")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetPatientMedicalDataList", "開始")
 
                 'モデルクラスの処理を呼び出し
                 result = model.GetPatientMedicalDataList(terminalId, sessionId, moduleName, startRow, patientId, startDate, endDate, activityType)
 
             Catch ex As Exception
 
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Err, "MessageEntryController", "GetPatientMedicalDataList", ex.ToString)
+                logger.WriteLog(terminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "GetPatientMedicalDataList", ex.ToString)
 
             Finally
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetPatientMedicalDataList", "終了")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetPatientMedicalDataList", "終了")
 
                 If Not logger Is Nothing Then
                     logger = Nothing
@@ -422,17 +422,17 @@ Namespace Controllers
             Dim model As New CmMessageModel
 
             Try
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetTargetMessageSendData", "開始")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetTargetMessageSendData", "開始")
 
                 'モデルクラスの処理を呼び出し
                 result = model.GetTargetMessageSendData(terminalId, sessionId, messageNo)
 
             Catch ex As Exception
 
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Err, "MessageEntryController", "GetTargetMessageSendData", ex.ToString)
+                logger.WriteLog(terminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "GetTargetMessageSendData", ex.ToString)
 
             Finally
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetTargetMessageSendData", "終了")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetTargetMessageSendData", "終了")
 
                 If Not logger Is Nothing Then
                     logger = Nothing
@@ -486,7 +486,7 @@ Namespace Controllers
             Dim model As New CmMessageModel
 
             Try
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "SetMessageSendData", "開始")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "SetMessageSendData", "開始")
 
                 'モデルクラスの処理を呼び出し
                 result = model.SetMessageSendData(terminalId, sessionId, messageNo, patientId, importance, subject, bodyText, relativeDateCode, relativeDate,
@@ -494,10 +494,10 @@ Namespace Controllers
 
             Catch ex As Exception
 
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Err, "MessageEntryController", "SetMessageSendData", ex.ToString)
+                logger.WriteLog(terminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "SetMessageSendData", ex.ToString)
 
             Finally
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "SetMessageSendData", "終了")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "SetMessageSendData", "終了")
 
                 If Not logger Is Nothing Then
                     logger = Nothing
@@ -538,17 +538,17 @@ Namespace Controllers
             Dim result As New MessageStampDataResultModel
 
             Try
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetTargetMessageStampData", "開始")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetTargetMessageStampData", "開始")
 
                 'モデルクラスの処理を呼び出し
                 result = model.GetTargetMessageStampData(terminalId, sessionId, stampId)
 
             Catch ex As Exception
 
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Err, "MessageEntryController", "GetTargetMessageStampData", ex.ToString())
+                logger.WriteLog(terminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "GetTargetMessageStampData", ex.ToString())
 
             Finally
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetTargetMessageStampData", "終了")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetTargetMessageStampData", "終了")
 
                 If Not logger Is Nothing Then
                     logger = Nothing
@@ -588,17 +588,17 @@ Namespace Controllers
             Dim model As New CmMessageModel
 
             Try
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetMessageProcessStampDataList", "開始")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetMessageProcessStampDataList", "開始")
 
                 'モデルクラスの処理を呼び出し
                 result = model.GetMessageProcessStampDataList(terminalId, sessionId, stampId)
 
             Catch ex As Exception
 
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Err, "MessageEntryController", "GetMessageProcessStampDataList", ex.ToString)
+                logger.WriteLog(terminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "GetMessageProcessStampDataList", ex.ToString)
 
             Finally
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetMessageProcessStampDataList", "終了")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetMessageProcessStampDataList", "終了")
 
                 If Not logger Is Nothing Then
                     logger = Nothing
@@ -641,17 +641,17 @@ Namespace Controllers
             Dim iRet As Integer
 
             Try
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "UpdateReplyFlg", "開始")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "UpdateReplyFlg", "開始")
 
                 '処理件数を取得
                 iRet = model.UpdateReplyFlg(terminalId, sessionId, messageNo, replyFlg)
 
             Catch ex As Exception
 
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Err, "MessageEntryController", "UpdateReplyFlg", ex.ToString)
+                logger.WriteLog(terminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "UpdateReplyFlg", ex.ToString)
 
             Finally
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "UpdateReplyFlg", "終了")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "UpdateReplyFlg", "終了")
 
                 If Not logger Is Nothing Then
                     logger = Nothing
@@ -688,17 +688,17 @@ Namespace Controllers
             Dim iRet As Integer
 
             Try
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "UpdateForwardFlg", "開始")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "UpdateForwardFlg", "開始")
 
                 '処理件数を取得
                 iRet = model.UpdateForwardFlg(terminalId, sessionId, messageNo, forwardFlg, forwardSrcNo)
 
             Catch ex As Exception
 
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Err, "MessageEntryController", "UpdateForwardFlg", ex.ToString)
+                logger.WriteLog(terminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "UpdateForwardFlg", ex.ToString)
 
             Finally
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "UpdateForwardFlg", "終了")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "UpdateForwardFlg", "終了")
 
                 If Not logger Is Nothing Then
                     logger = Nothing
@@ -733,17 +733,17 @@ Namespace Controllers
             Dim result As List(Of MessageProcessDataResultModel)
 
             Try
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetMessageProcessDataList", "開始")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetMessageProcessDataList", "開始")
 
                 '処理件数を取得
                 result = model.GetMessageProcessDataList(terminalId, sessionId, messageNo)
 
             Catch ex As Exception
 
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Err, "MessageEntryController", "GetMessageProcessDataList", ex.ToString)
+                logger.WriteLog(terminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "GetMessageProcessDataList", ex.ToString)
 
             Finally
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetMessageProcessDataList", "終了")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetMessageProcessDataList", "終了")
 
                 If Not logger Is Nothing Then
                     logger = Nothing
@@ -785,17 +785,17 @@ Namespace Controllers
             Dim model As New CmMessageModel
 
             Try
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetTargetWkMessageData", "開始")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetTargetWkMessageData", "開始")
 
                 'モデルクラスの処理を呼び出し
                 result = model.GetTargetWkMessageData(terminalId, sessionId, messageNo)
 
             Catch ex As Exception
 
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Err, "MessageEntryController", "GetTargetWkMessageData", ex.ToString)
+                logger.WriteLog(terminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "GetTargetWkMessageData", ex.ToString)
 
             Finally
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetTargetWkMessageData", "終了")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetTargetWkMessageData", "終了")
 
                 If Not logger Is Nothing Then
                     logger = Nothing
@@ -850,7 +850,7 @@ Namespace Controllers
             Dim model As New CmMessageModel
 
             Try
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "SetMessageSendData", "開始")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "SetMessageSendData", "開始")
 
                 'モデルクラスの処理を呼び出し
                 result = model.SetWkMessageSendData(terminalId, sessionId, messageNo, patientId, importance, subject, bodyText, relativeDateCode, relativeDate,
@@ -858,10 +858,10 @@ Namespace Controllers
 
             Catch ex As Exception
 
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Err, "MessageEntryController", "SetMessageSendData", ex.ToString)
+                logger.WriteLog(terminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "SetMessageSendData", ex.ToString)
 
             Finally
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "SetMessageSendData", "終了")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "SetMessageSendData", "終了")
 
                 If Not logger Is Nothing Then
                     logger = Nothing
@@ -902,16 +902,16 @@ Namespace Controllers
             Dim model As New CmMessageModel
 
             Try
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "DeleteWkMessageSendData", "開始")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "DeleteWkMessageSendData", "開始")
 
                 result = model.DeleteWkMessageSendData(terminalId, sessionId, messageNo)
 
             Catch ex As Exception
 
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Err, "MessageEntryController", "DeleteWkMessageSendData", ex.ToString)
+                logger.WriteLog(terminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "DeleteWkMessageSendData", ex.ToString)
 
             Finally
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "DeleteWkMessageSendData", "終了")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "DeleteWkMessageSendData", "終了")
 
                 If Not logger Is Nothing Then
                     logger = Nothing
@@ -953,17 +953,17 @@ Namespace Controllers
             Dim model As New CmMessageModel
 
             Try
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetTargetMessageSendData", "開始")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetTargetMessageSendData", "開始")
 
                 'モデルクラスの処理を呼び出し
                 result = model.GetTargetMessageData(terminalId, sessionId, messageNo)
 
             Catch ex As Exception
 
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Err, "MessageEntryController", "GetTargetMessageSendData", ex.ToString)
+                logger.WriteLog(terminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "GetTargetMessageSendData", ex.ToString)
 
             Finally
-                logger.WriteLog(terminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetTargetMessageSendData", "終了")
+                logger.WriteLog(terminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetTargetMessageSendData", "終了")
 
                 If Not logger Is Nothing Then
                     logger = Nothing
@@ -990,15 +990,15 @@ Namespace Controllers
             Dim model As New CmMessageModel
 
             Try
-                logger.WriteLog(piTerminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetDocInfoExternal", "開始")
+                logger.WriteLog(piTerminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetDocInfoExternal", "開始")
 
                 result = model.GetDocInfoExternal(piTerminalId, piSessionId, piModuleName, piDocNo)
 
             Catch ex As Exception
-                logger.WriteLog(piTerminalId, LogFileFunction.LogType.Err, "MessageEntryController", "GetDocInfoExternal", ex.ToString)
+                logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "GetDocInfoExternal", ex.ToString)
 
             Finally
-                logger.WriteLog(piTerminalId, LogFileFunction.LogType.Trc, "MessageEntryController", "GetDocInfoExternal", "終了")
+                logger.WriteLog(piTerminalId, LogFileFunction.LogType.TRACE, "MessageEntryController", "GetDocInfoExternal", "終了")
 
                 If Not logger Is Nothing Then
                     logger = Nothing

@@ -26,8 +26,8 @@ Public Class MessageFunction
         Dim info As New MessageInfo With {.SubId = subId, .MsgId = msgId}
         If fields Is Nothing Then
             info.Message = detail
-            info.Icon = MessageInfo.IconType.ICON_ERROR
-            info.MessageType = MessageInfo.MsgType.ERR
+            info.Icon = MessageInfo.IconType.Error
+            info.MessageType = MessageInfo.MsgType.Error
             info.BottonCaption(0) = "OK"
         Else
             ' Message, FontSize, FontColor, Icon, MessageType, BottonFocus, captions 1 to 3

@@ -3,33 +3,22 @@ Public Class MessageInfo
 
     Public Enum FontSizeType
         Normal = 0
-        Nomal = 0
-        FONTSIZE_DEFAULT = 0
-        FONT_SIZE_TYPE_NORMAL = 0
         Small = 1
     End Enum
 
     Public Enum FontColorType
-        Normal = 0
-        [Default] = 0
         Black = 0
-        FONT_COLOR_TYPE_NORMAL = 0
     End Enum
 
     Public Enum IconType
         None = 0
-        NON = 0
-        INFO_ICON = 1
-        Error_ = 2
-        ICON_ERROR = 2
+        Info = 1
+        [Error] = 2
     End Enum
 
     Public Enum MsgType
-        Result = 0
-        MsgType_Modal = 0
-        KENSE = 0
-        BTN_OK = 0
-        ERR = 1
+        Normal = 0
+        [Error] = 1
     End Enum
 
     Public Property SubId() As String = String.Empty

@@ -70,11 +70,11 @@ Partial Public Class CommonModel
                 .ErrMsgInfo.MsgId = String.Empty
                 .ErrMsgInfo.Message = String.Empty
                 .ErrMsgInfo.FontSize = MessageInfo.FontSizeType.Normal
-                .ErrMsgInfo.FontColor = MessageInfo.FontColorType.Normal
-                .ErrMsgInfo.Icon = MessageInfo.IconType.NON
+                .ErrMsgInfo.FontColor = MessageInfo.FontColorType.Black
+                .ErrMsgInfo.Icon = MessageInfo.IconType.None
                 .ErrMsgInfo.BottonCount = 1
                 .ErrMsgInfo.BottonCaption = New String() {"OK"}
-                .ErrMsgInfo.MessageType = MessageInfo.MsgType.KENSE
+                .ErrMsgInfo.MessageType = MessageInfo.MsgType.Normal
                 .ErrMsgInfo.BottonFocus = 1
             End With
 
@@ -302,11 +302,11 @@ Partial Public Class CommonModel
                 .ErrMsgInfo.MsgId = String.Empty
                 .ErrMsgInfo.Message = String.Empty
                 .ErrMsgInfo.FontSize = MessageInfo.FontSizeType.Normal
-                .ErrMsgInfo.FontColor = MessageInfo.FontColorType.Normal
-                .ErrMsgInfo.Icon = MessageInfo.IconType.NON
+                .ErrMsgInfo.FontColor = MessageInfo.FontColorType.Black
+                .ErrMsgInfo.Icon = MessageInfo.IconType.None
                 .ErrMsgInfo.BottonCount = 1
                 .ErrMsgInfo.BottonCaption = New String() {"OK"}
-                .ErrMsgInfo.MessageType = MessageInfo.MsgType.KENSE
+                .ErrMsgInfo.MessageType = MessageInfo.MsgType.Normal
                 .ErrMsgInfo.BottonFocus = 1
             End With
 

@@ -274,17 +274,17 @@ Partial Public Class CommonModel
                     .MsgId = String.Empty
                     .Message = String.Empty
                     'フォントサイズ(指定なし)
-                    .FontSize = WebFunction.MessageInfo.FontSizeType.FONTSIZE_DEFAULT
+                    .FontSize = WebFunction.MessageInfo.FontSizeType.Normal
                     'フォントカラー(黒)
-                    .FontColor = WebFunction.MessageInfo.FontColorType.BLACK
+                    .FontColor = WebFunction.MessageInfo.FontColorType.Black
                     'アイコン(情報アイコン)
-                    .Icon = WebFunction.MessageInfo.IconType.INFO_ICON
+                    .Icon = WebFunction.MessageInfo.IconType.Info
                     'ボタン数(1個)
                     .BottonCount = 1
                     ReDim .BottonCaption(0)
                     .BottonCaption(0) = "OK"
                     'メッセージタイプ(モーダルタイプ)
-                    .MessageType = WebFunction.MessageInfo.MsgType.MsgType_Modal
+                    .MessageType = WebFunction.MessageInfo.MsgType.Normal
                     'フォーカスボタン(1番目のボタン)
                     .BottonFocus = 1
                 End With

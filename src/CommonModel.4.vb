@@ -565,10 +565,10 @@ exit_procedure:
             errMsg.ErrMsgInfo.SubId = "WebFunction"
             errMsg.ErrMsgInfo.MsgId = 99
             errMsg.ErrMsgInfo.Message = ex.Message + ex.ToString()
-            errMsg.ErrMsgInfo.MessageType = WebFunction.MessageInfo.MsgType.ERR 'エラー
+            errMsg.ErrMsgInfo.MessageType = WebFunction.MessageInfo.MsgType.Error 'エラー
             errMsg.ErrMsgInfo.FontSize = WebFunction.MessageInfo.FontSizeType.Small
             errMsg.ErrMsgInfo.FontColor = WebFunction.MessageInfo.FontColorType.Black '黒
-            errMsg.ErrMsgInfo.Icon = WebFunction.MessageInfo.IconType.Error_ 'エラー
+            errMsg.ErrMsgInfo.Icon = WebFunction.MessageInfo.IconType.Error 'エラー
             errMsg.ErrMsgInfo.BottonCount = 1 'ボタン数（OKボタンのみ）
             errMsg.ErrMsgInfo.BottonCaption(0) = "OK"
         Finally

@@ -237,11 +237,11 @@ Partial Public Class CommonModel
             clsModel.ErrMsgInfo.SubId = "WebFunction"
             clsModel.ErrMsgInfo.MsgId = WebFunction.Constants.MessageId.ERROR_FUNCTION
             clsModel.ErrMsgInfo.Message = ex.Message + ex.ToString()
-            clsModel.ErrMsgInfo.MessageType = MessageInfo.MsgType.BTN_OK
+            clsModel.ErrMsgInfo.MessageType = MessageInfo.MsgType.Normal
 
-            clsModel.ErrMsgInfo.FontSize = MessageInfo.FontSizeType.FONT_SIZE_TYPE_NORMAL
-            clsModel.ErrMsgInfo.FontColor = MessageInfo.FontColorType.FONT_COLOR_TYPE_NORMAL
-            clsModel.ErrMsgInfo.Icon = MessageInfo.IconType.ICON_ERROR
+            clsModel.ErrMsgInfo.FontSize = MessageInfo.FontSizeType.Normal
+            clsModel.ErrMsgInfo.FontColor = MessageInfo.FontColorType.Black
+            clsModel.ErrMsgInfo.Icon = MessageInfo.IconType.Error
 
             clsModel.ErrMsgInfo.BottonCount = 1
             clsModel.ErrMsgInfo.BottonCaption(0) = "OK"

@@ -97,8 +97,8 @@ Partial Public Class CommonModel
             .SubId = String.Empty
             .MsgId = String.Empty
             .Message = String.Empty
-            .FontSize = MessageInfo.FontSizeType.Nomal
-            .FontColor = MessageInfo.FontColorType.Default
+            .FontSize = MessageInfo.FontSizeType.Normal
+            .FontColor = MessageInfo.FontColorType.Black
             .Icon = MessageInfo.IconType.None
             ' BottonCount and BottonFocus are 1 while the only caption sits at index 0; keep the
             ' three in step when changing the buttons.
@@ -106,7 +106,7 @@ Partial Public Class CommonModel
             ReDim .BottonCaption(0)
             .BottonCaption(0) = "OK"
             .BottonFocus = 1
-            .MessageType = MessageInfo.MsgType.Result
+            .MessageType = MessageInfo.MsgType.Normal
         End With
 
         '   キャッシュオブジェクト
@@ -178,8 +178,8 @@ Partial Public Class CommonModel
                 With .ErrMsgInfo
                     .MsgId = String.Empty                   'メッセージID
                     .Message = String.Empty                 '1行目のメッセージ
-                    .FontSize = MessageInfo.FontSizeType.Nomal   'フォントサイズ
-                    .FontColor = MessageInfo.FontColorType.Default   'フォントカラー
+                    .FontSize = MessageInfo.FontSizeType.Normal   'フォントサイズ
+                    .FontColor = MessageInfo.FontColorType.Black   'フォントカラー
                     .Icon = MessageInfo.IconType.None             'アイコン指定
                     .BottonCount = 1                        'ボタン（ボタンキャプション）数
 
@@ -188,7 +188,7 @@ Partial Public Class CommonModel
                     .BottonCaption(0) = "OK"                '0 index目のボタンキャプション
 
                     .BottonFocus = 1                        'デフォルトフォーカス位置
-                    .MessageType = MessageInfo.MsgType.Result    'メッセージ区分
+                    .MessageType = MessageInfo.MsgType.Normal    'メッセージ区分
                 End With
             End With
         End With

@@ -2,7 +2,6 @@ Imports Microsoft.VisualBasic
 Imports System
 Imports System.Collections.Generic
 Imports System.Linq
-Imports System.Runtime.InteropServices
 Imports System.Web
 
 
@@ -390,7 +389,6 @@ Partial Public Class CmMessageModel
         End If
         Try
             'Instance generation
-            Dim clsid As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
             objList = New CacheActiveX.Syslist
             'Extraction condition
             objList.Add(dispMode.ToString())

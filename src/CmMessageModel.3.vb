@@ -1,6 +1,5 @@
 Imports System
 Imports System.Collections.Generic
-Imports System.Runtime.InteropServices
 
 Imports WebFunction
 

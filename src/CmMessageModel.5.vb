@@ -302,7 +302,6 @@ Partial Public Class CmMessageModel
         Try
 
             ' Each parameter list in this file is a new CacheActiveX.Syslist.
-            Dim paramSysList As New Guid("{61877501-F23B-41B3-AC08-0BC10CDF6707}")
             dispModelParam = New CacheActiveX.Syslist
             ' Syslist entries are positional, so keep this order. The sixth entry is the Integer
             ' 0, not a string.
@@ -316,7 +315,6 @@ Partial Public Class CmMessageModel
             dispModelParam.Add(sortId)
             dispModelParam.Add(sortType.ToString())
 
-            Dim paramSysList1 As New Guid("{61877501-F23B-41B3-AC08-0BC10CDF6707}")
             dispModelParam1 = New CacheActiveX.Syslist
             ' This list has a different layout from dispModelParam: a fixed "1" sits third and
             ' dispDeleted moves to fourth. The two lists are not interchangeable.
@@ -597,7 +595,6 @@ Partial Public Class CmMessageModel
         Try
 
             '日付系は、検索実行日と患者選択日まで遡れる日数を元に、検索前に算出＞Cache処理へ渡す形
-            Dim paramSysList As New Guid("{61877501-F23B-41B3-AC08-0BC10CDF6707}")
             dispModelParam = New CacheActiveX.Syslist
             dispModelParam.Add(patientId)
             dispModelParam.Add(startDate.ToString())

@@ -1,4 +1,3 @@
-Imports System.Runtime.InteropServices
 
 
 Partial Public Class CmMessageModel
@@ -27,7 +26,6 @@ Partial Public Class CmMessageModel
             If Not cache.ConnectCache(sessionId, terminalId, True) = True Then Exit Try
 
             'クラスファクトリオブジェクト生成
-            Dim CacheSysListClsId As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
             cacheSyslist = New CacheActiveX.Syslist
             ' Parameters go to the server in the order given. An empty paraList sends an empty
             ' list.

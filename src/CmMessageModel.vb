@@ -1,5 +1,4 @@
 Option Explicit On
-Imports System.Runtime.InteropServices
 Imports WebFunction
 
 Partial Public Class CmMessageModel
@@ -42,7 +41,6 @@ Partial Public Class CmMessageModel
 				factory.ReleaseObject(ins)
 			End If
 
-			Dim ClassGUID As Guid = New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
 			' Each field's position comes from the order of the Add calls: 18 entries,
 			' numbered in the trailing comments. Inserting, removing or reordering a call
 			' shifts every later field.
@@ -122,7 +120,6 @@ Partial Public Class CmMessageModel
 
 			' As in SetMessageSendData, the list is a Syslist. Here it holds five
 			' positional entries in the commented order.
-			Dim ClassGUID As Guid = New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
 			objSyslist = New CacheActiveX.Syslist
 			objSyslist.Add(messageNo)			                    '01.メッセージ管理番号
 			' Entries are added as text, so integer arguments are converted with ToString.
@@ -179,7 +176,6 @@ Partial Public Class CmMessageModel
 		Try
 			factory.Factory.TransactionStart()
 
-			Dim ClassGUID As Guid = New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
 			' This list holds six positional entries, and the order of the Add calls fixes
 			' each field's position.
 			objSyslist = New CacheActiveX.Syslist

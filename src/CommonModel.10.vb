@@ -104,7 +104,6 @@ Partial Public Class CommonModel
 
             ' The argument list is a CacheActiveX.Syslist. The back end reads its entries by position, so the order
             ' of the Add calls is part of the contract.
-            Dim wkGuid As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
             wkSysList = New CacheActiveX.Syslist
 
             ' Order: patient, order number, order type, enforced date, modality, GoGlobal
@@ -208,7 +207,6 @@ Partial Public Class CommonModel
             End If
 
             '患者IDクラス
-            Dim guid As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
             sys = New CacheActiveX.Syslist
             sys.Add(patientId)
             ' The patient ID is the only Syslist entry.
@@ -273,7 +271,6 @@ Partial Public Class CommonModel
                 Exit Try
             End If
 
-            Dim guid As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
             ' 書式変換したデータを配列に格納する。
             sc = New CacheActiveX.Syslist
             ' Sixteen fields, read by position on the back end: device, terminal, IP, user,
@@ -540,7 +537,6 @@ Partial Public Class CommonModel
 
 
             '**************************Syslist作成**************************
-            Dim wkGuid As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
             ' Order: date, time, patient ID.
             list = New CacheActiveX.Syslist
             list.Add(piDate)

@@ -1,6 +1,5 @@
 Imports System.Data.SqlClient
 Imports CacheActiveX
-Imports System.Runtime.InteropServices
 Imports WebFunction
 
 Partial Public Class CommonModel

@@ -280,7 +280,6 @@ Partial Public Class CommonModel
         Dim _retList As List(Of ClassCalendarInfo) = New List(Of ClassCalendarInfo)
         Dim _retSys As CacheActiveX.Syslist
 
-        Dim guid As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
         _syslist = New CacheActiveX.Syslist
 
         Dim _cacheControl As New WebFunction.CacheFunction
@@ -299,7 +298,6 @@ Partial Public Class CommonModel
             _cacheControl.ReleaseObject(_syslist)
             Return _retList
         End If
-        Dim guid2 As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
         _retSys = New CacheActiveX.Syslist
 
         Try
@@ -375,7 +373,6 @@ Partial Public Class CommonModel
                 Exit Try
             End If
 
-            Dim guid As New Guid("61877501-F23B-41B3-AC08-0BC10CDF6707")
             _paramList = New CacheActiveX.Syslist
 
             ' The parameter list is positional: post code first, base date second.

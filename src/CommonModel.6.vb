@@ -1,6 +1,5 @@
 Imports CacheActiveX
 Imports System
-Imports System.Runtime.InteropServices
 
 Imports WebFunction
 

@@ -35,7 +35,7 @@ Namespace Controllers
                 ViewData("Qdata") = strQdata
 
                 ' デバイスタイプ
-                Dim DeviceType As String = CStr(1)
+                Dim DeviceType As String = CMModeType.WebCm
                 Dim comModel As CommonModel
                 Dim retHashTable As System.Collections.Hashtable
 
@@ -58,10 +58,10 @@ Namespace Controllers
                         retHashTable = Nothing
                     End If
                 End If
-                ' DeviceType is a String compared with numbers, so VB converts it numerically. "4"
-                ' matches 4, and a non-numeric value throws.
-                If (DeviceType = 4 OrElse _
-                    DeviceType = 6) Then
+                ' DeviceType is a String compared with CMModeType values, so VB converts it
+                ' numerically. "4" matches smp, and a non-numeric value throws.
+                If (DeviceType = CMModeType.smp OrElse _
+                    DeviceType = CMModeType.imp) Then
                     ViewData("MobileMode") = 1
                 Else
                     ViewData("MobileMode") = 0

@@ -26,7 +26,7 @@ Namespace Controllers
                 ViewData("Qdata") = getData 'クエリ値
                 'クエリ文字列をハッシュテーブルに格納
                 Dim htQueryString As Hashtable = New Hashtable
-                Dim piDeviceType As String = 1
+                Dim piDeviceType As String = CMModeType.WebCm
                 If getData <> "" Then
                     'クエリー文字列の中に端末IDがあった場合SessionIdとセットで返す。
                     Dim piModel As CommonModel = New CommonModel
@@ -43,7 +43,7 @@ Namespace Controllers
                     htQueryString = Nothing
                 End If
                 'モバイル画面レイアウト設定の場合
-                If piDeviceType = 4 OrElse piDeviceType = 6 Then
+                If piDeviceType = CMModeType.smp OrElse piDeviceType = CMModeType.imp Then
                     ViewData("MobileMode") = 1
                 Else
                     ViewData("MobileMode") = 0

@@ -1,9 +1,9 @@
 ''' <summary>
 ''' The staff, master, printing, upload, stamp, viewer, log and Flutter jobs of CommonController.
 ''' Writes use rows of this class's own (orders O0001 to O0004, patient P0001's photos and P0002's photo, stamps of
-''' user U0001, Flutter keys "part2-…").
+''' user U0001, Flutter keys "services-…").
 ''' </summary>
-Public Class CommonPart2Tests
+Public Class CommonServicesTests
 
     Private Const NotSignedIn As String = "LoginSId=S9999&TerminalId=T0001&UserId=U0001"
 
@@ -71,11 +71,11 @@ Public Class CommonPart2Tests
 
     <Fact>
     Public Sub MakeMyProfileDispItemMakesTheItems()
-        Dim made As ResultModel = Data(Make(Of CommonController).MakeMyProfileDispItem("S0001", "T0001", "Test", "U0001", "part2", "20240101", "1", {"Name", "Post"}))
+        Dim made As ResultModel = Data(Make(Of CommonController).MakeMyProfileDispItem("S0001", "T0001", "Test", "U0001", "services", "20240101", "1", {"Name", "Post"}))
         Assert.Equal("2", made.Result)
-        Assert.Equal({"氏名", "所属"}, Rows("MyProfileDispItem", "U0001", "part2", "1").Select(Function(r) r(6)))
+        Assert.Equal({"氏名", "所属"}, Rows("MyProfileDispItem", "U0001", "services", "1").Select(Function(r) r(6)))
 
-        Dim refused As ResultModel = Data(Make(Of CommonController).MakeMyProfileDispItem("S0001", "T0001", "Test", "U0001", "part2", "20240101", "1", {"NoSuchItem"}))
+        Dim refused As ResultModel = Data(Make(Of CommonController).MakeMyProfileDispItem("S0001", "T0001", "Test", "U0001", "services", "20240101", "1", {"NoSuchItem"}))
         Assert.Equal("0", refused.Result)
         Assert.Equal(99, refused.MessageInfo.ErrorHandle)
     End Sub
@@ -88,8 +88,8 @@ Public Class CommonPart2Tests
 
     <Fact>
     Public Sub SaveTpPrintCommonJnlJournalsThePrint()
-        Assert.Equal(1, Data(Make(Of CommonController).SaveTpPrintCommonJnl("S0001", "T0001", "1", "U0001", "", "141", "part2-key", "p=1")))
-        Assert.Equal("p=1", Rows("PrintJnl", CacheActiveX.Store.AnyValue, "141", "part2-key").Single()(5))
+        Assert.Equal(1, Data(Make(Of CommonController).SaveTpPrintCommonJnl("S0001", "T0001", "1", "U0001", "", "141", "services-key", "p=1")))
+        Assert.Equal("p=1", Rows("PrintJnl", CacheActiveX.Store.AnyValue, "141", "services-key").Single()(5))
     End Sub
 
     <Fact>
@@ -109,8 +109,8 @@ Public Class CommonPart2Tests
 
     <Fact>
     Public Sub UpdateOrderPrintFlgMarksTheOrder()
-        Assert.Equal(1, Data(Make(Of CommonController).UpdateOrderPrintFlg("S0001", "T0001", "Test", "U0001", "O0001", "141", "part2")))
-        Assert.Contains(Rows("OrderPrint", "O0001", "141"), Function(r) r(4) = "part2")
+        Assert.Equal(1, Data(Make(Of CommonController).UpdateOrderPrintFlg("S0001", "T0001", "Test", "U0001", "O0001", "141", "services")))
+        Assert.Contains(Rows("OrderPrint", "O0001", "141"), Function(r) r(4) = "services")
     End Sub
 
     <Fact>
@@ -197,29 +197,29 @@ Public Class CommonPart2Tests
 
     <Fact>
     Public Sub WritePerformanceLogGivesTheNewId()
-        Dim id As Integer = Data(Make(Of CommonController).WritePerformanceLog("PC-part2", "10.0.0.2", "CmMessageEntry", "3"))
-        Assert.Equal({"3", "PC-part2", "10.0.0.2", "CmMessageEntry"}, Rows("PerformanceLog", CStr(id)).Single().Skip(1).Take(4))
+        Dim id As Integer = Data(Make(Of CommonController).WritePerformanceLog("PC-services", "10.0.0.2", "CmMessageEntry", "3"))
+        Assert.Equal({"3", "PC-services", "10.0.0.2", "CmMessageEntry"}, Rows("PerformanceLog", CStr(id)).Single().Skip(1).Take(4))
     End Sub
 
     <Fact>
     Public Sub WriteAccessLogStoresTheAccess()
-        Dim para As String = "{""DeviceType"":""1"",""TerminalId"":""T0001"",""UserID"":""U0001"",""PatientId"":""P0001"",""FuncCode"":""part2""}"
+        Dim para As String = "{""DeviceType"":""1"",""TerminalId"":""T0001"",""UserID"":""U0001"",""PatientId"":""P0001"",""FuncCode"":""services""}"
         Dim written As ResultModel = Data(Make(Of CommonController).WriteAccessLog("S0001", "T0001", "Test", para))
         Assert.Equal("0", written.Result)
-        Dim row As String() = Rows("AccessLog").Single(Function(r) r(10) = "part2")
+        Dim row As String() = Rows("AccessLog").Single(Function(r) r(10) = "services")
         Assert.Equal({"S0001", "Test", "1", "T0001", "", "U0001", "", "P0001"}, row.Skip(1).Take(8))
     End Sub
 
     <Fact>
     Public Sub FlutterCommonDataIsReadBack()
-        Assert.Equal(1, Data(Make(Of CommonController).SetFlutterCommonData("S0001", "T0001", New List(Of String) From {"part2-common", "a", "b", "c", "d"})))
-        Assert.Equal({"a", "b", "c", "d"}, Data(Make(Of CommonController).GetFlutterCommonData("S0001", "T0001", New List(Of String) From {"part2-common"})))
+        Assert.Equal(1, Data(Make(Of CommonController).SetFlutterCommonData("S0001", "T0001", New List(Of String) From {"services-common", "a", "b", "c", "d"})))
+        Assert.Equal({"a", "b", "c", "d"}, Data(Make(Of CommonController).GetFlutterCommonData("S0001", "T0001", New List(Of String) From {"services-common"})))
     End Sub
 
     <Fact>
     Public Sub FlutterMapDataIsReadBack()
-        Assert.Equal(1, Data(Make(Of CommonController).setFlutterMapData("S0001", "T0001", "part2-map", "v1")))
-        Assert.Equal("v1", Data(Make(Of CommonController).GetFlutterMapData("S0001", "T0001", "part2-map")))
+        Assert.Equal(1, Data(Make(Of CommonController).setFlutterMapData("S0001", "T0001", "services-map", "v1")))
+        Assert.Equal("v1", Data(Make(Of CommonController).GetFlutterMapData("S0001", "T0001", "services-map")))
     End Sub
 
     <Fact>

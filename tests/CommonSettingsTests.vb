@@ -1,8 +1,8 @@
 ''' <summary>
-''' The common jobs of CommonController, part 1: menus, layouts, settings, dates, usage history,
+''' The common jobs of CommonController that serve the screens: menus, layouts, settings, dates, usage history,
 ''' patients, patient locks and authentication.
 ''' </summary>
-Public Class CommonPart1Tests
+Public Class CommonSettingsTests
 
     ''' <summary>The seeded second session S0002 of user U0002 at terminal T0002.</summary>
     Private Const SignedOut As String = "LoginSId=S9999&TerminalId=T0001&UserId=U0001&DeviceType=1"
@@ -39,16 +39,16 @@ Public Class CommonPart1Tests
 
     <Fact>
     Public Sub SaveFormLayoutIsReadBackByGetFormLayout()
-        Assert.Equal(1, Data(Common().SaveFormLayout("T0001", "S0001", "Part1Form", 10, 20, 300, 400, 2, "split=1")))
-        Dim form As FormLayoutResultModel = Data(Common().GetFormLayout("T0001", "S0001", "Part1Form"))
+        Assert.Equal(1, Data(Common().SaveFormLayout("T0001", "S0001", "SettingsForm", 10, 20, 300, 400, 2, "split=1")))
+        Dim form As FormLayoutResultModel = Data(Common().GetFormLayout("T0001", "S0001", "SettingsForm"))
         Assert.Equal({10, 20, 300, 400, 2}, {form.TopLocation, form.LeftLocation, form.HeightSize, form.WidthSize, form.FormState})
         Assert.Equal("split=1", form.OtherInfo)
     End Sub
 
     <Fact>
     Public Sub SaveScreenLayoutIsReadBackByGetScreenLayout()
-        Assert.Equal(1, Data(Common().SaveScreenLayout("T0001", "S0001", "Part1Screen", "1", "Grid", "一覧", "grdList", 5, 6, 70, 80, 1, "cols=3")))
-        Dim layout As LayoutResultModel = Data(Common().GetScreenLayout("T0001", "S0001", "Part1Screen", "1", "Grid", "grdList"))
+        Assert.Equal(1, Data(Common().SaveScreenLayout("T0001", "S0001", "SettingsScreen", "1", "Grid", "一覧", "grdList", 5, 6, 70, 80, 1, "cols=3")))
+        Dim layout As LayoutResultModel = Data(Common().GetScreenLayout("T0001", "S0001", "SettingsScreen", "1", "Grid", "grdList"))
         Assert.Equal("一覧", layout.LayoutName)
         Assert.Equal({5, 6, 70, 80, 1}, {layout.TopLocation, layout.LeftLocation, layout.HeightSize, layout.WidthSize, layout.WindowStatus})
         Assert.Equal("cols=3", layout.OtherInfo)
@@ -56,13 +56,13 @@ Public Class CommonPart1Tests
 
     <Fact>
     Public Sub SaveScreenLayoutListStoresEachItem()
-        Dim items As String = "[{""programId"":""Part1List"",""admitClass"":""0"",""layoutCode"":""Pane"",""layoutName"":""左"",""ctrl"":""left"",""topLocation"":""1"",""leftLocation"":""2"",""height"":""3"",""width"":""4"",""windowStatus"":""0"",""otherInfo"":""""}," &
-                              "{""programId"":""Part1List"",""admitClass"":""0"",""layoutCode"":""Pane"",""layoutName"":""右"",""ctrl"":""right"",""topLocation"":""1"",""leftLocation"":""50"",""height"":""3"",""width"":""4"",""windowStatus"":""1"",""otherInfo"":""x""}]"
-        Assert.Equal(1, Data(Common().SaveScreenLayoutList("T0001", "S0001", "Part1List", items)))
-        Dim right As LayoutResultModel = Data(Common().GetScreenLayout("T0001", "S0001", "Part1List", "0", "Pane", "right"))
+        Dim items As String = "[{""programId"":""SettingsList"",""admitClass"":""0"",""layoutCode"":""Pane"",""layoutName"":""左"",""ctrl"":""left"",""topLocation"":""1"",""leftLocation"":""2"",""height"":""3"",""width"":""4"",""windowStatus"":""0"",""otherInfo"":""""}," &
+                              "{""programId"":""SettingsList"",""admitClass"":""0"",""layoutCode"":""Pane"",""layoutName"":""右"",""ctrl"":""right"",""topLocation"":""1"",""leftLocation"":""50"",""height"":""3"",""width"":""4"",""windowStatus"":""1"",""otherInfo"":""x""}]"
+        Assert.Equal(1, Data(Common().SaveScreenLayoutList("T0001", "S0001", "SettingsList", items)))
+        Dim right As LayoutResultModel = Data(Common().GetScreenLayout("T0001", "S0001", "SettingsList", "0", "Pane", "right"))
         Assert.Equal("右", right.LayoutName)
         Assert.Equal(50, right.LeftLocation)
-        Assert.Equal("左", Data(Common().GetScreenLayout("T0001", "S0001", "Part1List", "0", "Pane", "left")).LayoutName)
+        Assert.Equal("左", Data(Common().GetScreenLayout("T0001", "S0001", "SettingsList", "0", "Pane", "left")).LayoutName)
     End Sub
 
     <Fact>
@@ -157,15 +157,15 @@ Public Class CommonPart1Tests
         ' takes the plain one (the last used first, any patient).
         For Each use In {"ORD O001 P0001", "ORD O001 P0001", "ORD O001 P0001", "ORD O002 P0001", "ORD O002 P0002", "DIS D001 P0001", "DIS D002 P0001"}
             Dim part As String() = use.Split(" "c)
-            Assert.Equal(1, Data(Common().WriteUsageHistory("T0001", "S0001", "Test", "U0001", part(0), "Part1", part(1), part(2), "010", "1")))
+            Assert.Equal(1, Data(Common().WriteUsageHistory("T0001", "S0001", "Test", "U0001", part(0), "Settings", part(1), part(2), "010", "1")))
         Next
 
-        Dim frequent As List(Of UsageHistoryResultModel) = Data(Common().SearchUsageHistory("T0001", "S0001", "Test", 1, "U0001", "ORD", "Part1", 0, "", Nothing, ""))
+        Dim frequent As List(Of UsageHistoryResultModel) = Data(Common().SearchUsageHistory("T0001", "S0001", "Test", 1, "U0001", "ORD", "Settings", 0, "", Nothing, ""))
         Assert.Equal({"O002", "O001"}, frequent.Select(Function(item) item.ItemCode))
         Assert.Equal("血液検査", frequent(1).ItemName)
         Assert.Equal(2, frequent(1).RowCount)
 
-        Dim plain As List(Of UsageHistoryResultModel) = Data(Common().SearchUsageHistory("T0001", "S0001", "Test", 1, "U0001", "DIS", "Part1", 20000101, "", Nothing, "P0002"))
+        Dim plain As List(Of UsageHistoryResultModel) = Data(Common().SearchUsageHistory("T0001", "S0001", "Test", 1, "U0001", "DIS", "Settings", 20000101, "", Nothing, "P0002"))
         Assert.Equal({"D002", "D001"}, plain.Select(Function(item) item.ItemCode))
         Assert.Equal("高血圧症", plain(1).ItemName)
     End Sub
@@ -220,8 +220,8 @@ Public Class CommonPart1Tests
 
     <Fact>
     Public Sub LockPatientDataRefusesASecondTerminal()
-        Dim first As String() = {"S0001", "Test", "T0001", "F9", "Part1", "P0001", ""}
-        Dim second As String() = {"S0002", "Test", "T0002", "F9", "Part1", "P0001", ""}
+        Dim first As String() = {"S0001", "Test", "T0001", "F9", "Settings", "P0001", ""}
+        Dim second As String() = {"S0002", "Test", "T0002", "F9", "Settings", "P0001", ""}
         Assert.Equal("1", Data(Common().LockPatientData(first)))
         Dim refused As String() = CStr(Data(Common(SecondTerminal).LockPatientData(second))).Split(ControlChars.Tab)
         Assert.Equal({"0", "U0001", "山田 太郎", "T0001"}, refused.Take(4))
@@ -234,15 +234,15 @@ Public Class CommonPart1Tests
 
     <Fact>
     Public Sub LockMultiPatientDataLocksAllOrNone()
-        Dim first As String() = {"S0001", "Test", "T0001", "F9", "Part1Multi"}
-        Dim second As String() = {"S0002", "Test", "T0002", "F9", "Part1Multi"}
+        Dim first As String() = {"S0001", "Test", "T0001", "F9", "SettingsMulti"}
+        Dim second As String() = {"S0002", "Test", "T0002", "F9", "SettingsMulti"}
         Assert.Equal("1", Data(Common().LockMultiPatientData(first, Nothing, {"P0002"})))
         Assert.StartsWith("0" & vbTab, CStr(Data(Common(SecondTerminal).LockMultiPatientData(second, Nothing, {"P0001", "P0002"}))))
-        Assert.Null(CacheActiveX.Store.Find("PatientLock", "F9", "Part1Multi", "", "P0001"))
+        Assert.Null(CacheActiveX.Store.Find("PatientLock", "F9", "SettingsMulti", "", "P0001"))
 
         Assert.Equal("1", Data(Common().UnLockMultiPatientData(first, Nothing, {"P0002"})))
         Assert.Equal("1", Data(Common(SecondTerminal).LockMultiPatientData(second, {"K1", "K2"}, {"P0001", "P0002"})))
-        Assert.NotNull(CacheActiveX.Store.Find("PatientLock", "F9", "Part1Multi", "K2", "P0002", "S0002", "T0002"))
+        Assert.NotNull(CacheActiveX.Store.Find("PatientLock", "F9", "SettingsMulti", "K2", "P0002", "S0002", "T0002"))
         Assert.Equal("1", Data(Common(SecondTerminal).UnLockMultiPatientData(second, {"K1", "K2"}, {"P0001", "P0002"})))
     End Sub
 
@@ -259,10 +259,10 @@ Public Class CommonPart1Tests
     Public Sub ASessionThatIsNotSignedInIsRefused()
         Assert.Equal(2, Data(Common(SignedOut).GetMenuInfo("Test", "CmMessageEntry", "0")).LoginCheckResult.ErrorHandle)
         Assert.Equal(2, Data(Common(Nothing).GetMenuInfo("Test", "CmMessageEntry", "0")).LoginCheckResult.ErrorHandle)
-        Assert.Equal(2, Data(Common().SearchUsageHistory("T0001", "S9999", "Test", 1, "U0001", "DIS", "Part1", 0, "", Nothing, ""))(0).LoginCheckResult.ErrorHandle)
-        Assert.Equal(0, Data(Common().SaveFormLayout("T0001", "S9999", "Part1Form", 1, 1, 1, 1, 0, "")))
+        Assert.Equal(2, Data(Common().SearchUsageHistory("T0001", "S9999", "Test", 1, "U0001", "DIS", "Settings", 0, "", Nothing, ""))(0).LoginCheckResult.ErrorHandle)
+        Assert.Equal(0, Data(Common().SaveFormLayout("T0001", "S9999", "SettingsForm", 1, 1, 1, 1, 0, "")))
         Assert.Equal("ERR", Data(Common().GetPatientBaseInfo("S9999", "T0001", "P0001")).RetState)
-        Assert.Equal("-1", Data(Common(SignedOut).LockPatientData({"S9999", "Test", "T0001", "F9", "Part1", "P0002", ""})))
+        Assert.Equal("-1", Data(Common(SignedOut).LockPatientData({"S9999", "Test", "T0001", "F9", "Settings", "P0002", ""})))
         Assert.Empty(Data(Common().UpdateAuthentication("S9999", "Test", "T0001", "P0001", "PIN-2")))
     End Sub
 

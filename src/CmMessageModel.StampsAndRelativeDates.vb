@@ -41,10 +41,7 @@ Partial Public Class CmMessageModel
             cache.Factory.TransactionStart()
 
 
-            ' The list object is created from its type and cast to CacheActiveX.Syslist.
-            ' SetAddressGroup creates its list the same way.
-            Dim classType As Type = GetType(CacheActiveX.Syslist)
-            cacheList = CType(Activator.CreateInstance(classType), CacheActiveX.Syslist)
+            cacheList = New CacheActiveX.Syslist
 
             ' The order of these Add calls is the field order SetData receives: stamp id, process
             ' seq, activity type, medical data type, derivation class, derivation key. Reordering
@@ -585,8 +582,7 @@ Partial Public Class CmMessageModel
             cache.Factory.TransactionStart()
 
 
-            Dim classType As Type = GetType(CacheActiveX.Syslist)
-            cacheList = CType(Activator.CreateInstance(classType), CacheActiveX.Syslist)
+            cacheList = New CacheActiveX.Syslist
 
             ' Field order for Mst.AddressGroup is group id, name, class, display number, detail
             ' info. Like the stamp list, SetData reads these by position.

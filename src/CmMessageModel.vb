@@ -14,7 +14,7 @@ Partial Public Class CmMessageModel
 																		 ByVal relativeDate As String, ByVal readRequestFlg As String, ByVal addressInfo As String, ByVal processInfo As String, ByVal inputUserId As String, _
 																		 ByVal draftFlg As String, ByVal limitStartDate As String) As String
 
-		Dim response As String = CStr(0)
+		Dim response As String = "0"
 		Dim factory As New CacheFunction()
 		Dim objSyslist As CacheActiveX.Syslist
 		' ソケット通信
@@ -79,7 +79,7 @@ Partial Public Class CmMessageModel
 			' or the relative date lookup, and the result becomes "0".
 			factory.Factory.TransactionRollBack()
 			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel", "SetMessageSendData", objException.ToString)
-			response = CStr(0)
+			response = "0"
 		Finally
 			' This runs on both success and failure. objSyslist or ins may still be Nothing if
 			' the exception came before they were assigned.
@@ -221,7 +221,7 @@ Partial Public Class CmMessageModel
 																			 ByVal relativeDate As String, ByVal readRequestFlg As String, ByVal addressInfo As String, ByVal processInfo As String, _
 																			 ByVal departmentCode As String, ByVal enforcedInfoUserId As String) As String
 
-		Dim response As String = CStr(0)
+		Dim response As String = "0"
 		Dim factory As New CacheFunction()
 		Dim objSyslist As CacheActiveX.Syslist = Nothing
 		Dim ins As Object = Nothing
@@ -266,7 +266,7 @@ Partial Public Class CmMessageModel
 		Catch objException As Exception
 			factory.Factory.TransactionRollBack()
 			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel", "SetWkMessageSendData", objException.ToString)
-			response = CStr(0)
+			response = "0"
 		Finally
 			factory.ReleaseObject(objSyslist)
 			factory.ReleaseObject(ins)
@@ -331,7 +331,7 @@ Partial Public Class CmMessageModel
 	''' メッセージワーク物理削除
 	''' </summary>
 	Public Function DeleteWkMessageSendData(ByVal terminalId As String, ByVal sessionId As String, ByVal messageNo As String) As String
-		Dim response As String = CStr(0)
+		Dim response As String = "0"
 		Dim factory As New CacheFunction()
 		If (Not factory.ConnectCache(sessionId, terminalId, True)) Then
 			Return response
@@ -354,7 +354,7 @@ Partial Public Class CmMessageModel
 		Catch objException As Exception
 			factory.Factory.TransactionRollBack()
 			logWriter.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CmMessageModel", "DeleteWkMessageSendData", objException.ToString)
-			response = CStr(0)
+			response = "0"
 		Finally
 			factory.ReleaseObject(ins)
 		End Try

@@ -23,8 +23,7 @@ Partial Public Class CommonModel
 
         ' The Syslist is created before the Try block, so a failure here reaches the caller
         ' without being logged. It is released in Finally.
-        Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
-        Dim objSysInfo As CacheActiveX.Syslist = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
+        Dim objSysInfo As New CacheActiveX.Syslist
 
         ' These start empty and are read back after the Caché call as output arguments. If the
         ' unread count is still empty or not numeric, CInt throws and the error 99 path below is
@@ -123,8 +122,7 @@ Partial Public Class CommonModel
         Dim oCacheFncClass As New WebFunction.CacheFunction
 
         Dim strMethodName As String = "Cm.PatientIdConversionLibrary"
-        Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
-        Dim objSysInfo As CacheActiveX.Syslist = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
+        Dim objSysInfo As New CacheActiveX.Syslist
         Dim oCacheObj As Object = Nothing
 
         'パラメータセット
@@ -195,8 +193,7 @@ Partial Public Class CommonModel
         Dim oCacheFncClass As New WebFunction.CacheFunction
 
         Dim strMethodName As String = "Cm.PatientIdConversionLibrary"
-        Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
-        Dim objSysInfo As CacheActiveX.Syslist = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
+        Dim objSysInfo As New CacheActiveX.Syslist
         Dim oCacheObj As Object = Nothing
 
         'パラメータセット
@@ -262,8 +259,7 @@ Partial Public Class CommonModel
         Dim oCacheFncClass As New WebFunction.CacheFunction
 
         Dim strMethodName As String = "Cm.PatientIdConversionLibrary"
-        Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
-        Dim objSysInfo As CacheActiveX.Syslist = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
+        Dim objSysInfo As New CacheActiveX.Syslist
         Dim oCacheObj As Object = Nothing
 
         'パラメータセット
@@ -322,8 +318,7 @@ Partial Public Class CommonModel
         Dim oCacheFncClass As New WebFunction.CacheFunction
 
         Dim strMethodName As String = "Cm.PatientIdConversionLibrary"
-        Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
-        Dim objSysInfo As CacheActiveX.Syslist = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
+        Dim objSysInfo As New CacheActiveX.Syslist
         Dim oCacheObj As Object = Nothing
 
         'パラメータセット
@@ -382,8 +377,7 @@ Partial Public Class CommonModel
         Dim oCacheFncClass As New WebFunction.CacheFunction
 
         Dim strMethodName As String = "Cm.PatientIdConversionLibrary"
-        Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
-        Dim objSysInfo As CacheActiveX.Syslist = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
+        Dim objSysInfo As New CacheActiveX.Syslist
         Dim oCacheObj As Object = Nothing
 
         'パラメータセット
@@ -432,8 +426,7 @@ Partial Public Class CommonModel
     Friend Shared Function ConvertSysList(ByVal piStrArrayData() As String) As CacheActiveX.Syslist
 
         ' Each call creates a new Syslist, which the caller receives.
-        Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
-        Dim objSysInfo As CacheActiveX.Syslist = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
+        Dim objSysInfo As New CacheActiveX.Syslist
 
         ' Nothing yields an empty Syslist rather than Nothing, so the multi-patient calls always
         ' send a list at positions 6 and 7.
@@ -543,8 +536,7 @@ Partial Public Class CommonModel
 
             ' The Syslist is created only after a successful connect. On the failed-connect path,
             ' Finally releases it while it is still Nothing.
-            Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
-            sysList = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
+            sysList = New CacheActiveX.Syslist
             ' The parameterList order becomes positions 1 upward. A Nothing list or Nothing
             ' element throws and ends as a logged exception with an empty result.
             For i As Integer = 0 To parameterList.Count - 1
@@ -637,8 +629,7 @@ Partial Public Class CommonModel
 
         Dim oCacheFncClass As New WebFunction.CacheFunction
 
-        Dim meTyp As System.Type = GetType(CacheActiveX.Syslist)
-        Dim objSysInfo As CacheActiveX.Syslist = CType(System.Activator.CreateInstance(meTyp), CacheActiveX.Syslist)
+        Dim objSysInfo As New CacheActiveX.Syslist
 
         ' ReDim Preserve below sets the upper bound to 6, giving seven elements. A three-element
         ' input gains Nothing at indexes 3 to 6, and a longer input is cut to seven. It builds a

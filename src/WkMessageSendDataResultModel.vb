@@ -48,9 +48,8 @@ Public Class WkMessageSendDataResultModel
 		' untouched.
 		Me.CreationInfo = New RevisionInfoModel
 		Me.RevisionInfo = New RevisionInfoModel
-		' CType(0, String) yields "0", not an empty string. An unset AddressGroupClass therefore
-		' reads "0", unlike the other string fields.
-		Me.AddressGroupClass = CType(0, String)
+		' An unset AddressGroupClass reads "0", unlike the other string fields.
+		Me.AddressGroupClass = "0"
 		Me.AddressGroupId = String.Empty
 		Me.AddressGroupName = String.Empty
 		Me.LoginCheckResult = New LoginCheckResultModel

@@ -49,7 +49,7 @@ Partial Public Class CmMessageModel
             Dim resultModel As New MessageSendDataListResultModel
 
             With resultModel.LoginCheckResult
-                .ErrorHandle = CType(cache.ErrorHandle, Integer)
+                .ErrorHandle = cache.ErrorHandle
                 .ErrMsgInfo = cache.ErrorMessageInfo
             End With
             'レスポンスデータ設定(1)
@@ -270,7 +270,7 @@ Partial Public Class CmMessageModel
             Dim resultModel As New MessageReceiveDataListResultModel
 
             With resultModel.LoginCheckResult
-                .ErrorHandle = CType(cache.ErrorHandle, Integer)
+                .ErrorHandle = cache.ErrorHandle
                 .ErrMsgInfo = cache.ErrorMessageInfo
             End With
             'レスポンスデータ設定(1)
@@ -423,7 +423,7 @@ Partial Public Class CmMessageModel
             Dim resultModel As New MessageReceiveDataListResultModel
 
             With resultModel.LoginCheckResult
-                .ErrorHandle = CType(cache.ErrorHandle, Integer)
+                .ErrorHandle = cache.ErrorHandle
                 .ErrMsgInfo = cache.ErrorMessageInfo
             End With
             'レスポンスデータ設定(1)
@@ -594,7 +594,7 @@ Partial Public Class CmMessageModel
             Dim resultModel As New MessageProcessDataResultModel
 
             With resultModel.LoginCheckResult
-                .ErrorHandle = CType(cache.ErrorHandle, Integer)
+                .ErrorHandle = cache.ErrorHandle
                 .ErrMsgInfo = cache.ErrorMessageInfo
             End With
             'レスポンスデータ設定(1)

@@ -68,7 +68,7 @@ Partial Public Class CmMessageModel
             ' On connection failure only LoginCheckResult is filled, so callers check it before
             ' using any data field.
             With ret.LoginCheckResult
-                .ErrorHandle = CInt(clsCache.ErrorHandle)
+                .ErrorHandle = clsCache.ErrorHandle
                 .ErrMsgInfo = clsCache.ErrorMessageInfo
             End With
             Return ret
@@ -121,7 +121,7 @@ Partial Public Class CmMessageModel
         Dim clsCache As New WebFunction.CacheFunction
         If (clsCache.ConnectCache(sessionId, terminalId, True) = False) Then
             With ret.LoginCheckResult
-                .ErrorHandle = CInt(clsCache.ErrorHandle)
+                .ErrorHandle = clsCache.ErrorHandle
                 .ErrMsgInfo = clsCache.ErrorMessageInfo
             End With
             Return ret
@@ -176,7 +176,7 @@ Partial Public Class CmMessageModel
         clsCache = New WebFunction.CacheFunction
         If (clsCache.ConnectCache(sessionId, terminalId, True) = False) Then
             With ret.LoginCheckResult
-                .ErrorHandle = CInt(clsCache.ErrorHandle)
+                .ErrorHandle = clsCache.ErrorHandle
                 .ErrMsgInfo = clsCache.ErrorMessageInfo
             End With
             Return ret
@@ -232,7 +232,7 @@ Partial Public Class CmMessageModel
         clsCache = New WebFunction.CacheFunction
         If (clsCache.ConnectCache(sessionId, terminalId, True) = False) Then
             With ret.LoginCheckResult
-                .ErrorHandle = CInt(clsCache.ErrorHandle)
+                .ErrorHandle = clsCache.ErrorHandle
                 .ErrMsgInfo = clsCache.ErrorMessageInfo
             End With
             Return ret
@@ -287,7 +287,7 @@ Partial Public Class CmMessageModel
         clsCache = New WebFunction.CacheFunction
         If (clsCache.ConnectCache(sessionId, terminalId, True) = False) Then
             With ret.LoginCheckResult
-                .ErrorHandle = CInt(clsCache.ErrorHandle)
+                .ErrorHandle = clsCache.ErrorHandle
                 .ErrMsgInfo = clsCache.ErrorMessageInfo
             End With
             Return ret
@@ -332,7 +332,7 @@ Partial Public Class CmMessageModel
         clsCache = New WebFunction.CacheFunction
         If (clsCache.ConnectCache(sessionId, terminalId, True) = False) Then
             With ret.LoginCheckResult
-                .ErrorHandle = CInt(clsCache.ErrorHandle)
+                .ErrorHandle = clsCache.ErrorHandle
                 .ErrMsgInfo = clsCache.ErrorMessageInfo
             End With
             Return ret
@@ -381,7 +381,7 @@ Partial Public Class CmMessageModel
         If (clsCache.ConnectCache(sessionId, terminalId, True) = False) Then
             retModel = New MessageSendDataListResultModel
             With retModel.LoginCheckResult
-                .ErrorHandle = CInt(clsCache.ErrorHandle)
+                .ErrorHandle = clsCache.ErrorHandle
                 .ErrMsgInfo = clsCache.ErrorMessageInfo
             End With
             retModelList.Insert(rowCount, retModel)

@@ -15,7 +15,7 @@ Partial Public Class CommonModel
         Dim log As New LogFileFunction
 
         Dim obj = New Object
-        Dim obj2 As Syslist = New CacheActiveX.Syslist
+        Dim paramList As Syslist = New CacheActiveX.Syslist
 
         ' This method never connects or disconnects. The caller owns piCacheFunction and must
         ' already hold an open connection.
@@ -25,26 +25,26 @@ Partial Public Class CommonModel
 
             ' The Syslist is positional, so the order subId, processId, sectionId, ItemId must be
             ' kept.
-            obj2.Add(subId)
-            obj2.Add(processId)
-            obj2.Add(sectionId)
-            obj2.Add(ItemId)
+            paramList.Add(subId)
+            paramList.Add(processId)
+            paramList.Add(sectionId)
+            paramList.Add(ItemId)
 
-            result = obj.GetEnvironmentSetupAllValueData(obj2)
+            result = obj.GetEnvironmentSetupAllValueData(paramList)
 
         Catch ex As Exception
             log.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CommonModel", "ElecPreGetEnvironmentSetupAllData", ex.ToString())
         Finally
             ' Only the proxy objects are released here; the caller's connection stays open.
-            piCacheFunction.ReleaseObject(obj2)
+            piCacheFunction.ReleaseObject(paramList)
             piCacheFunction.ReleaseObject(obj)
 
             If Not obj Is Nothing Then
                 obj = Nothing
             End If
 
-            If Not obj2 Is Nothing Then
-                obj2 = Nothing
+            If Not paramList Is Nothing Then
+                paramList = Nothing
             End If
 
             If Not log Is Nothing Then
@@ -76,7 +76,7 @@ Partial Public Class CommonModel
         Dim log As New LogFileFunction
         Dim cache As New CacheFunction
         Dim obj = Nothing
-        Dim obj2 As CacheActiveX.Syslist = Nothing
+        Dim paramList As CacheActiveX.Syslist = Nothing
         Dim RetInt As Integer = 0
 
         Try
@@ -86,7 +86,7 @@ Partial Public Class CommonModel
 
                 Dim msgInfoModel As MessageInfoModel = sendPresResultModel.MessageInfo
 
-                msgInfoModel.ErrorHandle = CInt(cache.ErrorHandle)
+                msgInfoModel.ErrorHandle = cache.ErrorHandle
                 msgInfoModel.ErrMsgInfo = cache.ErrorMessageInfo
 
                 msgInfoModel = Nothing
@@ -153,7 +153,7 @@ Partial Public Class CommonModel
             ' Runs on every exit, including the early returns above, so the connection opened at
             ' the top is always closed.
             cache.DisConnectCache(piTerminalId)
-            cache.ReleaseObject(obj2)
+            cache.ReleaseObject(paramList)
             cache.ReleaseObject(obj)
 
             log = Nothing
@@ -177,7 +177,7 @@ Partial Public Class CommonModel
         Dim cache As New CacheFunction
 
         Dim obj = New Object
-        Dim obj2 As CacheActiveX.Syslist = Nothing
+        Dim paramList As CacheActiveX.Syslist = Nothing
         Dim result As Boolean = False
 
         Try
@@ -189,15 +189,15 @@ Partial Public Class CommonModel
                 Return False
             End If
 
-            obj2 = New CacheActiveX.Syslist
+            paramList = New CacheActiveX.Syslist
 
             ' This Syslist is indexed from 1; the order number goes in the first slot.
-            obj2(1) = piOrderNo
+            paramList(1) = piOrderNo
 
             Dim rtn As Integer
             obj = cache.Factory.Static("Od.ElecPreLibrary")
 
-            rtn = obj.isTargetPrintElecPrescription(piSessionId, piModuleName, obj2)
+            rtn = obj.isTargetPrintElecPrescription(piSessionId, piModuleName, paramList)
 
             ' Only a return of exactly 1 means printable. Any other value, an exception or a
             ' failed connection gives False.
@@ -214,7 +214,7 @@ Partial Public Class CommonModel
             cache.DisConnectCache(piTerminalId)
 
             cache.ReleaseObject(obj)
-            cache.ReleaseObject(obj2)
+            cache.ReleaseObject(paramList)
 
             If Not log Is Nothing Then log = Nothing
 
@@ -336,7 +336,7 @@ Partial Public Class CommonModel
         Dim cache As New CacheFunction
 
         Dim obj = New Object
-        Dim obj2 As CacheActiveX.Syslist = Nothing
+        Dim paramList As CacheActiveX.Syslist = Nothing
         Dim result As String = String.Empty
 
         Try
@@ -346,14 +346,14 @@ Partial Public Class CommonModel
                 Return String.Empty
             End If
 
-            obj2 = New CacheActiveX.Syslist
+            paramList = New CacheActiveX.Syslist
 
             ' Same one-based slot as in the printable check.
-            obj2(1) = piOrderNo
+            paramList(1) = piOrderNo
 
             obj = cache.Factory.Static("Od.ElecPreLibrary")
 
-            result = obj.GetElecPrescriptionPrintParameter(piSessionId, piModuleName, obj2)
+            result = obj.GetElecPrescriptionPrintParameter(piSessionId, piModuleName, paramList)
 
         Catch ex As Exception
 
@@ -364,7 +364,7 @@ Partial Public Class CommonModel
             cache.DisConnectCache(piTerminalId)
 
             cache.ReleaseObject(obj)
-            cache.ReleaseObject(obj2)
+            cache.ReleaseObject(paramList)
 
             If Not log Is Nothing Then log = Nothing
 
@@ -388,7 +388,7 @@ Partial Public Class CommonModel
         Dim cache As New CacheFunction
 
         Dim obj = New Object
-        Dim obj2 As CacheActiveX.Syslist = Nothing
+        Dim paramList As CacheActiveX.Syslist = Nothing
         Dim result As String = String.Empty
 
         Try
@@ -398,13 +398,13 @@ Partial Public Class CommonModel
                 Return String.Empty
             End If
 
-            obj2 = New CacheActiveX.Syslist
+            paramList = New CacheActiveX.Syslist
 
-            obj2(1) = piOrderNo
+            paramList(1) = piOrderNo
 
             obj = cache.Factory.Static("Od.ElecPreLibrary")
 
-            result = obj.GetSummaryPrintOrderNo(piSessionId, piModuleName, obj2)
+            result = obj.GetSummaryPrintOrderNo(piSessionId, piModuleName, paramList)
 
         Catch ex As Exception
 
@@ -415,7 +415,7 @@ Partial Public Class CommonModel
             cache.DisConnectCache(piTerminalId)
 
             cache.ReleaseObject(obj)
-            cache.ReleaseObject(obj2)
+            cache.ReleaseObject(paramList)
 
             If Not log Is Nothing Then log = Nothing
 

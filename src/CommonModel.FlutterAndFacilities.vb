@@ -92,7 +92,7 @@ Partial Public Class CommonModel
         If Not cache.ConnectCache(piSessionId, piTerminalId, True) Then
             ' On connection failure this returns before any backend call. Result is left at its
             ' default and only the cache error handle and message are set.
-            ret.MessageInfo.ErrorHandle = CInt(cache.ErrorHandle)
+            ret.MessageInfo.ErrorHandle = cache.ErrorHandle
             ret.MessageInfo.ErrMsgInfo = cache.ErrorMessageInfo
             Return ret
         End If

@@ -20,7 +20,7 @@ Partial Public Class CommonModel
 
         ''Cache接続開始
         If Not objCacheFunction.ConnectCache(piSessionId, piTerminalId, True) Then
-            objPatientAuthenticationInfo.MessageInfoModel.ErrorHandle = CInt(objCacheFunction.ErrorHandle)
+            objPatientAuthenticationInfo.MessageInfoModel.ErrorHandle = objCacheFunction.ErrorHandle
             objPatientAuthenticationInfo.MessageInfoModel.ErrMsgInfo = objCacheFunction.ErrorMessageInfo
             Return objPatientAuthenticationInfo
         End If

@@ -28,7 +28,7 @@ Partial Public Class CommonModel
 
             'キャッシュに接続できない場合は、ユーザにわかりやすいエラーメッセージを返却する
             Dim loginCheckResult As LoginCheckResultModel = resultModel.LoginCheckResult
-            loginCheckResult.ErrorHandle = CType(cacheFunction.ErrorHandle, Integer)
+            loginCheckResult.ErrorHandle = cacheFunction.ErrorHandle
             loginCheckResult.ErrMsgInfo = cacheFunction.ErrorMessageInfo
             Return resultModel
         End If
@@ -478,7 +478,7 @@ Partial Public Class CommonModel
             'キャッシュに接続できない場合は、ユーザにわかりやすいエラーメッセージを返却する
             resultdata = New UsageHistoryResultModel()
             With resultdata.LoginCheckResult
-                .ErrorHandle = CType(cacheFunction.ErrorHandle, Integer)
+                .ErrorHandle = cacheFunction.ErrorHandle
                 .ErrMsgInfo = cacheFunction.ErrorMessageInfo
             End With
             ' The error item is the only element of the list.
@@ -603,7 +603,7 @@ Partial Public Class CommonModel
             'キャッシュに接続できない場合は、ユーザにわかりやすいエラーメッセージを返却する
             resultdata = New UsageHistoryResultModel()
             With resultdata.LoginCheckResult
-                .ErrorHandle = CType(cacheFunction.ErrorHandle, Integer)
+                .ErrorHandle = cacheFunction.ErrorHandle
                 .ErrMsgInfo = cacheFunction.ErrorMessageInfo
             End With
             resultDataList.Insert(rowCount, resultdata)

@@ -39,7 +39,7 @@ Partial Public Class CommonModel
                 '--- キャッシュへの接続失敗 --------------------------------------------------
                 With oMsgBoardCount
                     .ErrorMessageInfo.ErrMsgInfo = oCacheFunc.ErrorMessageInfo
-                    .ErrorMessageInfo.ErrorHandle = CType(oCacheFunc.ErrorHandle, Integer)
+                    .ErrorMessageInfo.ErrorHandle = oCacheFunc.ErrorHandle
                 End With
                 ' Exit Try still runs Finally, so the disconnect and releases also happen after a
                 ' failed connect, with oChacheObject still Nothing.

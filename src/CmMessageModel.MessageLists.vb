@@ -33,13 +33,13 @@ Partial Public Class CmMessageModel
         Dim functionReturn As Boolean
         Dim cache As New WebFunction.CacheFunction
         Dim segment As CacheActiveX.Syslist = Nothing
-        Dim segment1 As CacheActiveX.Syslist = Nothing
+        Dim receiveSegment As CacheActiveX.Syslist = Nothing
         Dim resultSet As CacheActiveX.ResultSet = Nothing
-        Dim resultSet1 As CacheActiveX.ResultSet = Nothing
-        Dim resultSet2 As CacheActiveX.ResultSet = Nothing
+        Dim processResultSet As CacheActiveX.ResultSet = Nothing
+        Dim receiveResultSet As CacheActiveX.ResultSet = Nothing
         Dim aryData As String()
-        Dim aryData1 As String()
-        Dim aryData2 As String()
+        Dim aryProcessData As String()
+        Dim aryReceiveData As String()
         Dim messageNo As String
 
         ' If the connection fails, the caller gets a one-element list in which only
@@ -73,8 +73,8 @@ Partial Public Class CmMessageModel
                 '送信データ絞込条件
             End With
             'メッセージ受信データ取得条件
-            segment1 = New CacheActiveX.Syslist
-            With segment1
+            receiveSegment = New CacheActiveX.Syslist
+            With receiveSegment
                 .Add(dispMode.ToString)
                 .Add(dispExpiration.ToString)
                 .Add("1")
@@ -87,8 +87,8 @@ Partial Public Class CmMessageModel
             resultSet = CType(cache.Factory.ResultSet("Cm.MessageSendData", "GetSortData"), CacheActiveX.ResultSet)
             ' Both inner result sets are created once and re-executed for every message row.
             ' Each must be closed before its next Execute.
-            resultSet1 = CType(cache.Factory.ResultSet("Cm.MessageProcessData", "GetData"), CacheActiveX.ResultSet)
-            resultSet2 = CType(cache.Factory.ResultSet("Cm.MessageReceiveData", "GetDataByMessageNo"), CacheActiveX.ResultSet)
+            processResultSet = CType(cache.Factory.ResultSet("Cm.MessageProcessData", "GetData"), CacheActiveX.ResultSet)
+            receiveResultSet = CType(cache.Factory.ResultSet("Cm.MessageReceiveData", "GetDataByMessageNo"), CacheActiveX.ResultSet)
 
 
             'キャッシュ検索
@@ -131,48 +131,48 @@ Partial Public Class CmMessageModel
                     .LimitStartDate = CInt(aryData(19))
 
                     'キャッシュ検索
-                    resultSet1.Execute(messageNo)
+                    processResultSet.Execute(messageNo)
                     'レスポンスデータ設定(2)
                     Dim index2 As Integer = 0
-                    While (resultSet1.Next())
+                    While (processResultSet.Next())
 
                         'データが取得できた場合
-                        Dim data1 As String = resultSet1.GetData(1).ToString()
-                        aryData1 = data1.Split(CChar(vbTab))
+                        Dim processData As String = processResultSet.GetData(1).ToString()
+                        aryProcessData = processData.Split(CChar(vbTab))
 
                         Dim resultModel1 As New MessageProcessDataResultModel
 
                         With resultModel1
-                            .MessageNo = aryData1(0)
-                            .ProcessSeq = CInt(aryData1(1))
-                            .ActivityType = CInt(aryData1(2))
-                            .ActivityTypeName = aryData1(3)
-                            .MedicalDataType = aryData1(4)
-                            .MedicalDataTypeName = aryData1(5)
-                            .DerivationClass = CInt(aryData1(6))
-                            .DerivationKey = aryData1(7)
-                            .DerivationKeyName = aryData1(8)
-                            .ProcessFlg = CInt(aryData1(9))
-                            .ProcessKey = aryData1(10)
-                            .ProcessKeyName = aryData1(11)
-                            .RevisionInfo = SetRevisionInfo(aryData1(12))
+                            .MessageNo = aryProcessData(0)
+                            .ProcessSeq = CInt(aryProcessData(1))
+                            .ActivityType = CInt(aryProcessData(2))
+                            .ActivityTypeName = aryProcessData(3)
+                            .MedicalDataType = aryProcessData(4)
+                            .MedicalDataTypeName = aryProcessData(5)
+                            .DerivationClass = CInt(aryProcessData(6))
+                            .DerivationKey = aryProcessData(7)
+                            .DerivationKeyName = aryProcessData(8)
+                            .ProcessFlg = CInt(aryProcessData(9))
+                            .ProcessKey = aryProcessData(10)
+                            .ProcessKeyName = aryProcessData(11)
+                            .RevisionInfo = SetRevisionInfo(aryProcessData(12))
                         End With
 
                         'レスポンスデータ設定(2)
                         .ProcessList.Insert(index2, resultModel1)
                         index2 += 1
                     End While
-                    resultSet1.Close()
+                    processResultSet.Close()
 
                     'キャッシュ検索
-                    resultSet2.Execute(messageNo, segment1)
+                    receiveResultSet.Execute(messageNo, receiveSegment)
                     'レスポンスデータ設定(3)
                     Dim index3 As Integer = 0
-                    While (resultSet2.Next())
+                    While (receiveResultSet.Next())
 
                         'データが取得できた場合
-                        Dim data2 As String = resultSet2.GetData(1).ToString()
-                        aryData2 = data2.Split(CChar(vbTab))
+                        Dim receiveData As String = receiveResultSet.GetData(1).ToString()
+                        aryReceiveData = receiveData.Split(CChar(vbTab))
 
                         Dim resultModel2 As New MessageReceiveDataResultModel
 
@@ -180,19 +180,19 @@ Partial Public Class CmMessageModel
                             ' Only the address columns 10 to 15 of each recipient row are
                             ' used. They sit at the same positions as in the unsorted receive
                             ' list.
-                            .AddressId = aryData2(10)
-                            .AddressName = aryData2(11)
-                            .AddressGroupClass = CInt(aryData2(12))
-                            .AddressGroupClassName = aryData2(13)
-                            .AddressGroupId = aryData2(14)
-                            .AddressGroupName = aryData2(15)
+                            .AddressId = aryReceiveData(10)
+                            .AddressName = aryReceiveData(11)
+                            .AddressGroupClass = CInt(aryReceiveData(12))
+                            .AddressGroupClassName = aryReceiveData(13)
+                            .AddressGroupId = aryReceiveData(14)
+                            .AddressGroupName = aryReceiveData(15)
                         End With
 
                         'レスポンスデータ設定(3)
                         .ReceiveList.Insert(index3, resultModel2)
                         index3 += 1
                     End While
-                    resultSet2.Close()
+                    receiveResultSet.Close()
 
                 End With
 
@@ -221,9 +221,9 @@ Partial Public Class CmMessageModel
             ' succeeded.
             cache.ReleaseObject(segment)
             cache.ReleaseObject(resultSet)
-            cache.ReleaseObject(resultSet1)
-            cache.ReleaseObject(segment1)
-            cache.ReleaseObject(resultSet2)
+            cache.ReleaseObject(processResultSet)
+            cache.ReleaseObject(receiveSegment)
+            cache.ReleaseObject(receiveResultSet)
         End Try
         ' This line is outside the Try. It still runs after a caught exception, because the
         ' Catch does not rethrow.
@@ -411,9 +411,9 @@ Partial Public Class CmMessageModel
         Dim cache As New WebFunction.CacheFunction
         Dim segment As CacheActiveX.Syslist = Nothing
         Dim resultSet As CacheActiveX.ResultSet = Nothing
-        Dim resultSet1 As CacheActiveX.ResultSet = Nothing
+        Dim processResultSet As CacheActiveX.ResultSet = Nothing
         Dim aryData As String()
-        Dim aryData1 As String()
+        Dim aryProcessData As String()
         Dim messageNo As String
 
         Dim oneselfMode2 As Integer
@@ -454,7 +454,7 @@ Partial Public Class CmMessageModel
             End If
             'リストセット生成
             resultSet = CType(cache.Factory.ResultSet("Cm.MessageReceiveData", "GetSortData"), CacheActiveX.ResultSet)
-            resultSet1 = CType(cache.Factory.ResultSet("Cm.MessageProcessData", "GetData"), CacheActiveX.ResultSet)
+            processResultSet = CType(cache.Factory.ResultSet("Cm.MessageProcessData", "GetData"), CacheActiveX.ResultSet)
             'キャッシュ検索
             resultSet.Execute(sessionId, moduleName, startRow, oneselfMode2, segment)
 
@@ -501,31 +501,31 @@ Partial Public Class CmMessageModel
                     .LimitStartDate = CInt(aryData(33))
 
                     'キャッシュ検索
-                    resultSet1.Execute(messageNo)
+                    processResultSet.Execute(messageNo)
                     'レスポンスデータ設定(2) 
                     Dim index2 As Integer = 0
-                    While (resultSet1.Next())
+                    While (processResultSet.Next())
 
                         'データが取得できた場合
-                        Dim data1 As String = resultSet1.GetData(1).ToString()
-                        aryData1 = data1.Split(CChar(vbTab))
+                        Dim processData As String = processResultSet.GetData(1).ToString()
+                        aryProcessData = processData.Split(CChar(vbTab))
 
                         Dim resultModel1 As New MessageProcessDataResultModel
 
                         With resultModel1
-                            .MessageNo = aryData1(0)
-                            .ProcessSeq = CInt(aryData1(1))
-                            .ActivityType = CInt(aryData1(2))
-                            .ActivityTypeName = aryData1(3)
-                            .MedicalDataType = aryData1(4)
-                            .MedicalDataTypeName = aryData1(5)
-                            .DerivationClass = CInt(aryData1(6))
-                            .DerivationKey = aryData1(7)
-                            .DerivationKeyName = aryData1(8)
-                            .ProcessFlg = CInt(aryData1(9))
-                            .ProcessKey = aryData1(10)
-                            .ProcessKeyName = aryData1(11)
-                            .RevisionInfo = SetRevisionInfo(aryData1(12))
+                            .MessageNo = aryProcessData(0)
+                            .ProcessSeq = CInt(aryProcessData(1))
+                            .ActivityType = CInt(aryProcessData(2))
+                            .ActivityTypeName = aryProcessData(3)
+                            .MedicalDataType = aryProcessData(4)
+                            .MedicalDataTypeName = aryProcessData(5)
+                            .DerivationClass = CInt(aryProcessData(6))
+                            .DerivationKey = aryProcessData(7)
+                            .DerivationKeyName = aryProcessData(8)
+                            .ProcessFlg = CInt(aryProcessData(9))
+                            .ProcessKey = aryProcessData(10)
+                            .ProcessKeyName = aryProcessData(11)
+                            .RevisionInfo = SetRevisionInfo(aryProcessData(12))
 
                         End With
 
@@ -533,7 +533,7 @@ Partial Public Class CmMessageModel
                         .ProcessList.Insert(index2, resultModel1)
                         index2 += 1
                     End While
-                    resultSet1.Close()
+                    processResultSet.Close()
                 End With
 
                 resultList.Insert(index - 1, resultModel)
@@ -557,7 +557,7 @@ Partial Public Class CmMessageModel
         Finally
             cache.ReleaseObject(segment)
             cache.ReleaseObject(resultSet)
-            cache.ReleaseObject(resultSet1)
+            cache.ReleaseObject(processResultSet)
         End Try
 
         cache.DisConnectCache(terminalId)

@@ -254,11 +254,11 @@ Partial Public Class CmMessageModel
                                     , ByVal sortType As Integer) As List(Of MessageSendDetailDataListResultModel)
 
         Dim dispModelParam As Syslist = Nothing
-        Dim dispModelParam1 As Syslist = Nothing
+        Dim receiveParam As Syslist = Nothing
         Dim logWriter As New LogFileFunction
         Dim resultSet As ResultSet = Nothing
-        Dim resultSet1 As ResultSet = Nothing
-        Dim resultSet2 As ResultSet = Nothing
+        Dim receiveResultSet As ResultSet = Nothing
+        Dim processResultSet As ResultSet = Nothing
         Dim factory As CacheFunction
 
         Dim messageSendDetailDataListResultModel As MessageSendDetailDataListResultModel
@@ -315,20 +315,20 @@ Partial Public Class CmMessageModel
             dispModelParam.Add(sortId)
             dispModelParam.Add(sortType.ToString())
 
-            dispModelParam1 = New CacheActiveX.Syslist
+            receiveParam = New CacheActiveX.Syslist
             ' This list has a different layout from dispModelParam: a fixed "1" sits third and
             ' dispDeleted moves to fourth. The two lists are not interchangeable.
-            dispModelParam1.Add(dispMode.ToString())
-            dispModelParam1.Add(dispExpiration.ToString())
-            dispModelParam1.Add("1")
-            dispModelParam1.Add(dispDeleted.ToString())
-            dispModelParam1.Add(dispAddressInfo)
-            dispModelParam1.Add("0")
+            receiveParam.Add(dispMode.ToString())
+            receiveParam.Add(dispExpiration.ToString())
+            receiveParam.Add("1")
+            receiveParam.Add(dispDeleted.ToString())
+            receiveParam.Add(dispAddressInfo)
+            receiveParam.Add("0")
 
             resultSet = factory.Factory.ResultSet("Cm.MessageSendData", "GetSortData")
             'メッセージレコードが100件になるまで繰り返し呼び出し
-            resultSet1 = factory.Factory.ResultSet("Cm.MessageReceiveData", "GetDataByMessageNo")
-            resultSet2 = factory.Factory.ResultSet("Cm.MessageProcessData", "GetData")
+            receiveResultSet = factory.Factory.ResultSet("Cm.MessageReceiveData", "GetDataByMessageNo")
+            processResultSet = factory.Factory.ResultSet("Cm.MessageProcessData", "GetData")
             resultSet.Execute(sessionId, moduleName, startRow, dispModelParam)
             Do Until resultSet.Next <> True
 
@@ -364,13 +364,13 @@ Partial Public Class CmMessageModel
                 End With
 
                 'プロセスデータを取得
-                resultSet2.Execute(messageNo)
+                processResultSet.Execute(messageNo)
 
                 messageRecordNum = 0
                 processExecFlg = 0
-                Do Until resultSet2.Next <> True
+                Do Until processResultSet.Next <> True
 
-                    execData = resultSet2.GetData(1).ToString()
+                    execData = processResultSet.GetData(1).ToString()
                     processArray = execData.Split(vbTab)
                     messageProcessDataResultModel = New MessageProcessDataResultModel
                     With messageProcessDataResultModel
@@ -397,7 +397,7 @@ Partial Public Class CmMessageModel
                     ' give a sum of 2, which is less than 3, so processcheckFlg becomes 1.
                     processExecFlg = processExecFlg + processArray(9)
                 Loop
-                resultSet2.Close()
+                processResultSet.Close()
 
                 messageSendProcess = messageSendDetailDataListResultModel.ProcessList
 
@@ -420,13 +420,13 @@ Partial Public Class CmMessageModel
                 wkAdressName = ""
                 wkAddressGroupName = ""
                 readDate = ""
-                resultSet1.Execute(messageNo, dispModelParam1)
+                receiveResultSet.Execute(messageNo, receiveParam)
                 dataReadFlg = 0
                 processExecFlgCount = 0
 
-                Do Until resultSet1.Next <> True
+                Do Until receiveResultSet.Next <> True
 
-                    execData = resultSet1.GetData(1).ToString()
+                    execData = receiveResultSet.GetData(1).ToString()
                     messageProcessDataArray = execData.Split(vbTab)
                     dataCount = dataCount + 1
                     dataReadFlg = dataReadFlg + 1
@@ -501,7 +501,7 @@ Partial Public Class CmMessageModel
                     processExecFlgCount = processExecFlgCount + messageProcessDataArray(16)
                     listInstance.Insert(dataCount - 1, messageSendDetailDataListResultModel)
                 Loop
-                resultSet1.Close()
+                receiveResultSet.Close()
 
                 ' The parent row gets the comma-joined group names, recipient names and read times
                 ' of all its recipients. With no recipients these stay empty strings.
@@ -538,9 +538,9 @@ Partial Public Class CmMessageModel
         Finally
             factory.ReleaseObject(dispModelParam)
             factory.ReleaseObject(resultSet)
-            factory.ReleaseObject(dispModelParam1)
-            factory.ReleaseObject(resultSet1)
-            factory.ReleaseObject(resultSet2)
+            factory.ReleaseObject(receiveParam)
+            factory.ReleaseObject(receiveResultSet)
+            factory.ReleaseObject(processResultSet)
         End Try
 
         factory.DisConnectCache(terminalId)

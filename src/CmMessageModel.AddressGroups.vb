@@ -268,7 +268,7 @@ Partial Public Class CmMessageModel
         Dim dataCount As Integer = 0
         Dim messageNo As String
         Dim wkAddressGroupName As String
-        Dim wkAdressName As String
+        Dim wkAddressName As String
         Dim readDate As String
         Dim dataReadFlg As Integer
         Dim dataReadFlgCount As Integer = 0
@@ -417,7 +417,7 @@ Partial Public Class CmMessageModel
 
                 execFlg = dataCount - 1
 
-                wkAdressName = ""
+                wkAddressName = ""
                 wkAddressGroupName = ""
                 readDate = ""
                 receiveResultSet.Execute(messageNo, receiveParam)
@@ -475,10 +475,10 @@ Partial Public Class CmMessageModel
                         wkAddressGroupName = wkAddressGroupName + ",　" + messageSendDetailDataListResultModel.AddressGroupName
                     End If
 
-                    If wkAdressName = "" Then
-                        wkAdressName = messageSendDetailDataListResultModel.AddressName
+                    If wkAddressName = "" Then
+                        wkAddressName = messageSendDetailDataListResultModel.AddressName
                     Else
-                        wkAdressName = wkAdressName + ",　" + messageSendDetailDataListResultModel.AddressName
+                        wkAddressName = wkAddressName + ",　" + messageSendDetailDataListResultModel.AddressName
                     End If
 
                     wkDateTime = String.Empty
@@ -506,7 +506,7 @@ Partial Public Class CmMessageModel
                 ' The parent row gets the comma-joined group names, recipient names and read times
                 ' of all its recipients. With no recipients these stay empty strings.
                 listInstance(execFlg).AddressGroupName = wkAddressGroupName
-                listInstance(execFlg).AddressName = wkAdressName
+                listInstance(execFlg).AddressName = wkAddressName
                 listInstance(execFlg).ReadInfo.DateTime = readDate
 
                 If processExecFlgCount = 0 Then

@@ -320,8 +320,8 @@ Partial Public Class CmMessageModel
                 'レコードから情報を取得する
                 Dim messageList() As String = rsProcessResult.GetData(1).ToString().Split(vbTab)
 
-                Dim receiveData As New MessageProcessDataResultModel()
-                With receiveData
+                Dim processData As New MessageProcessDataResultModel()
+                With processData
                     .MessageNo = messageList(0)
                     ' CType and CInt throw on non-numeric fields. The catch then marks the
                     ' partly filled model with ErrorHandle 99.
@@ -338,7 +338,7 @@ Partial Public Class CmMessageModel
                     .ProcessKeyName = messageList(11)
                     .RevisionInfo = SetRevisionInfo(messageList(12))
                 End With
-                messageInfo.ProcessList.Insert(count, receiveData)
+                messageInfo.ProcessList.Insert(count, processData)
                 count = count + 1
             End While
 

@@ -25,7 +25,6 @@ Partial Public Class CmMessageModel
         Dim setPatientDestinationValue As String = String.Empty
         Dim lobjLayout As Object = Nothing
         Dim lsysListData As New CacheActiveX.Syslist
-        Dim layoutResultLastDate As String
         Dim layoutArray() As String
 
         Try
@@ -109,11 +108,9 @@ Partial Public Class CmMessageModel
 
                 'システム設定の使用フラグを判定
                 If getReturnValues = 1 Then
-                    layoutResultLastDate = String.Empty
                     ' Item 7 is comma-separated, and its second part is the destination class. For
                     ' example "a,2" gives "2". A value with no comma throws and ends in the catch.
-                    layoutResultLastDate = CStr(lsysListData(7))
-                    layoutArray = layoutResultLastDate.Split(","c)
+                    layoutArray = CStr(lsysListData(7)).Split(","c)
                     setPatientDestinationValue = layoutArray(1)
                 End If
                 '指定されたソート順で患者に対するメッセージの一覧を取得

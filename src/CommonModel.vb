@@ -121,13 +121,13 @@ Partial Public Class CommonModel
                 Return iCacheFunction.ErrorMessageInfo
             End If
 
-            Dim iMessanegeFunction As New MessageFunction(iCacheFunction)
+            Dim iMessageFunction As New MessageFunction(iCacheFunction)
 
             ' If GetMessage throws, the Catch logs the exception and the default result from
             ' above is returned.
-            iMessanegeFunction.GetMessage(sessionId, terminalId, subId, msgId, changeString)
+            iMessageFunction.GetMessage(sessionId, terminalId, subId, msgId, changeString)
             ' The message is read from the MessageInfo property after GetMessage has run.
-            returnMessageInfo = iMessanegeFunction.MessageInfo
+            returnMessageInfo = iMessageFunction.MessageInfo
 
         Catch ex As Exception
             Dim logFunction As New LogFileFunction

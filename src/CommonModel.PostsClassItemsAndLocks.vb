@@ -225,19 +225,19 @@ Partial Public Class CommonModel
 
 
         'キャッシュ関数
-        Dim cm As New WebFunction.CacheFunction
+        Dim cacheFunc As New WebFunction.CacheFunction
         Dim bRet As Boolean
 
         'キャッシュにコネクト
-        bRet = cm.ConnectCache(piSessionId, piTerminalId)
+        bRet = cacheFunc.ConnectCache(piSessionId, piTerminalId)
         If bRet = False Then
-            errMsg.ErrorHandle = cm.ErrorHandle
-            errMsg.ErrMsgInfo = cm.ErrorMessageInfo
+            errMsg.ErrorHandle = cacheFunc.ErrorHandle
+            errMsg.ErrMsgInfo = cacheFunc.ErrorMessageInfo
             Return errMsg
         End If
 
         Try
-            Dim msg As New WebFunction.MessageFunction(cm)
+            Dim msg As New WebFunction.MessageFunction(cacheFunc)
             msg.GetMessage(piSessionId, piTerminalId, "WebFunction", errMsg.ErrorHandle, piException)
             errMsg.ErrMsgInfo = msg.MessageInfo
 
@@ -249,7 +249,7 @@ Partial Public Class CommonModel
             errMsg.ErrMsgInfo.MsgId = 99
             errMsg.ErrMsgInfo.Message = "システムエラーが発生しました。システム管理者へお問い合わせ下さい。<br>" + piException
         Finally
-            cm.DisConnectCache(piTerminalId)
+            cacheFunc.DisConnectCache(piTerminalId)
 
             If Not logFn Is Nothing Then
                 logFn = Nothing
@@ -280,22 +280,22 @@ Partial Public Class CommonModel
         Dim logFn As New WebFunction.LogFileFunction
 
         'キャッシュ関数
-        Dim cm As New WebFunction.CacheFunction
+        Dim cacheFunc As New WebFunction.CacheFunction
         Dim pResultSet As CacheActiveX.ResultSet = Nothing
 
         Try
             'キャッシュにコネクト
-            Dim bRet As Boolean = cm.ConnectCache(piSessionId, piTerminalId)
+            Dim bRet As Boolean = cacheFunc.ConnectCache(piSessionId, piTerminalId)
             ' The connect sits inside Try, so this Return still runs Finally and DisConnectCache
             ' is called on a failed connect; pResultSet is still Nothing there, so Close and
             ' ReleaseObject are skipped.
             If bRet = False Then
-                result.ErrorMessageInfo.ErrorHandle = cm.ErrorHandle
-                result.ErrorMessageInfo.ErrMsgInfo = cm.ErrorMessageInfo
+                result.ErrorMessageInfo.ErrorHandle = cacheFunc.ErrorHandle
+                result.ErrorMessageInfo.ErrMsgInfo = cacheFunc.ErrorMessageInfo
                 Return result
             End If
 
-            pResultSet = cm.Factory.ResultSet("Mst.ClassificationItem", "GetData")
+            pResultSet = cacheFunc.Factory.ResultSet("Mst.ClassificationItem", "GetData")
 
             pResultSet.Execute(
                                 piClassCode
@@ -318,7 +318,7 @@ Partial Public Class CommonModel
             '例外が発生した時の処理
             logFn.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetClassItemList", ex.Message + ex.ToString())
 
-            Dim msg As New WebFunction.MessageFunction(cm)
+            Dim msg As New WebFunction.MessageFunction(cacheFunc)
             msg.GetMessage(piSessionId, piTerminalId, "WebFunction", 99, ex.Message + ex.ToString())
 
             'メッセージ情報
@@ -332,13 +332,13 @@ Partial Public Class CommonModel
             End If
 
             'DisConnect
-            cm.DisConnectCache(piTerminalId)
+            cacheFunc.DisConnectCache(piTerminalId)
             If Not pResultSet Is Nothing Then
-                cm.ReleaseObject(pResultSet)
+                cacheFunc.ReleaseObject(pResultSet)
             End If
 
             logFn = Nothing
-            cm = Nothing
+            cacheFunc = Nothing
         End Try
 
         Return result

@@ -407,8 +407,6 @@ Partial Public Class CommonModel
         ' error is raised. Callers must treat an empty result as rejected or damaged input.
         If piVal = decryptData.Length Then
 
-            Dim num As Integer = decryptData.Length - decryptData.Replace("&", "").Length
-
             ' Pairs are split on half-width '&', so the values must not contain one;
             ' GetEncryptQueryString turns them into full-width '＆'. The empty text of an empty
             ' dictionary has no pairs.

@@ -24,7 +24,7 @@ Partial Public Class CommonModel
         Dim cacheControl As New WebFunction.CacheFunction
         Dim cmpLogFile As New WebFunction.LogFileFunction
         Dim lockInfo As CacheActiveX.Syslist
-        Dim hmCache As Object = Nothing
+        Dim cacheLock As Object = Nothing
         Dim result As Integer = 0 '//↓待ち時間は‘LOCK'メソッドのタイムアウト利用
 
         lockInfo = New CacheActiveX.Syslist
@@ -43,11 +43,11 @@ Partial Public Class CommonModel
             End If
 
             ' ロックメソッド実行
-            hmCache = cacheControl.Factory.Static("Cm.LockData")
+            cacheLock = cacheControl.Factory.Static("Cm.LockData")
             ' piTimeOut is in seconds, and piPatientId is passed on even when it is the empty
             ' default. The back end receives piLockMode as a string, with the values listed in
             ' the summary.
-            result = hmCache.Lock(piGlobalName, piIdKey, piSessionId, piLockMode, piTimeOut, lockInfo, piPatientId)
+            result = cacheLock.Lock(piGlobalName, piIdKey, piSessionId, piLockMode, piTimeOut, lockInfo, piPatientId)
 
             '追加処理
             Dim _msgObj As New WebFunction.MessageFunction(cacheControl)
@@ -92,8 +92,8 @@ Partial Public Class CommonModel
             ' connection failure.
             cacheControl.ReleaseObject(lockInfo)
 
-            If hmCache IsNot Nothing Then
-                cacheControl.ReleaseObject(hmCache)
+            If cacheLock IsNot Nothing Then
+                cacheControl.ReleaseObject(cacheLock)
             End If
 
         End Try
@@ -117,7 +117,7 @@ Partial Public Class CommonModel
         Dim clsCmLogFile As New LogFileFunction
         Dim clsCacheFunction As New CacheFunction
 
-        Dim hmCache As Object = Nothing
+        Dim cacheLock As Object = Nothing
 
         Dim result As Integer = 0
 
@@ -134,8 +134,8 @@ Partial Public Class CommonModel
                 Exit Try
             End If
 
-            hmCache = clsCacheFunction.Factory.Static("Cm.LockData")
-            result = hmCache.UnLock(piGlobalName, piIdKey, piSessionId, piLockMode)
+            cacheLock = clsCacheFunction.Factory.Static("Cm.LockData")
+            result = cacheLock.UnLock(piGlobalName, piIdKey, piSessionId, piLockMode)
 
             Dim msgObj As New WebFunction.MessageFunction(clsCacheFunction)
 
@@ -165,8 +165,8 @@ Partial Public Class CommonModel
         Finally
             clsCacheFunction.DisConnectCache(piTerminalId)
 
-            If hmCache IsNot Nothing Then
-                clsCacheFunction.ReleaseObject(hmCache)
+            If cacheLock IsNot Nothing Then
+                clsCacheFunction.ReleaseObject(cacheLock)
             End If
 
             clsCmLogFile = Nothing
@@ -195,7 +195,7 @@ Partial Public Class CommonModel
         Dim cmpLogFile As New LogFileFunction
         Dim cacheControl As New CacheFunction
 
-        Dim hmCache As Object = Nothing
+        Dim cacheLock As Object = Nothing
 
         Dim result As Integer = 0
 
@@ -211,11 +211,11 @@ Partial Public Class CommonModel
             End If
 
             ' ロック解除メソッド実行
-            hmCache = cacheControl.ImFactory.Static("Im.CommonLibrary")
+            cacheLock = cacheControl.ImFactory.Static("Im.CommonLibrary")
             ' UnLockAllFacility runs on the in-hospital connection (ImConnectCache and
             ' ImFactory), not the standard one. The disconnect in Finally must therefore use
             ' ImDisConnectCache to match.
-            result = hmCache.UnLockAllFacility(piGlobalName, piIdKey, piSessionId, piLockMode)
+            result = cacheLock.UnLockAllFacility(piGlobalName, piIdKey, piSessionId, piLockMode)
 
             ' Unlike UnLock, this uses the literal values 1 for a zero return and 0 otherwise,
             ' not ActionFlg members. Anything reading ErrorHandle here must expect these
@@ -251,8 +251,8 @@ Partial Public Class CommonModel
             ' キャッシュ切断（院内情報系）
             cacheControl.ImDisConnectCache(piTerminalId)
 
-            If hmCache IsNot Nothing Then
-                cacheControl.ReleaseObject(hmCache)
+            If cacheLock IsNot Nothing Then
+                cacheControl.ReleaseObject(cacheLock)
             End If
 
             cmpLogFile = Nothing
@@ -274,7 +274,7 @@ Partial Public Class CommonModel
     ''' <param name="piThreeMonthFlg">起動フラグ</param>
     Public Function GetCalendarInfo(ByVal terminalId As String, ByVal sessionId As String, ByVal moduleName As String, ByVal userId As String, ByVal BaseMonth As String, ByVal piThreeMonthFlg As String, Optional ByVal OriginalInfo() As String = Nothing) As List(Of ClassCalendarInfo)
         Dim _logWriter As New WebFunction.LogFileFunction()
-        Dim _hmCache As Object = New Object()
+        Dim _cacheHoliday As Object = New Object()
         Dim _syslist As CacheActiveX.Syslist
         Dim i As Integer = 0
         Dim _retList As List(Of ClassCalendarInfo) = New List(Of ClassCalendarInfo)
@@ -308,9 +308,9 @@ Partial Public Class CommonModel
                     _syslist.Add(OriginalInfo(parameter))
                 Next
             End If
-            _hmCache = _cacheControl.Factory.Static("Mst.HospitalHoliday")
+            _cacheHoliday = _cacheControl.Factory.Static("Mst.HospitalHoliday")
             _cacheControl.ReleaseObject(_retSys)
-            _retSys = _hmCache.GetCalendarInfo(sessionId, moduleName, terminalId, userId, BaseMonth, piThreeMonthFlg, _syslist)
+            _retSys = _cacheHoliday.GetCalendarInfo(sessionId, moduleName, terminalId, userId, BaseMonth, piThreeMonthFlg, _syslist)
 
             ' The returned Syslist is also 1-based, so the loop runs from 1 to Count. Each row
             ' must hold at least three tab-separated fields. For example, "x<TAB>y<TAB>z"
@@ -330,7 +330,7 @@ Partial Public Class CommonModel
             _cacheControl.ReleaseObject(_retSys)
 
             _cacheControl.ReleaseObject(_syslist)
-            _cacheControl.ReleaseObject(_hmCache)
+            _cacheControl.ReleaseObject(_cacheHoliday)
             _cacheControl.DisConnectCache(terminalId)
             _logWriter = Nothing
         End Try
@@ -361,7 +361,7 @@ Partial Public Class CommonModel
         Dim result As String = "5"
 
         Dim _LogWriter As New WebFunction.LogFileFunction()
-        Dim _hmCache As Object = Nothing
+        Dim _cachePostClass As Object = Nothing
         Dim _paramList As CacheActiveX.Syslist = Nothing
         Dim _retInfo As Object = Nothing
 
@@ -379,8 +379,8 @@ Partial Public Class CommonModel
             _paramList.Add(piPostCode)  ' ポストコード
             _paramList.Add(piBaseDate)  ' 基準日
 
-            _hmCache = _cacheControl.Factory.Static("Mst.PostClass")
-            _retInfo = _hmCache.GetAssignPostClass(piSessionId, piModuleName, _paramList)
+            _cachePostClass = _cacheControl.Factory.Static("Mst.PostClass")
+            _retInfo = _cachePostClass.GetAssignPostClass(piSessionId, piModuleName, _paramList)
 
             ' Whatever the back end returns is passed on as text. It is not checked against
             ' the codes 1 to 4.
@@ -391,8 +391,8 @@ Partial Public Class CommonModel
         Finally
             _cacheControl.DisConnectCache(piTerminalId)
 
-            If _hmCache IsNot Nothing Then
-                _cacheControl.ReleaseObject(_hmCache)
+            If _cachePostClass IsNot Nothing Then
+                _cacheControl.ReleaseObject(_cachePostClass)
             End If
 
             If _paramList IsNot Nothing Then
@@ -422,7 +422,7 @@ Partial Public Class CommonModel
             Return result
         End If
 
-        Dim _hmCache As Object = New Object
+        Dim _cacheLibrary As Object = New Object
         Dim _logWriter As New WebFunction.LogFileFunction()
 
         Try
@@ -431,10 +431,10 @@ Partial Public Class CommonModel
             Dim retYoubi As String = String.Empty
 
 
-            _hmCache = _cacheControl.Factory.Static("Cm.Library")
+            _cacheLibrary = _cacheControl.Factory.Static("Cm.Library")
             ' Only the date comes back as the return value. The time and the weekday come back
             ' through the ByRef string arguments of this late-bound call.
-            retDateFormat_nen_tsuki_niti = _hmCache.GetServerDateTime(retTimeFormatu_jikan_fun_byou, retYoubi)
+            retDateFormat_nen_tsuki_niti = _cacheLibrary.GetServerDateTime(retTimeFormatu_jikan_fun_byou, retYoubi)
 
             ' The result has the form "date,time,weekday". It is an empty string on connection
             ' failure or exception, so callers that split on commas must handle the empty
@@ -446,7 +446,7 @@ Partial Public Class CommonModel
             _logWriter.WriteLog(terminalId, LogFileFunction.LogType.FUNCTION_LOG, "CommonModel", "GetServerDateTime", ex.ToString())
             result = String.Empty
         Finally
-            _cacheControl.ReleaseObject(_hmCache)
+            _cacheControl.ReleaseObject(_cacheLibrary)
             _cacheControl.DisConnectCache(terminalId)
             _logWriter = Nothing
             _cacheControl = Nothing
@@ -472,23 +472,23 @@ Partial Public Class CommonModel
             Return result
         End If
 
-        Dim _hmCache As Object = New Object
+        Dim _cacheLibrary As Object = New Object
         Dim _logWriter As New WebFunction.LogFileFunction()
 
         Try
 
-            _hmCache = _cacheControl.Factory.Static("Cm.Library")
+            _cacheLibrary = _cacheControl.Factory.Static("Cm.Library")
             ' changeValue is passed as a string. Per the parameter notes, a negative value
             ' subtracts. For example, interval "D" with changeValue "-1" gives the day before
             ' baseDate.
-            result = _hmCache.DateAdd(baseDate, interval, changeValue)
+            result = _cacheLibrary.DateAdd(baseDate, interval, changeValue)
 
         Catch ex As Exception
             'エラー時の処理
             _logWriter.WriteLog(terminalId, LogFileFunction.LogType.FUNCTION_LOG, "CommonModel", "ChangeDate", ex.ToString())
             result = String.Empty
         Finally
-            _cacheControl.ReleaseObject(_hmCache)
+            _cacheControl.ReleaseObject(_cacheLibrary)
             _cacheControl.DisConnectCache(terminalId)
             _logWriter = Nothing
             _cacheControl = Nothing
@@ -515,22 +515,22 @@ Partial Public Class CommonModel
             Return result
         End If
 
-        Dim _hmCache As Object = New Object
+        Dim _cacheLibrary As Object = New Object
         Dim _logWriter As New WebFunction.LogFileFunction()
 
         Try
 
-            _hmCache = _cacheControl.Factory.Static("Cm.Library")
+            _cacheLibrary = _cacheControl.Factory.Static("Cm.Library")
             ' The result is whatever date string the back end returns for the given direction
             ' and frontFlg. It is empty on connection failure or exception.
-            result = _hmCache.GetDayMoveDate(patientId, baseDate, dayMoveType, frontFlg)
+            result = _cacheLibrary.GetDayMoveDate(patientId, baseDate, dayMoveType, frontFlg)
 
         Catch ex As Exception
             'エラー時の処理
             _logWriter.WriteLog(terminalId, LogFileFunction.LogType.FUNCTION_LOG, "CommonModel", "GetDayMoveDate", ex.ToString())
             result = String.Empty
         Finally
-            _cacheControl.ReleaseObject(_hmCache)
+            _cacheControl.ReleaseObject(_cacheLibrary)
             _cacheControl.DisConnectCache(terminalId)
             _logWriter = Nothing
             _cacheControl = Nothing

@@ -427,19 +427,19 @@ Partial Public Class CommonModel
 
         Try
             Dim retDateFormat_nen_tsuki_niti As String = String.Empty
-            Dim retTimeFormatu_jikan_fun_byou As String = String.Empty
+            Dim retTimeFormat_jikan_fun_byou As String = String.Empty
             Dim retYoubi As String = String.Empty
 
 
             _cacheLibrary = _cacheControl.Factory.Static("Cm.Library")
             ' Only the date comes back as the return value. The time and the weekday come back
             ' through the ByRef string arguments of this late-bound call.
-            retDateFormat_nen_tsuki_niti = _cacheLibrary.GetServerDateTime(retTimeFormatu_jikan_fun_byou, retYoubi)
+            retDateFormat_nen_tsuki_niti = _cacheLibrary.GetServerDateTime(retTimeFormat_jikan_fun_byou, retYoubi)
 
             ' The result has the form "date,time,weekday". It is an empty string on connection
             ' failure or exception, so callers that split on commas must handle the empty
             ' case.
-            result = retDateFormat_nen_tsuki_niti & "," & retTimeFormatu_jikan_fun_byou & "," & retYoubi
+            result = retDateFormat_nen_tsuki_niti & "," & retTimeFormat_jikan_fun_byou & "," & retYoubi
 
         Catch ex As Exception
             'エラー時の処理

@@ -13,7 +13,7 @@ Partial Public Class CommonModel
                                                 ByVal piLstEnviromentSetupItemData As List(Of EnviromentSetupItemData)) As EnviromentSetupDataModel
         Dim returnValue As New EnviromentSetupDataModel
         returnValue.EnviromentSetupList = New List(Of EnviromentSetupItemData)
-        Dim valueErr As LogFileFunction = New LogFileFunction
+        Dim LogFunc As LogFileFunction = New LogFileFunction
         ' Given a value up front so the Finally block has something to pass to ReleaseObject even
         ' when Factory.Static throws.
         Dim objFact As Object = New Object
@@ -35,7 +35,7 @@ Partial Public Class CommonModel
                 returnValue.EnviromentSetupList.Add(item)
             Next
         Catch ex As Exception
-            valueErr.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetEnvironmentSetupDataList", ex.ToString)
+            LogFunc.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetEnvironmentSetupDataList", ex.ToString)
             returnValue.MessageInfo.ErrMsgInfo.Message = ex.ToString
             ' 99 marks an unexpected exception here, as opposed to a connection error code taken
             ' from CacheFunction. A Nothing item list also ends up here.
@@ -45,8 +45,8 @@ Partial Public Class CommonModel
             ' the connection is closed.
             wkCacheObject.ReleaseObject(objFact)
             wkCacheObject.DisConnectCache(piTerminalId) 'CacheObject解放
-            If Not valueErr Is Nothing Then
-                valueErr = Nothing
+            If Not LogFunc Is Nothing Then
+                LogFunc = Nothing
             End If
         End Try
         Return returnValue
@@ -115,7 +115,7 @@ Partial Public Class CommonModel
                                        Optional ByVal piNatMode As String = "0",
                                        Optional ByVal piBaseDate As String = "") As PatientBaseInfoResultModel
         Dim returnValue As New PatientBaseInfoResultModel
-        Dim valueErr As LogFileFunction = New LogFileFunction
+        Dim LogFunc As LogFileFunction = New LogFileFunction
         With returnValue
             .PatientId = piPatientId
             .PatientKanaName = String.Empty
@@ -187,13 +187,13 @@ Partial Public Class CommonModel
                 End With
             End If
         Catch ex As Exception
-            valueErr.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetPatientInfo", ex.ToString)
+            LogFunc.WriteLog(piTerminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetPatientInfo", ex.ToString)
         Finally
             wkCacheObject.ReleaseObject(objFact)
             wkCacheObject.ReleaseObject(objLib)
             wkCacheObject.DisConnectCache(piTerminalId) 'CacheObject解放
-            If Not valueErr Is Nothing Then
-                valueErr = Nothing
+            If Not LogFunc Is Nothing Then
+                LogFunc = Nothing
             End If
         End Try
         Return returnValue

@@ -162,7 +162,7 @@ Partial Public Class CommonModel
                 ' The result is one tab-separated line. Indexes 0 to 16 are read by position, so
                 ' it needs at least 17 fields; with fewer, the index error is caught and logged,
                 ' fields assigned before it keep their values, and RetState stays "ERR".
-                Dim list = getData.ToString.Split(vbTab)
+                Dim list = getData.Split(vbTab)
                 With returnValue
                     .PatientKanaName = list(0)
                     .PatientKanjiName = list(1)

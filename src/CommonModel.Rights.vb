@@ -624,11 +624,11 @@ Partial Public Class CommonModel
                                 piModuleName, wSyslist)
 
             ' データセットの反映
-            Dim wFuncList As RightFunc
+            Dim wRightFunc As RightFunc
             Dim wLine As String
             ' Next returns False after the last row, which ends the loop.
             While wResultSet.Next  '1行ずつデータ取得
-                wFuncList = New RightFunc
+                wRightFunc = New RightFunc
                 wLine = String.Empty
                 ' Column 1 holds a tab-separated line. Field 0 is skipped, field 1 is the code and
                 ' field 2 the name. For example, "k<TAB>F01<TAB>Print" gives code "F01" and name
@@ -636,10 +636,10 @@ Partial Public Class CommonModel
                 wLine = wResultSet.GetData(1).ToString
                 ' A line with fewer than three tab-separated fields throws here. Rows added before
                 ' it stay in RightFuncList, and ErrorHandle becomes 99.
-                wFuncList.RightCode = wLine.Split(vbTab)(1)
-                wFuncList.RightName = wLine.Split(vbTab)(2)
+                wRightFunc.RightCode = wLine.Split(vbTab)(1)
+                wRightFunc.RightName = wLine.Split(vbTab)(2)
                 ' 取得データをモデルのリストへセット
-                wResultList.RightFuncList.Add(wFuncList)
+                wResultList.RightFuncList.Add(wRightFunc)
             End While
 
 

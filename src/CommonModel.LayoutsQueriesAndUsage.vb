@@ -341,23 +341,23 @@ Partial Public Class CommonModel
 
         ' SortedDictionary enumerates pairs in key order, so the same keys and values always
         ' produce the same plain text, and duplicate keys cannot occur.
-        For Each key In piObjData
+        For Each pair In piObjData
 
             If encryptData.Length = 0 Then
-                If key.Value IsNot Nothing Then
+                If pair.Value IsNot Nothing Then
                     ' A half-width '&' inside a key or value is turned into full-width '＆', so
                     ' that splitting on '&' when decrypting gives one piece per pair. The
                     ' full-width character is not turned back after decrypting.
-                    encryptData = key.Key.Replace("&", "＆") & "=" & key.Value.Replace("&", "＆")
+                    encryptData = pair.Key.Replace("&", "＆") & "=" & pair.Value.Replace("&", "＆")
                 Else
                     ' A Nothing value concatenates as an empty string, giving "key=".
-                    encryptData = key.Key.Replace("&", "＆") & "=" & key.Value
+                    encryptData = pair.Key.Replace("&", "＆") & "=" & pair.Value
                 End If
             Else
-                If key.Value IsNot Nothing Then
-                    encryptData = encryptData & "&" & key.Key.Replace("&", "＆") & "=" & key.Value.Replace("&", "＆")
+                If pair.Value IsNot Nothing Then
+                    encryptData = encryptData & "&" & pair.Key.Replace("&", "＆") & "=" & pair.Value.Replace("&", "＆")
                 Else
-                    encryptData = encryptData & "&" & key.Key.Replace("&", "＆") & "=" & key.Value
+                    encryptData = encryptData & "&" & pair.Key.Replace("&", "＆") & "=" & pair.Value
                 End If
             End If
         Next

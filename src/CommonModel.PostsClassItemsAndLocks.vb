@@ -28,10 +28,9 @@ Partial Public Class CommonModel
         'キャッシュ関数
         Dim CacheFunc As New WebFunction.CacheFunction
         'キャッシュにコネクト
-        Dim bRet As Boolean = CacheFunc.ConnectCache(sessionId, terminalId, True)
         ' The early return sits before Try, so no disconnect or release runs after a failed
         ' connect.
-        If bRet = False Then
+        If CacheFunc.ConnectCache(sessionId, terminalId, True) = False Then
             '失敗の場合
             result = 0
             Return result
@@ -116,8 +115,7 @@ Partial Public Class CommonModel
         'キャッシュ関数
         CacheFunc = New WebFunction.CacheFunction
         'キャッシュにコネクト
-        Dim bRet As Boolean = CacheFunc.ConnectCache(sessionId, terminalId, True)
-        If bRet = False Then
+        If CacheFunc.ConnectCache(sessionId, terminalId, True) = False Then
             result = New PostClassResultModel
             With result.LoginCheckResult
                 .ErrorHandle = CacheFunc.ErrorHandle
@@ -226,11 +224,9 @@ Partial Public Class CommonModel
 
         'キャッシュ関数
         Dim cacheFunc As New WebFunction.CacheFunction
-        Dim bRet As Boolean
 
         'キャッシュにコネクト
-        bRet = cacheFunc.ConnectCache(piSessionId, piTerminalId)
-        If bRet = False Then
+        If cacheFunc.ConnectCache(piSessionId, piTerminalId) = False Then
             errMsg.ErrorHandle = cacheFunc.ErrorHandle
             errMsg.ErrMsgInfo = cacheFunc.ErrorMessageInfo
             Return errMsg
@@ -285,11 +281,10 @@ Partial Public Class CommonModel
 
         Try
             'キャッシュにコネクト
-            Dim bRet As Boolean = cacheFunc.ConnectCache(piSessionId, piTerminalId)
             ' The connect sits inside Try, so this Return still runs Finally and DisConnectCache
             ' is called on a failed connect; pResultSet is still Nothing there, so Close and
             ' ReleaseObject are skipped.
-            If bRet = False Then
+            If cacheFunc.ConnectCache(piSessionId, piTerminalId) = False Then
                 result.ErrorMessageInfo.ErrorHandle = cacheFunc.ErrorHandle
                 result.ErrorMessageInfo.ErrMsgInfo = cacheFunc.ErrorMessageInfo
                 Return result
@@ -446,8 +441,7 @@ Partial Public Class CommonModel
         Dim cacheOrder As New CacheActiveX.Syslist
 
         Try
-            Dim bRet As Boolean = cacheFunc.ConnectCache(piSessionId, piTerminalId)
-            If bRet = False Then
+            If cacheFunc.ConnectCache(piSessionId, piTerminalId) = False Then
                 errMsg.ErrorHandle = cacheFunc.ErrorHandle
                 errMsg.ErrMsgInfo = cacheFunc.ErrorMessageInfo
                 ' GoTo leaves from inside Try, so Finally still runs: DisConnectCache is called
@@ -529,8 +523,7 @@ exit_procedure:
         Try
             ' This opens the Im connection, which Finally closes with ImDisConnectCache rather
             ' than DisConnectCache.
-            Dim bRet As Boolean = cacheFunc.ImConnectCache(piSessionId, piTerminalId)
-            If bRet = False Then
+            If cacheFunc.ImConnectCache(piSessionId, piTerminalId) = False Then
                 errMsg.ErrorHandle = cacheFunc.ErrorHandle
                 errMsg.ErrMsgInfo = cacheFunc.ErrorMessageInfo
                 ' As in Lock, the jump out of Try still runs Finally, so ImDisConnectCache runs

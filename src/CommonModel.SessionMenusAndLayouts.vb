@@ -256,7 +256,7 @@ Partial Public Class CommonModel
     ''' <remarks>セットされた印刷履歴情報のVB電文配列を保存（Jqueryから）</remarks>
     Public Function SaveTpPrintCommonJnl(ByVal LoginSid As String, ByVal TerminalId As String, ByVal DeviceType As String, ByVal UserId As String, ByVal ApsrvNow As String, ByVal PrintId As String, ByVal PrintKey As String, ByVal PrintPara As String) As Integer
         Dim LogFunc As LogFileFunction = New LogFileFunction
-        Dim objWay As Object
+        Dim objJnl As Object
         Dim getValue As Integer = 0
         ' Cache Object取得（セッションID指定）
         Dim CacheObject As CacheFunction = New CacheFunction
@@ -264,18 +264,18 @@ Partial Public Class CommonModel
             'キャッシュオブジェクトを取得できなかったときは、処理終了
             Return getValue
         End If
-        objWay = New Object
+        objJnl = New Object
 
         Try
-            objWay = CacheObject.Factory.Static("Tp.CommonPrintJnl")
+            objJnl = CacheObject.Factory.Static("Tp.CommonPrintJnl")
 
             '取得
-            getValue = objWay.SaveJnlData(LoginSid, PrintId, PrintKey, TerminalId, UserId, PrintPara)
+            getValue = objJnl.SaveJnlData(LoginSid, PrintId, PrintKey, TerminalId, UserId, PrintPara)
 
         Catch ex As Exception
             LogFunc.WriteLog(TerminalId, LogFileFunction.LogType.ERR, "CommonModel", "SaveTpPrintCommonJnl", ex.ToString)
         Finally
-            CacheObject.ReleaseObject(objWay)
+            CacheObject.ReleaseObject(objJnl)
             ' Cache Object解放
             CacheObject.DisConnectCache(TerminalId)
             If Not LogFunc Is Nothing Then

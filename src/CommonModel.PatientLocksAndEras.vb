@@ -19,7 +19,7 @@ Partial Public Class CommonModel
         Dim oMsgBoardCount As New MessageBoardCount
         Dim oLogFileFunction As New LogFileFunction
         Dim oCacheFunc As New CacheFunction
-        Dim oChacheObject As Object = Nothing
+        Dim oCacheObject As Object = Nothing
 
         ' The Syslist is created before the Try block, so a failure here reaches the caller
         ' without being logged. It is released in Finally.
@@ -42,14 +42,14 @@ Partial Public Class CommonModel
                     .ErrorMessageInfo.ErrorHandle = oCacheFunc.ErrorHandle
                 End With
                 ' Exit Try still runs Finally, so the disconnect and releases also happen after a
-                ' failed connect, with oChacheObject still Nothing.
+                ' failed connect, with oCacheObject still Nothing.
                 Exit Try
             End If
 
-            oChacheObject = oCacheFunc.Factory.Static("Cm.MessageReceiveData")
+            oCacheObject = oCacheFunc.Factory.Static("Cm.MessageReceiveData")
 
             '件数取得処理処理呼び出し
-            intCountAll = oChacheObject.GetMessageBoardCount(piSessionId,
+            intCountAll = oCacheObject.GetMessageBoardCount(piSessionId,
                                                              piModuleName,
                                                              piPatientId,
                                                              piUseFlg,
@@ -93,8 +93,8 @@ Partial Public Class CommonModel
             oCacheFunc.DisConnectCache(piTerminalId)
             ' This is Nothing when the connect failed or Static threw, so only a created object is
             ' released.
-            If (oChacheObject IsNot Nothing) Then
-                oCacheFunc.ReleaseObject(oChacheObject)
+            If (oCacheObject IsNot Nothing) Then
+                oCacheFunc.ReleaseObject(oCacheObject)
             End If
             oCacheFunc.ReleaseObject(objSysInfo)
             '--- ログクラス初期化 -----------------------------------------

@@ -345,7 +345,7 @@ Partial Public Class CommonModel
                                        ByVal piTerminalId As String,
                                        ByVal piPatientId As String) As Integer
 
-        Dim cf As New WebFunction.LogFileFunction
+        Dim wkLogFunction As New WebFunction.LogFileFunction
         Dim cacheFunc As New WebFunction.CacheFunction
         Dim cacheSts As Object = Nothing
         ' 99 is returned when the connection fails or an exception occurs. Otherwise the value
@@ -354,7 +354,7 @@ Partial Public Class CommonModel
         Try
             '接続
             If cacheFunc.ConnectCache(piSessionId, piTerminalId) = False Then
-                cf.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "AutoOutcomeDisease", "接続エラー")
+                wkLogFunction.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "AutoOutcomeDisease", "接続エラー")
                 Exit Try
             End If
 
@@ -366,14 +366,14 @@ Partial Public Class CommonModel
 
         Catch ex As Exception
 
-            cf.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "AutoOutcomeDisease", ex.Message & ex.ToString)
+            wkLogFunction.WriteLog(piTerminalId, WebFunction.LogFileFunction.LogType.ERR, "CommonModel", "AutoOutcomeDisease", ex.Message & ex.ToString)
 
         Finally
             '接続断
             cacheFunc.DisConnectCache(piTerminalId)
 
             If cacheSts IsNot Nothing Then cacheFunc.ReleaseObject(cacheSts)
-            cf = Nothing
+            wkLogFunction = Nothing
             cacheFunc = Nothing
 
         End Try
@@ -615,7 +615,7 @@ Partial Public Class CommonModel
         Dim cache As WebFunction.CacheFunction = Nothing
 
         Dim sys As CacheActiveX.Syslist = Nothing
-        Dim wirterClass As Object = Nothing
+        Dim libraryClass As Object = Nothing
 
         Try
 
@@ -633,10 +633,10 @@ Partial Public Class CommonModel
             End If
 
             'クラス生成
-            wirterClass = cache.Factory.Static("Pp.Library")
+            libraryClass = cache.Factory.Static("Pp.Library")
 
             '予定患者に変換
-            resultCode = wirterClass.CheckReservePatientId(sessionId, moduleName, patientId, convExc)
+            resultCode = libraryClass.CheckReservePatientId(sessionId, moduleName, patientId, convExc)
             ' True is set only after the back-end call returned. resultCode then holds that
             ' call's value.
             rtn = True
@@ -652,7 +652,7 @@ Partial Public Class CommonModel
             ' cache is Nothing only if its construction inside the Try failed. In that case
             ' there is nothing to release or disconnect.
             If Not IsNothing(cache) Then
-                cache.ReleaseObject(wirterClass)
+                cache.ReleaseObject(libraryClass)
                 cache.DisConnectCache(terminalId)
                 cache = Nothing
             End If

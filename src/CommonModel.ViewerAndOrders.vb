@@ -79,7 +79,6 @@ Partial Public Class CommonModel
 
         Dim paramAry As String()
         Dim wkResult As String
-        Dim wkErrNo As Integer
 
         Try
 
@@ -117,8 +116,6 @@ Partial Public Class CommonModel
             wkSysList.Add(piEndFlg)
 
             wkResult = String.Empty
-
-            wkErrNo = -1
 
             wkOdLibraryClass = wkCacheFunction.Factory.Static("Od.MethodLibrary")
             wkResult = wkOdLibraryClass.GetBootViewCParameter(piSessionId, wkSysList)
@@ -406,7 +403,6 @@ Partial Public Class CommonModel
         Try
             ' A failed connect returns an empty string without writing a log entry.
             If cf.ConnectCache(piSessionId, piTerminalId) = False Then
-                Dim wkErrorStatus As WebFunction.CacheFunction.ErrorStatus = cf.ErrorHandle
                 Exit Try
             End If
 
@@ -465,12 +461,9 @@ Partial Public Class CommonModel
                                ByVal piModuleName As String) As List(Of String)
 
         Dim WkProgressImfo As New List(Of String)
-        Dim rtn As Boolean = True
-        Dim cacheSts As CacheActiveX.Syslist = Nothing
         Dim method As Object = Nothing
         Dim logFunc As New WebFunction.LogFileFunction
         Dim cf As New WebFunction.CacheFunction
-        Dim cm As New CommonModel
         Dim wkAryData As String()
         Try
 
@@ -533,7 +526,6 @@ Partial Public Class CommonModel
                 GeneralReturnDataList.MessageInfo.ErrMsgInfo = cf.ErrorMessageInfo
                 Exit Try
             End If
-            Dim cacheErrNo As String = String.Empty
 
 
             '**************************Syslist作成**************************

@@ -120,7 +120,7 @@ Partial Public Class CommonModel
         Dim cache As New CacheFunction
         Dim oStaffClass As Object = Nothing
 
-        Dim psList As CacheActiveX.Syslist = Nothing
+        Dim oSysList As CacheActiveX.Syslist = Nothing
 
         Try
             If cache.ConnectCache(piSessionId, piTerminalId) = False Then
@@ -131,23 +131,23 @@ Partial Public Class CommonModel
 
             ' The list is created only after a successful connection, so Finally checks it for
             ' Nothing before releasing it.
-            psList = New CacheActiveX.Syslist
-            psList.Add(piUserId)
+            oSysList = New CacheActiveX.Syslist
+            oSysList.Add(piUserId)
 
             oStaffClass = cache.Factory.Static("Sm.Staff")
 
             '職員区分チェック
             rtn = CStr(oStaffClass.CheckDoctorCategory(piSessionId, _
                                                        piModuleName, _
-                                                       psList))
+                                                       oSysList))
 
         Catch ex As Exception
             logger.WriteLog(piTerminalId, LogFileFunction.LogType.ERR,
                             "CommonModel", "CheckDoctorCategory", ex.Message + ex.ToString)
         Finally
             cache.DisConnectCache(piTerminalId)
-            If psList Is Nothing = False Then
-                cache.ReleaseObject(psList)
+            If oSysList Is Nothing = False Then
+                cache.ReleaseObject(oSysList)
             End If
             If oStaffClass Is Nothing = False Then
                 cache.ReleaseObject(oStaffClass)
@@ -486,7 +486,7 @@ Partial Public Class CommonModel
             Return ModelResult
         Else
 
-            Dim objNsScheduleChange As Object = New Object
+            Dim objAuthentication As Object = New Object
             Dim sysList As New CacheActiveX.Syslist
 
             Try
@@ -495,10 +495,10 @@ Partial Public Class CommonModel
                 sysList(2) = piPatientId
                 sysList(3) = piAuthentication
 
-                objNsScheduleChange = cache.Factory.Static("Cm.Authentication")
+                objAuthentication = cache.Factory.Static("Cm.Authentication")
 
                 With ModelResult
-                    .Result = objNsScheduleChange.UpdateAuthentication(sysList).ToString()
+                    .Result = objAuthentication.UpdateAuthentication(sysList).ToString()
                 End With
             Catch ex As Exception
                 'ログファイルへの書き込み
@@ -521,7 +521,7 @@ Partial Public Class CommonModel
             Finally
 
                 cache.ReleaseObject(sysList)
-                cache.ReleaseObject(objNsScheduleChange)
+                cache.ReleaseObject(objAuthentication)
                 cache.DisConnectCache(piTerminalId)
 
                 logger = Nothing
@@ -559,17 +559,17 @@ Partial Public Class CommonModel
             Return ModelResult
         Else
 
-            Dim objNsScheduleChange As Object = New Object
+            Dim objAuthentication As Object = New Object
             Dim sysList As New CacheActiveX.Syslist
 
             Try
                 '引数の設定
                 sysList(1) = piTerminalId
 
-                objNsScheduleChange = cache.Factory.Static("Cm.Authentication")
+                objAuthentication = cache.Factory.Static("Cm.Authentication")
 
                 With ModelResult
-                    .Result = objNsScheduleChange.DeleteAuthentication(sysList).ToString()
+                    .Result = objAuthentication.DeleteAuthentication(sysList).ToString()
                 End With
             Catch ex As Exception
                 'ログファイルへの書き込み
@@ -590,7 +590,7 @@ Partial Public Class CommonModel
             Finally
 
                 cache.ReleaseObject(sysList)
-                cache.ReleaseObject(objNsScheduleChange)
+                cache.ReleaseObject(objAuthentication)
                 cache.DisConnectCache(piTerminalId)
 
                 logger = Nothing
@@ -632,7 +632,7 @@ Partial Public Class CommonModel
             Return ModelResult
         Else
 
-            Dim objNsScheduleChange As Object = New Object
+            Dim objAuthentication As Object = New Object
             Dim sysList As New CacheActiveX.Syslist
 
             Try
@@ -640,10 +640,10 @@ Partial Public Class CommonModel
                 sysList(1) = piTerminalId
                 sysList(2) = piPatientId
 
-                objNsScheduleChange = cache.Factory.Static("Cm.Authentication")
+                objAuthentication = cache.Factory.Static("Cm.Authentication")
 
                 With ModelResult
-                    .Result = objNsScheduleChange.GetAuthentication(sysList).ToString()
+                    .Result = objAuthentication.GetAuthentication(sysList).ToString()
                 End With
             Catch ex As Exception
                 'ログファイルへの書き込み
@@ -664,7 +664,7 @@ Partial Public Class CommonModel
             Finally
 
                 cache.ReleaseObject(sysList)
-                cache.ReleaseObject(objNsScheduleChange)
+                cache.ReleaseObject(objAuthentication)
                 cache.DisConnectCache(piTerminalId)
 
                 logger = Nothing

@@ -338,7 +338,6 @@ Partial Public Class CommonModel
         objSystemPara = New CacheActiveX.Syslist
         objSSLLibrary = New Object
 
-        Dim strPhotoPass As String = String.Empty
         Dim strPatientPhotoPass As String
 
         Try
@@ -543,12 +542,12 @@ Partial Public Class CommonModel
 
             'MCPテーブルのカラムの各値セット
             Dim retSetDocumentCommonLatestManager As Integer = 0
-            Dim retoukStrFileName As String = String.Empty
+            Dim strHeaderFileName As String = String.Empty
 
             objFacade = objCacheFunction.Factory.Static("Nt.DocCommonLatest")
 
             '文書情報を登録する
-            retSetDocumentCommonLatestManager = objFacade.SetDocCommonLatest(piSessionId, "SaveDocAndroid", 1, objSystemPara, objSystemParaOptional, retoukStrFileName)
+            retSetDocumentCommonLatestManager = objFacade.SetDocCommonLatest(piSessionId, "SaveDocAndroid", 1, objSystemPara, objSystemParaOptional, strHeaderFileName)
             If retSetDocumentCommonLatestManager = 0 Then
                 '異常終了
                 objCacheFunction.Factory.TransactionRollBack()
@@ -567,7 +566,7 @@ Partial Public Class CommonModel
                 ' This is the file name handed back by SetDocCommonLatest, so the history entry
                 ' points at the header just written. The history call must stay after that call
                 ' and inside the same transaction.
-                .Add(retoukStrFileName)         'ヘッダファイル名
+                .Add(strHeaderFileName)         'ヘッダファイル名
                 .Add("")                        'プログレス内部コード
             End With
 

@@ -10,13 +10,11 @@ Partial Public Class CommonModel
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function GetAdmissiondata(terminalId As String, sessionId As String, piPatientId As String, piTargetDate As String) As AdmissionDateTime
-        Dim returnData As String = String.Empty
         Dim logFunc As New WebFunction.LogFileFunction
         Dim retData As AdmissionDateTime
         'キャッシュ機能
         Dim cache As New WebFunction.CacheFunction
         Dim wkMoveLibObj As New Object
-        Dim resSet As CacheActiveX.ResultSet = Nothing
 
         ' Created before Try so the caller always gets an object, even when the connection fails
         ' and both fields stay unset.
@@ -82,7 +80,7 @@ Partial Public Class CommonModel
 
         Dim ret As New ResultModel()
         Dim logFunc As New WebFunction.LogFileFunction
-        Dim inPra As New CacheActiveX.Syslist
+        Dim cacheParamList As New CacheActiveX.Syslist
 
         Dim cache As New WebFunction.CacheFunction
 
@@ -97,31 +95,31 @@ Partial Public Class CommonModel
             Return ret
         End If
 
-        Dim wkParaList As New Object
-        Dim outPra As New CacheActiveX.Syslist
+        Dim wkLibObj As New Object
+        Dim itemIdList As New CacheActiveX.Syslist
         ' This list is filled before Try, so an exception here is not caught or logged by this
         ' method.
         For i As Integer = 0 To piItemIdList.Length - 1
-            outPra.Add(piItemIdList(i))
+            itemIdList.Add(piItemIdList(i))
         Next
 
         Try
-            inPra = New CacheActiveX.Syslist
+            cacheParamList = New CacheActiveX.Syslist
 
             ' 共通部分をパラメータ設定
-            inPra.Add(piUserId)
-            inPra.Add(piUniqueCode)
-            inPra.Add(piTargetDate)
-            inPra.Add(piProfileClass)
+            cacheParamList.Add(piUserId)
+            cacheParamList.Add(piUniqueCode)
+            cacheParamList.Add(piTargetDate)
+            cacheParamList.Add(piProfileClass)
             ' Index 5 follows the four Adds above, so the item ID list becomes the fifth
             ' parameter. This index only works because Syslist is 1-based.
-            inPra.ItemList(5) = outPra
+            cacheParamList.ItemList(5) = itemIdList
 
-            wkParaList = cache.Factory.Static("Pp.Library")
+            wkLibObj = cache.Factory.Static("Pp.Library")
 
             ' プログラムコール
             With ret
-                .Result = wkParaList.MakeMyProfileDispItem(piSessionId, piModuleName, inPra).ToString()
+                .Result = wkLibObj.MakeMyProfileDispItem(piSessionId, piModuleName, cacheParamList).ToString()
                 ' The backend signals failure with "0". Both this case and the exception path use
                 ' error handle 99 and look up the display message through MessageFunction.
                 If .Result = "0" Then
@@ -150,9 +148,9 @@ Partial Public Class CommonModel
             '-------------------------------------------------------
             ' オブジェクト破棄
             '-------------------------------------------------------
-            cache.ReleaseObject(wkParaList)
-            cache.ReleaseObject(outPra)
-            cache.ReleaseObject(inPra)
+            cache.ReleaseObject(wkLibObj)
+            cache.ReleaseObject(itemIdList)
+            cache.ReleaseObject(cacheParamList)
 
 
             '-------------------------------------------------------
@@ -286,8 +284,8 @@ Partial Public Class CommonModel
         Dim retList As New List(Of String)
 
         'キャッシュ機能
-        Dim productFunc As New CacheActiveX.Syslist
-        Dim inPra As CacheActiveX.Syslist = Nothing
+        Dim resSet As New CacheActiveX.Syslist
+        Dim cacheParamList As CacheActiveX.Syslist = Nothing
         Dim cache As New WebFunction.CacheFunction
 
         Try
@@ -298,19 +296,19 @@ Partial Public Class CommonModel
                 Exit Try
             End If
 
-            inPra = New CacheActiveX.Syslist
-            inPra = New CacheActiveX.Syslist
+            cacheParamList = New CacheActiveX.Syslist
+            cacheParamList = New CacheActiveX.Syslist
             ' Every entry is passed to the backend in list order. A Nothing list throws, which is
             ' caught and returns an empty list.
             For i As Integer = 0 To paramList.Count - 1
-                inPra.Add(paramList(i))
+                cacheParamList.Add(paramList(i))
             Next
 
             wkMasterLib = cache.Factory.Static("Wk.FlutterWork")
-            productFunc = wkMasterLib.GetFlutterCommonData(piSessionId, inPra)
+            resSet = wkMasterLib.GetFlutterCommonData(piSessionId, cacheParamList)
             ' The backend result is a 1-based Syslist.
-            For index As Integer = 1 To productFunc.Count
-                retList.Add(productFunc(index))
+            For index As Integer = 1 To resSet.Count
+                retList.Add(resSet(index))
             Next
 
         Catch ex As Exception
@@ -325,12 +323,12 @@ Partial Public Class CommonModel
                 cache.ReleaseObject(wkMasterLib)
             End If
 
-            If productFunc IsNot Nothing Then
-                cache.ReleaseObject(productFunc)
+            If resSet IsNot Nothing Then
+                cache.ReleaseObject(resSet)
             End If
 
-            If inPra IsNot Nothing Then
-                cache.ReleaseObject(inPra)
+            If cacheParamList IsNot Nothing Then
+                cache.ReleaseObject(cacheParamList)
             End If
 
             logFunc = Nothing

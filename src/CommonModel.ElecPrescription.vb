@@ -77,7 +77,6 @@ Partial Public Class CommonModel
         Dim cache As New CacheFunction
         Dim obj = Nothing
         Dim paramList As CacheActiveX.Syslist = Nothing
-        Dim RetInt As Integer = 0
 
         Try
             ' A failed connection returns at once with the connection error in MessageInfo; Result
@@ -110,7 +109,7 @@ Partial Public Class CommonModel
             '電子処方印刷可能チェック
             If isTargetPrintElecPrescription(piSessionId, piModuleName, piOrderNo, piTerminalId) = False Then
                 '印刷可能ではない場合、即処理抜ける
-                sendPresResultModel.Result = RetInt.ToString
+                sendPresResultModel.Result = "0"
                 Return sendPresResultModel
             End If
 
@@ -172,7 +171,6 @@ Partial Public Class CommonModel
                                                     ByVal piOrderNo As String, _
                                                     ByVal piTerminalId As String) As Boolean
 
-        Dim resultModel As New ResultModel
         Dim log As New LogFileFunction
         Dim cache As New CacheFunction
 
@@ -231,7 +229,6 @@ Partial Public Class CommonModel
                                                ByVal piModuleName As String, _
                                                ByVal piTerminalId As String) As Boolean
 
-        Dim resultModel As New ResultModel
         Dim log As New LogFileFunction
         Dim cache As New CacheFunction
 
@@ -302,9 +299,7 @@ Partial Public Class CommonModel
             obj = cache.Factory.Static("Od.ElecPreLibrary")
             ' An exception leaves result empty, unlike a connection failure, which returns the
             ' error handle.
-            Dim rtn As String = obj.GetElecPreIssueFormData(orderNo)
-
-            result = rtn
+            result = obj.GetElecPreIssueFormData(orderNo)
 
         Catch ex As Exception
             log.WriteLog(terminalId, LogFileFunction.LogType.ERR, "CommonModel", "GetElecPreIssueFormData", ex.ToString())
@@ -331,7 +326,6 @@ Partial Public Class CommonModel
                                                     ByVal piOrderNo As String, _
                                                     ByVal piTerminalId As String) As String
 
-        Dim resultModel As New ResultModel
         Dim log As New LogFileFunction
         Dim cache As New CacheFunction
 
@@ -383,7 +377,6 @@ Partial Public Class CommonModel
                                                      ByVal piOrderNo As String, _
                                                      ByVal piTerminalId As String) As String
 
-        Dim resultModel As New ResultModel
         Dim log As New LogFileFunction
         Dim cache As New CacheFunction
 

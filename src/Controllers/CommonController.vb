@@ -592,11 +592,11 @@ Namespace Controllers
                 Dim strData As String = oCommonModel.GetEnvironmentSetupData(terminalId, sessionId, "Cm", "GeneralSearch", "UsageHistoryFrequently", "Use", 1)
                 'よく使う履歴区分の設定を取得
                 Dim strClassCodes As String = oCommonModel.GetEnvironmentSetupData(terminalId, sessionId, "Cm", "GeneralSearch", "UsageHistoryFrequently", "Use", 2)
-                Dim clssCodeList As String()
+                Dim classCodeList As String()
                 Dim blnSearchFre As Boolean = True
                 If strClassCodes <> "" Then
-                    clssCodeList = strClassCodes.Split("|")
-                    For Each item As String In clssCodeList
+                    classCodeList = strClassCodes.Split("|")
+                    For Each item As String In classCodeList
                         If itemType = item Then
                             blnSearchFre = False
                             Exit For
@@ -1122,9 +1122,9 @@ Namespace Controllers
             Dim oLogFileRW As WebFunction.LogFileFunction = New WebFunction.LogFileFunction
             Dim oCommonModel As CommonModel = New CommonModel
             Dim lstModel As New List(Of String)
-            Dim oCommn As New WebFunction.CommonFunction(Me)
-            Dim strSession As String = oCommn.SessionId
-            Dim strTerminal As String = oCommn.TerminalId
+            Dim oCommon As New WebFunction.CommonFunction(Me)
+            Dim strSession As String = oCommon.SessionId
+            Dim strTerminal As String = oCommon.TerminalId
             Try
                 oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "GetStaffTagValue", "開始")
                 lstModel = oCommonModel.GetStaffTagValue(strSession, strTerminal, piUserId, piTagName, piTargetDate)
@@ -1138,8 +1138,8 @@ Namespace Controllers
                     oLogFileRW = Nothing
                 End If
 
-                If Not oCommn Is Nothing Then
-                    oCommn = Nothing
+                If Not oCommon Is Nothing Then
+                    oCommon = Nothing
                 End If
 
                 If Not oCommonModel Is Nothing Then
@@ -1869,18 +1869,18 @@ Namespace Controllers
             Dim oLogFileRW As WebFunction.LogFileFunction = New WebFunction.LogFileFunction
             Dim oCommon As WebFunction.CommonFunction = New WebFunction.CommonFunction(Me)
             Dim oCommonModel As CommonModel
-            Dim oProgreeInfo As List(Of String) = New List(Of String)
+            Dim oProgressInfo As List(Of String) = New List(Of String)
 
             oCommonModel = New CommonModel
 
             Try
                 oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "GetProgressImfo", "開始")
 
-                oProgreeInfo = oCommonModel.GetProgressImfo(piSessionId, piTerminalId, piModuleName)
+                oProgressInfo = oCommonModel.GetProgressImfo(piSessionId, piTerminalId, piModuleName)
 
             Catch ex As Exception
                 oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "GetProgressImfo", ex.ToString)
-                oProgreeInfo = Nothing
+                oProgressInfo = Nothing
             Finally
                 oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "GetProgressImfo", "終了")
 
@@ -1898,7 +1898,7 @@ Namespace Controllers
 
             End Try
 
-            Return Json(oProgreeInfo)
+            Return Json(oProgressInfo)
         End Function
         ''' <summary>
         ''' Cache接続確認
@@ -2931,10 +2931,10 @@ Namespace Controllers
         Function GetElecPreIssueFormData(sessionId As String, terminalId As String, deviceType As String, userId As String, orderNo As String) As ActionResult
             Dim oLogFileRW As WebFunction.LogFileFunction = New WebFunction.LogFileFunction
             Dim oCommonModel As CommonModel = New CommonModel
-            Dim lstCalender As String = ""
+            Dim strResult As String = ""
             Try
                 oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "GetElecPreIssueFormData", "開始 LoginSid=" & sessionId & " TerminalId=" & terminalId)
-                lstCalender = oCommonModel.GetElecPreIssueFormData(sessionId, terminalId, orderNo)
+                strResult = oCommonModel.GetElecPreIssueFormData(sessionId, terminalId, orderNo)
             Catch ex As Exception
                 oLogFileRW.WriteLog(terminalId, LogType.ERR, "CommonController", "GetElecPreIssueFormData", ex.ToString)
             Finally
@@ -2947,7 +2947,7 @@ Namespace Controllers
                     oCommonModel = Nothing
                 End If
             End Try
-            Return Json(lstCalender)
+            Return Json(strResult)
         End Function
 
 #End Region

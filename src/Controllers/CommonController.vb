@@ -589,7 +589,7 @@ Namespace Controllers
             Try
                 oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "SearchUsageHistory", "開始 LoginSid=" & sessionId & " TerminalId=" & terminalId)
                 '有効検索区分の設定を取得
-                Dim strData As String = oCommonModel.GetEnvironmentSetupData(terminalId, sessionId, "Cm", "GeneralSearch", "UsageHistoryFrequently", "Use", 1)
+                Dim strUseFrequently As String = oCommonModel.GetEnvironmentSetupData(terminalId, sessionId, "Cm", "GeneralSearch", "UsageHistoryFrequently", "Use", 1)
                 'よく使う履歴区分の設定を取得
                 Dim strClassCodes As String = oCommonModel.GetEnvironmentSetupData(terminalId, sessionId, "Cm", "GeneralSearch", "UsageHistoryFrequently", "Use", 2)
                 Dim classCodeList As String()
@@ -603,7 +603,7 @@ Namespace Controllers
                         End If
                     Next
                 End If
-                If strData = "1" AndAlso blnSearchFre Then
+                If strUseFrequently = "1" AndAlso blnSearchFre Then
                     oReturnModelList = oCommonModel.SearchUsageHistoryFrequently(terminalId, sessionId, moduleName, startRow, userId, itemType, subItemType, targetDate, searchString, privateList, piPatientId)
                 Else
                     oReturnModelList = oCommonModel.SearchUsageHistory(terminalId, sessionId, moduleName, startRow, userId, itemType, subItemType, targetDate, searchString, privateList)
@@ -627,10 +627,10 @@ Namespace Controllers
         Function WriteUsageHistory(terminalId As String, sessionId As String, moduleName As String, userId As String, itemType As String, subItemType As String, itemCode As String, patientId As String, departmentCode As String, inOutClass As String) As ActionResult
             Dim oLogFileRW As WebFunction.LogFileFunction = New WebFunction.LogFileFunction
             Dim oCommonModel As CommonModel = New CommonModel
-            Dim targetDate As Integer
+            Dim nResult As Integer
             Try
                 oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "WriteUsageHistory", "開始 LoginSid=" & sessionId & " TerminalId=" & terminalId)
-                targetDate = oCommonModel.WriteUsageHistoryFrequently(terminalId, sessionId, moduleName, userId, itemType, subItemType, itemCode, Now, patientId, departmentCode, inOutClass)
+                nResult = oCommonModel.WriteUsageHistoryFrequently(terminalId, sessionId, moduleName, userId, itemType, subItemType, itemCode, Now, patientId, departmentCode, inOutClass)
             Catch ex As Exception
                 oLogFileRW.WriteLog(terminalId, LogType.ERR, "CommonController", "WriteUsageHistory", ex.ToString)
             Finally
@@ -643,7 +643,7 @@ Namespace Controllers
                     oCommonModel = Nothing
                 End If
             End Try
-            Return Json(targetDate)
+            Return Json(nResult)
         End Function
 
         <HttpPost()> _
@@ -781,10 +781,10 @@ Namespace Controllers
         Function GetEnvironmentSetupData(terminalId As String, sessionId As String, subId As String, processId As String, sectionId As String, ItemId As String, valueNumber As Integer) As ActionResult
             Dim oLogFileRW As WebFunction.LogFileFunction = New WebFunction.LogFileFunction
             Dim oCommonModel As CommonModel = New CommonModel
-            Dim lstMenu As String = ""
+            Dim strResult As String = ""
             Try
                 oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "GetEnvironmentSetupData", "開始 LoginSid=" & sessionId & " TerminalId=" & terminalId)
-                lstMenu = oCommonModel.GetEnvironmentSetupData(terminalId, sessionId, subId, processId, sectionId, ItemId, valueNumber)
+                strResult = oCommonModel.GetEnvironmentSetupData(terminalId, sessionId, subId, processId, sectionId, ItemId, valueNumber)
             Catch ex As Exception
                 oLogFileRW.WriteLog(terminalId, LogType.ERR, "CommonController", "GetEnvironmentSetupData", ex.ToString)
             Finally
@@ -797,7 +797,7 @@ Namespace Controllers
                     oCommonModel = Nothing
                 End If
             End Try
-            Return Json(lstMenu)
+            Return Json(strResult)
         End Function
 
         ''' <summary>
@@ -811,10 +811,10 @@ Namespace Controllers
         Function GetEnvironmentSetupAllData(terminalId As String, sessionId As String, subId As String, processId As String, sectionId As String, ItemId As String) As ActionResult
             Dim oLogFileRW As WebFunction.LogFileFunction = New WebFunction.LogFileFunction
             Dim oCommonModel As CommonModel = New CommonModel
-            Dim lstMenu As String = ""
+            Dim strResult As String = ""
             Try
                 oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "GetEnvironmentSetupAllData", "開始 LoginSid=" & sessionId & " TerminalId=" & terminalId)
-                lstMenu = oCommonModel.GetEnvironmentSetupAllData(terminalId, sessionId, subId, processId, sectionId, ItemId)
+                strResult = oCommonModel.GetEnvironmentSetupAllData(terminalId, sessionId, subId, processId, sectionId, ItemId)
             Catch ex As Exception
                 oLogFileRW.WriteLog(terminalId, LogType.ERR, "CommonController", "GetEnvironmentSetupAllData", ex.ToString)
             Finally
@@ -827,7 +827,7 @@ Namespace Controllers
                     oCommonModel = Nothing
                 End If
             End Try
-            Return Json(lstMenu)
+            Return Json(strResult)
         End Function
 
         ''' <summary>
@@ -841,10 +841,10 @@ Namespace Controllers
         Function GetElecPreEnvironmentSetupData(terminalId As String, sessionId As String, subId As String, processId As String, sectionId As String, ItemId As String, valueNumber As Integer) As ActionResult
             Dim oLogFileRW As WebFunction.LogFileFunction = New WebFunction.LogFileFunction
             Dim oCommonModel As CommonModel = New CommonModel
-            Dim lstMenu As String = ""
+            Dim strResult As String = ""
             Try
                 oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "GetElecPreEnvironmentSetupData", "開始 LoginSid=" & sessionId & " TerminalId=" & terminalId)
-                lstMenu = oCommonModel.GetElecPreEnvironmentSetupData(terminalId, sessionId, subId, processId, sectionId, ItemId, valueNumber)
+                strResult = oCommonModel.GetElecPreEnvironmentSetupData(terminalId, sessionId, subId, processId, sectionId, ItemId, valueNumber)
             Catch ex As Exception
                 oLogFileRW.WriteLog(terminalId, LogType.ERR, "CommonController", "GetElecPreEnvironmentSetupData", ex.ToString)
             Finally
@@ -857,7 +857,7 @@ Namespace Controllers
                     oCommonModel = Nothing
                 End If
             End Try
-            Return Json(lstMenu)
+            Return Json(strResult)
         End Function
 
         ''' <summary>
@@ -2039,11 +2039,11 @@ Namespace Controllers
 
             Catch ex As Exception
                 oLogFileRW.WriteLog(piTerminalId, LogType.ERR, "CommonController", "GetInPatientDepartment", ex.ToString)
-                Dim obj As New CommonModel
-                oResult.MessageInfo = obj.GetExceptionErrorMessage(piSessionId, piTerminalId, ex.ToString)
+                Dim oErrCommonModel As New CommonModel
+                oResult.MessageInfo = oErrCommonModel.GetExceptionErrorMessage(piSessionId, piTerminalId, ex.ToString)
                 oResult.MessageInfo.ErrorHandle = 99
-                If Not obj Is Nothing Then
-                    obj = Nothing
+                If Not oErrCommonModel Is Nothing Then
+                    oErrCommonModel = Nothing
                 End If
                 Return Json(oResult)
             Finally
@@ -2057,7 +2057,7 @@ Namespace Controllers
         Function AutoOutcomeDisease(piPatientId As String) As ActionResult
             Dim oLogFileRW As WebFunction.LogFileFunction = New WebFunction.LogFileFunction
             Dim oCommonModel As CommonModel = New CommonModel
-            Dim strResult As Integer = 0
+            Dim nResult As Integer = 0
 
             Dim oCommon As WebFunction.CommonFunction = New WebFunction.CommonFunction(Me)
 
@@ -2067,7 +2067,7 @@ Namespace Controllers
             Try
                 oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "AutoOutcomeDisease", "開始")
 
-                strResult = oCommonModel.AutoOutcomeDisease(strSession, "CommonController", strTerminal, piPatientId)
+                nResult = oCommonModel.AutoOutcomeDisease(strSession, "CommonController", strTerminal, piPatientId)
 
             Catch ex As Exception
                 oLogFileRW.WriteLog(strTerminal, LogType.ERR, "CommonController", "AutoOutcomeDisease", ex.ToString)
@@ -2088,7 +2088,7 @@ Namespace Controllers
 
             End Try
 
-            Return Json(strResult)
+            Return Json(nResult)
         End Function
 
         ''' <summary>
@@ -2191,9 +2191,9 @@ Namespace Controllers
 
             Try
                 oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "GetApplicationName", "開始 LoginSid=" & piSessionId & " TerminalId=" & piTerminalId)
-                Dim oCommon As New CommonModel
+                Dim oCommonModel As New CommonModel
                 ' get enviroment setup data
-                strPackageVersion = oCommon.GetEnvironmentSetupAllData(piTerminalId, piSessionId, "Cm", "Package", "Version", "Version")
+                strPackageVersion = oCommonModel.GetEnvironmentSetupAllData(piTerminalId, piSessionId, "Cm", "Package", "Version", "Version")
                 If strPackageVersion.Length > 0 Then
                     '「Cm@Package@Version@Version」の設定値：タブ区切りの２列
                     If strPackageVersion.Split(ControlChars.Tab).Length = 5 Then
@@ -2585,13 +2585,13 @@ Namespace Controllers
             Dim patientId As String = piParameterList(4)
             Dim strCategoryCode As String = piParameterList(5)
             Dim strProblemCode As String = piParameterList(6)
-            Dim oPostResultModel As New ProblemDispNoListModel
+            Dim oResultModel As New ProblemDispNoListModel
 
             Try
                 'ログ出し
                 oLogFileRW.WriteLog(terminalId, LogType.DEBUG, "CommonController", "GetProblemNoListForDocument", "開始")
 
-                oPostResultModel = oCommonModel.GetProblemNoListForDocument(sessionId, moduleName, terminalId, facilityId, patientId, strCategoryCode, strProblemCode)
+                oResultModel = oCommonModel.GetProblemNoListForDocument(sessionId, moduleName, terminalId, facilityId, patientId, strCategoryCode, strProblemCode)
             Catch ex As Exception
                 'ログ出し
                 oLogFileRW.WriteLog(terminalId, LogType.ERR, "CommonController", "GetProblemNoListForDocument", "[例外発生]" + ex.ToString)
@@ -2603,7 +2603,7 @@ Namespace Controllers
                 If Not oCommonModel Is Nothing Then oCommonModel = Nothing
             End Try
 
-            Return Json(oPostResultModel)
+            Return Json(oResultModel)
         End Function
         ''' <summary>
         ''' 西暦を和暦,D-And型に変換する
@@ -2788,11 +2788,11 @@ Namespace Controllers
         Function GetFlutterCommonData(piSessionId As String, piTerminalId As String, piParaInfo As List(Of String)) As ActionResult
             Dim oLogFileRW As WebFunction.LogFileFunction = New WebFunction.LogFileFunction
             Dim oCommonModel As CommonModel = New CommonModel
-            Dim nReturn As List(Of String) = New List(Of String)
+            Dim lstResult As List(Of String) = New List(Of String)
 
             Try
                 oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "GetFlutterCommonData", "開始 : SessionId = " & piSessionId)
-                nReturn = oCommonModel.GetFlutterCommonData(piSessionId, piTerminalId, piParaInfo)
+                lstResult = oCommonModel.GetFlutterCommonData(piSessionId, piTerminalId, piParaInfo)
             Catch ex As Exception
                 oLogFileRW.WriteLog(piTerminalId, LogType.ERR, "CommonController", "GetFlutterCommonData", ex.ToString)
             Finally
@@ -2806,7 +2806,7 @@ Namespace Controllers
                 End If
             End Try
 
-            Return Json(nReturn)
+            Return Json(lstResult)
         End Function
         ''' <summary>
         ''' setFlutterMapDataを取得する
@@ -2838,11 +2838,11 @@ Namespace Controllers
         Function GetFlutterMapData(piSessionId As String, piTerminalId As String, key As String) As ActionResult
             Dim oLogFileRW As WebFunction.LogFileFunction = New WebFunction.LogFileFunction
             Dim oCommonModel As CommonModel = New CommonModel
-            Dim nReturn As String = String.Empty
+            Dim strResult As String = String.Empty
 
             Try
                 oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "GetFlutterCommonData", "開始 : SessionId = " & piSessionId)
-                nReturn = oCommonModel.GetFlutterMapData(piSessionId, piTerminalId, key)
+                strResult = oCommonModel.GetFlutterMapData(piSessionId, piTerminalId, key)
             Catch ex As Exception
                 oLogFileRW.WriteLog(piTerminalId, LogType.ERR, "CommonController", "GetFlutterCommonData", ex.ToString)
             Finally
@@ -2856,7 +2856,7 @@ Namespace Controllers
                 End If
             End Try
 
-            Return Json(nReturn)
+            Return Json(strResult)
         End Function
 
 #End Region
@@ -2974,11 +2974,11 @@ Namespace Controllers
                 Return Json(oNowDateTimeModel)
             Catch ex As Exception
                 oLogFileRW.WriteLog(strTerminal, LogType.ERR, "CommonController", "GetNowDate", ex.ToString())
-                Dim obj As New CommonModel
-                oNowDateTimeModel.MessageInfo = obj.GetExceptionErrorMessage(strSession, strTerminal, ex.ToString)
+                Dim oErrCommonModel As New CommonModel
+                oNowDateTimeModel.MessageInfo = oErrCommonModel.GetExceptionErrorMessage(strSession, strTerminal, ex.ToString)
                 oNowDateTimeModel.MessageInfo.ErrorHandle = 99
-                If Not obj Is Nothing Then
-                    obj = Nothing
+                If Not oErrCommonModel Is Nothing Then
+                    oErrCommonModel = Nothing
                 End If
                 If Not oCommon Is Nothing Then
                     oCommon = Nothing

@@ -677,7 +677,6 @@ Namespace Controllers
 
         <HttpPost()> _
         Function GetCookieAll() As ActionResult
-            Dim retValue As Integer = 0
             Dim myCookie As HttpCookie = New HttpCookie("LoginSettings")
 
             Try
@@ -1672,7 +1671,6 @@ Namespace Controllers
         Function GetPost(terminalId As String, sessionId As String, moduleName As String, startRow As Integer, postClass As String, startDate As String, endDate As String) As ActionResult
             Dim oLogFileRW As WebFunction.LogFileFunction = New WebFunction.LogFileFunction
             Dim oCommonModel As CommonModel = New CommonModel
-            Dim strSession As String = sessionId
             Dim strTerminal As String = terminalId
             Dim oPostResultModelList As New List(Of PostClassResultModel)
 
@@ -2024,7 +2022,6 @@ Namespace Controllers
                                         piDate As String, piTime As String, piPatientID As String) As ActionResult
             Dim oLogFileRW As New WebFunction.LogFileFunction
             Dim oCommonModel As CommonModel
-            Dim strResult As String = ""
             Dim oResult As GeneralReturnDataModel = New GeneralReturnDataModel
             oCommonModel = New CommonModel
 
@@ -2184,7 +2181,6 @@ Namespace Controllers
             Dim resultList As List(Of String)
             Dim strPackageVersion As String
             Dim oXmlFileRW As WebFunction.XmlFileFunction = New WebFunction.XmlFileFunction
-            Dim strAppName As String = String.Empty
             ' Name and version, each "" until read; a blank follows them.
             resultList = New List(Of String) From {"", ""}
 
@@ -2906,7 +2902,6 @@ Namespace Controllers
                                     piUserId As String, piOrderNo As String, piPrintId As String, piOtherInfo As String) As ActionResult
             Dim oLogFileRW As WebFunction.LogFileFunction = New WebFunction.LogFileFunction
             Dim oCommon As WebFunction.CommonFunction = New WebFunction.CommonFunction(Me)
-            Dim strDeviceType As String = oCommon.DeviceType
             Dim oCommonModel As CommonModel = New CommonModel
             Dim nReturn As Integer = 0
             oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "UpdateOrderPrintFlg",
@@ -2964,7 +2959,6 @@ Namespace Controllers
             Dim oCommon As WebFunction.CommonFunction = New WebFunction.CommonFunction(Me)
             Dim strSession As String = oCommon.SessionId
             Dim strTerminal As String = oCommon.TerminalId
-            Dim strUserId As String = oCommon.UserId
             Dim oNowDateTimeModel As New NowDateTimeModel()
 
             oLogFileRW.WriteLog(strTerminal, LogType.DEBUG, "CommonController", "GetNowDate", "開始")

@@ -26,15 +26,15 @@ Namespace Controllers
                 ViewData("Qdata") = getData 'クエリ値
                 'クエリ文字列をハッシュテーブルに格納
                 Dim htQueryString As Hashtable = New Hashtable
-                Dim piDeviceType As String = CMModeType.WebCm
+                Dim strDeviceType As String = CMModeType.WebCm
                 If getData <> "" Then
                     'クエリー文字列の中に端末IDがあった場合SessionIdとセットで返す。
-                    Dim piModel As CommonModel = New CommonModel
+                    Dim comModel As CommonModel = New CommonModel
                     'クエリー文字列を取得する
-                    htQueryString = piModel.GetDcryptQueryString(getVal, getData)
-                    piDeviceType = htQueryString("DeviceType").ToString()
-                    If Not piModel Is Nothing Then
-                        piModel = Nothing
+                    htQueryString = comModel.GetDcryptQueryString(getVal, getData)
+                    strDeviceType = htQueryString("DeviceType").ToString()
+                    If Not comModel Is Nothing Then
+                        comModel = Nothing
                     End If
                 End If
                 If Not htQueryString Is Nothing Then
@@ -43,14 +43,14 @@ Namespace Controllers
                     htQueryString = Nothing
                 End If
                 'モバイル画面レイアウト設定の場合
-                If piDeviceType = CMModeType.smp OrElse piDeviceType = CMModeType.imp Then
+                If strDeviceType = CMModeType.smp OrElse strDeviceType = CMModeType.imp Then
                     ViewData("MobileMode") = 1
                 Else
                     ViewData("MobileMode") = 0
                 End If
                 ViewData("expirationDate") = 0 ' ログインの時チェック)
                 ' 制限開始日を条件に加えるかどうか
-                Dim objMsg As New LogFileFunction
+                Dim objLogFile As New LogFileFunction
                 Dim objCommon As New CommonModel
                 Dim setUp As String = String.Empty
                 Dim htResult As Hashtable = If(getData <> "", objCommon.GetDcryptQueryString(getVal, getData), New Hashtable)
@@ -67,10 +67,10 @@ Namespace Controllers
                     End If
                 Catch ex As Exception
                     ' エラーの場合はログ書き込みを行う
-                    objMsg.WriteLog(strTerminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "MessageEntry", ex.ToString)
+                    objLogFile.WriteLog(strTerminalId, LogFileFunction.LogType.ERR, "MessageEntryController", "MessageEntry", ex.ToString)
                 Finally
-                    If Not objMsg Is Nothing Then
-                        objMsg = Nothing
+                    If Not objLogFile Is Nothing Then
+                        objLogFile = Nothing
                     End If
                     If Not objCommon Is Nothing Then
                         objCommon = Nothing

@@ -86,7 +86,7 @@ Namespace Controllers
             Dim terminalId As String = commFnc.TerminalId
             ' CmMessageModel
             Dim msgModel As New CmMessageModel
-            Dim strStoreManagerName As String = String.Empty
+            Dim strDestinationName As String = String.Empty
 
             Try
                 ' Entries from this action are logged under the name
@@ -96,7 +96,7 @@ Namespace Controllers
                                    "CmMessageBoardListController", _
                                    "GetDestinationName", _
                                    "開始 : SessionId = " & sessionId)
-                strStoreManagerName = msgModel.GetDestinationName(terminalId, sessionId, piModuleName)
+                strDestinationName = msgModel.GetDestinationName(terminalId, sessionId, piModuleName)
             Catch ex As Exception
                 logAccess.WriteLog(terminalId, _
                                    WebFunction.LogFileFunction.LogType.ERR, _
@@ -105,7 +105,7 @@ Namespace Controllers
                                    ex.ToString)
                 ' On any failure the client receives the string "99" in place of a name, so
                 ' callers must treat "99" as the error marker.
-                strStoreManagerName = "99"
+                strDestinationName = "99"
             Finally
                 ' This runs on success and on failure alike, so every start entry gets a matching
                 ' end entry.
@@ -127,7 +127,7 @@ Namespace Controllers
             End Try
             ' Json without JsonRequestBehavior.AllowGet rejects GET requests, so this and the
             ' other JSON actions answer only POST.
-            Return Json(strStoreManagerName)
+            Return Json(strDestinationName)
         End Function
 
         ''' <summary>

@@ -58,14 +58,14 @@ Public Class LockInfoModel
             With .ErrMsgInfo
                 .MsgId = String.Empty
                 .Message = String.Empty
-                .FontSize = 0
-                .FontColor = 0
-                .Icon = 1     ' いまのところOK
+                .FontSize = MessageInfo.FontSizeType.Normal
+                .FontColor = MessageInfo.FontColorType.Black
+                .Icon = MessageInfo.IconType.Info     ' いまのところOK
                 .BottonCount = 1
                 .BottonCaption(0) = "OK"
                 .BottonCaption(1) = String.Empty
                 .BottonCaption(2) = String.Empty
-                .MessageType = 0
+                .MessageType = MessageInfo.MsgType.Normal
                 .BottonFocus = 1
             End With
         End With

@@ -21,9 +21,9 @@ Public Class ReGetMessageTabInfo
 			If disposing Then
 				Try
 					If Not Me._MessageListList Is Nothing Then
-						For Each mClass As MessageList In Me._MessageListList
-							If Not mClass Is Nothing Then
-								mClass = Nothing
+						For Each message As MessageList In Me._MessageListList
+							If Not message Is Nothing Then
+								message = Nothing
 							End If
 						Next
 

@@ -13,7 +13,7 @@ Partial Public Class CmMessageModel
     ''' <returns></returns>
     Public Function UpdateAddressGroupDispNo(ByVal terminalId As String, ByVal sessionId As String, ByVal addressGroupIdList As String) As Integer
         Dim factory As CacheFunction
-        Dim cmMessageData As Object = Nothing
+        Dim addressGroupData As Object = Nothing
 
         Dim errorNumber As Integer
         Dim methodResult As Integer
@@ -34,9 +34,9 @@ Partial Public Class CmMessageModel
             ' トランザクションの開始
             factory.Factory.TransactionStart()
 
-            cmMessageData = factory.Factory.Static("Mst.AddressGroup")
+            addressGroupData = factory.Factory.Static("Mst.AddressGroup")
             ' Static returns Object, so this call is late-bound and resolved at run time.
-            errorNumber = cmMessageData.UpdateDispNo(sessionId, addressGroupIdList)
+            errorNumber = addressGroupData.UpdateDispNo(sessionId, addressGroupIdList)
 
             methodResult = errorNumber
 
@@ -59,9 +59,9 @@ Partial Public Class CmMessageModel
             ' server call. The caller cannot tell these apart.
             methodResult = 0
         Finally
-            ' This runs on every path after connecting. cmMessageData is still Nothing if Static
+            ' This runs on every path after connecting. addressGroupData is still Nothing if Static
             ' was never reached.
-            factory.ReleaseObject(cmMessageData)
+            factory.ReleaseObject(addressGroupData)
         End Try
 
         factory.DisConnectCache(terminalId)
@@ -270,16 +270,16 @@ Partial Public Class CmMessageModel
         Dim wkAddressGroupName As String
         Dim wkAddressName As String
         Dim readDate As String
-        Dim dataReadFlg As Integer
-        Dim dataReadFlgCount As Integer = 0
-        Dim execFlg As Integer
+        Dim receiveCount As Integer
+        Dim messageCount As Integer = 0
+        Dim parentIndex As Integer
         Dim messageSendProcess As List(Of MessageProcessDataResultModel)
         Dim processArray() As String
         Dim processExecFlg As Integer = 0
-        Dim processExecFlgCount As Integer = 0
+        Dim readFlgSum As Integer = 0
         Dim messageProcessDataResultModel As MessageProcessDataResultModel
         Dim messageRecordNum As Integer
-        Dim messageProcessDataArray() As String
+        Dim receiveDataArray() As String
         Dim wkDateTime As String
 
         listInstance = New List(Of MessageSendDetailDataListResultModel)()
@@ -337,9 +337,9 @@ Partial Public Class CmMessageModel
                 ' Column 0 of the sent-message row is not read. The message number comes from
                 ' column 1 and keys both inner queries.
                 messageNo = dataArray(1)
-                execFlg = 0
+                parentIndex = 0
                 dataCount = dataCount + 1
-                dataReadFlgCount = dataReadFlgCount + 1
+                messageCount = messageCount + 1
 
                 messageSendDetailDataListResultModel = New MessageSendDetailDataListResultModel()
                 With messageSendDetailDataListResultModel
@@ -415,55 +415,55 @@ Partial Public Class CmMessageModel
                 'プロセスデータ取得終わり
                 listInstance.Insert(dataCount - 1, messageSendDetailDataListResultModel)
 
-                execFlg = dataCount - 1
+                parentIndex = dataCount - 1
 
                 wkAddressName = ""
                 wkAddressGroupName = ""
                 readDate = ""
                 receiveResultSet.Execute(messageNo, receiveParam)
-                dataReadFlg = 0
-                processExecFlgCount = 0
+                receiveCount = 0
+                readFlgSum = 0
 
                 Do Until receiveResultSet.Next <> True
 
                     execData = receiveResultSet.GetData(1).ToString()
-                    messageProcessDataArray = execData.Split(vbTab)
+                    receiveDataArray = execData.Split(vbTab)
                     dataCount = dataCount + 1
-                    dataReadFlg = dataReadFlg + 1
+                    receiveCount = receiveCount + 1
 
                     messageSendDetailDataListResultModel = New MessageSendDetailDataListResultModel()
                     With messageSendDetailDataListResultModel
                         .RowCount = dataCount
-                        .MessageNo = messageProcessDataArray(0)
-                        .PatientId = messageProcessDataArray(1)
-                        .PatientName = messageProcessDataArray(2)
-                        .Importance = CType(messageProcessDataArray(3), Integer)
-                        .ImportanceName = messageProcessDataArray(4)
-                        .Subject = messageProcessDataArray(5)
-                        .BodyText = messageProcessDataArray(6)
-                        .LimitDate = CType(messageProcessDataArray(7), Integer)
-                        .ReadRequestFlg = CType(messageProcessDataArray(8), Integer)
-                        .CreationInfo = SetRevisionInfo(messageProcessDataArray(9))
-                        .AddressId = messageProcessDataArray(10)
-                        .AddressName = messageProcessDataArray(11)
-                        .AddressGroupClass = CType(messageProcessDataArray(12), Integer)
-                        .AddressGroupClassName = messageProcessDataArray(13)
-                        .AddressGroupId = messageProcessDataArray(14)
-                        .AddressGroupName = messageProcessDataArray(15)
-                        .ReadFlg = CType(messageProcessDataArray(16), Integer)
-                        .ReadInfo = SetRevisionInfo(messageProcessDataArray(17))
-                        .ArchiveFlg = CType(messageProcessDataArray(18), Integer)
-                        .ArchiveInfo = SetRevisionInfo(messageProcessDataArray(19))
-                        .ReplyFlg = CType(messageProcessDataArray(20), Integer)
-                        .ForwardFlg = CType(messageProcessDataArray(21), Integer)
-                        .ForwardSourceMessageNo = messageProcessDataArray(22)
-                        .ProcessCount = CType(messageProcessDataArray(23), Integer)
-                        .ExistUnprocessed = CType(messageProcessDataArray(24), Integer)
-                        .DelFlg = CType(messageProcessDataArray(25), Integer)
+                        .MessageNo = receiveDataArray(0)
+                        .PatientId = receiveDataArray(1)
+                        .PatientName = receiveDataArray(2)
+                        .Importance = CType(receiveDataArray(3), Integer)
+                        .ImportanceName = receiveDataArray(4)
+                        .Subject = receiveDataArray(5)
+                        .BodyText = receiveDataArray(6)
+                        .LimitDate = CType(receiveDataArray(7), Integer)
+                        .ReadRequestFlg = CType(receiveDataArray(8), Integer)
+                        .CreationInfo = SetRevisionInfo(receiveDataArray(9))
+                        .AddressId = receiveDataArray(10)
+                        .AddressName = receiveDataArray(11)
+                        .AddressGroupClass = CType(receiveDataArray(12), Integer)
+                        .AddressGroupClassName = receiveDataArray(13)
+                        .AddressGroupId = receiveDataArray(14)
+                        .AddressGroupName = receiveDataArray(15)
+                        .ReadFlg = CType(receiveDataArray(16), Integer)
+                        .ReadInfo = SetRevisionInfo(receiveDataArray(17))
+                        .ArchiveFlg = CType(receiveDataArray(18), Integer)
+                        .ArchiveInfo = SetRevisionInfo(receiveDataArray(19))
+                        .ReplyFlg = CType(receiveDataArray(20), Integer)
+                        .ForwardFlg = CType(receiveDataArray(21), Integer)
+                        .ForwardSourceMessageNo = receiveDataArray(22)
+                        .ProcessCount = CType(receiveDataArray(23), Integer)
+                        .ExistUnprocessed = CType(receiveDataArray(24), Integer)
+                        .DelFlg = CType(receiveDataArray(25), Integer)
                         ' Every recipient row is given the parent's process list rather than one
                         ' of its own.
                         .ProcessList = messageSendProcess
-                        .LimitStartDate = CType(messageProcessDataArray(32), Integer)
+                        .LimitStartDate = CType(receiveDataArray(32), Integer)
                     End With
 
                     ' A separator is added only once something has been accumulated. Empty names
@@ -495,36 +495,36 @@ Partial Public Class CmMessageModel
                     End If
 
                     ' This sums the ReadFlg column per recipient. Against the recipient count in
-                    ' dataReadFlg, the result is 0 when the sum is zero, 1 when it is below the
+                    ' receiveCount, the result is 0 when the sum is zero, 1 when it is below the
                     ' count, and 2 when it equals it. For example, 4 recipients with 1 read give
                     ' readcheckFlg 1.
-                    processExecFlgCount = processExecFlgCount + messageProcessDataArray(16)
+                    readFlgSum = readFlgSum + receiveDataArray(16)
                     listInstance.Insert(dataCount - 1, messageSendDetailDataListResultModel)
                 Loop
                 receiveResultSet.Close()
 
                 ' The parent row gets the comma-joined group names, recipient names and read times
                 ' of all its recipients. With no recipients these stay empty strings.
-                listInstance(execFlg).AddressGroupName = wkAddressGroupName
-                listInstance(execFlg).AddressName = wkAddressName
-                listInstance(execFlg).ReadInfo.DateTime = readDate
+                listInstance(parentIndex).AddressGroupName = wkAddressGroupName
+                listInstance(parentIndex).AddressName = wkAddressName
+                listInstance(parentIndex).ReadInfo.DateTime = readDate
 
-                If processExecFlgCount = 0 Then
-                    listInstance(execFlg).readcheckFlg = 0
-                ElseIf dataReadFlg > processExecFlgCount Then
-                    listInstance(execFlg).readcheckFlg = 1
-                ElseIf dataReadFlg = processExecFlgCount Then
-                    listInstance(execFlg).readcheckFlg = 2
+                If readFlgSum = 0 Then
+                    listInstance(parentIndex).readcheckFlg = 0
+                ElseIf receiveCount > readFlgSum Then
+                    listInstance(parentIndex).readcheckFlg = 1
+                ElseIf receiveCount = readFlgSum Then
+                    listInstance(parentIndex).readcheckFlg = 2
                 End If
-                ' This reset has no effect on the next message, because execFlg is set again
+                ' This reset has no effect on the next message, because parentIndex is set again
                 ' before it is read.
-                execFlg = 0
+                parentIndex = 0
 
-                ' Only parent rows count toward this limit, because dataReadFlgCount is
+                ' Only parent rows count toward this limit, because messageCount is
                 ' incremented once per sent message. The result holds at most 100 messages, each
                 ' followed by all of its recipient rows, so the list can be longer than 100
                 ' entries.
-                If dataReadFlgCount >= 100 Then
+                If messageCount >= 100 Then
                     Exit Do
                 End If
             Loop

@@ -133,16 +133,16 @@ Partial Public Class CmMessageModel
                     'キャッシュ検索
                     processResultSet.Execute(messageNo)
                     'レスポンスデータ設定(2)
-                    Dim index2 As Integer = 0
+                    Dim processIndex As Integer = 0
                     While (processResultSet.Next())
 
                         'データが取得できた場合
                         Dim processData As String = processResultSet.GetData(1).ToString()
                         aryProcessData = processData.Split(CChar(vbTab))
 
-                        Dim resultModel1 As New MessageProcessDataResultModel
+                        Dim processModel As New MessageProcessDataResultModel
 
-                        With resultModel1
+                        With processModel
                             .MessageNo = aryProcessData(0)
                             .ProcessSeq = CInt(aryProcessData(1))
                             .ActivityType = CInt(aryProcessData(2))
@@ -159,24 +159,24 @@ Partial Public Class CmMessageModel
                         End With
 
                         'レスポンスデータ設定(2)
-                        .ProcessList.Insert(index2, resultModel1)
-                        index2 += 1
+                        .ProcessList.Insert(processIndex, processModel)
+                        processIndex += 1
                     End While
                     processResultSet.Close()
 
                     'キャッシュ検索
                     receiveResultSet.Execute(messageNo, receiveSegment)
                     'レスポンスデータ設定(3)
-                    Dim index3 As Integer = 0
+                    Dim receiveIndex As Integer = 0
                     While (receiveResultSet.Next())
 
                         'データが取得できた場合
                         Dim receiveData As String = receiveResultSet.GetData(1).ToString()
                         aryReceiveData = receiveData.Split(CChar(vbTab))
 
-                        Dim resultModel2 As New MessageReceiveDataResultModel
+                        Dim receiveModel As New MessageReceiveDataResultModel
 
-                        With resultModel2
+                        With receiveModel
                             ' Only the address columns 10 to 15 of each recipient row are
                             ' used. They sit at the same positions as in the unsorted receive
                             ' list.
@@ -189,8 +189,8 @@ Partial Public Class CmMessageModel
                         End With
 
                         'レスポンスデータ設定(3)
-                        .ReceiveList.Insert(index3, resultModel2)
-                        index3 += 1
+                        .ReceiveList.Insert(receiveIndex, receiveModel)
+                        receiveIndex += 1
                     End While
                     receiveResultSet.Close()
 
@@ -503,16 +503,16 @@ Partial Public Class CmMessageModel
                     'キャッシュ検索
                     processResultSet.Execute(messageNo)
                     'レスポンスデータ設定(2) 
-                    Dim index2 As Integer = 0
+                    Dim processIndex As Integer = 0
                     While (processResultSet.Next())
 
                         'データが取得できた場合
                         Dim processData As String = processResultSet.GetData(1).ToString()
                         aryProcessData = processData.Split(CChar(vbTab))
 
-                        Dim resultModel1 As New MessageProcessDataResultModel
+                        Dim processModel As New MessageProcessDataResultModel
 
-                        With resultModel1
+                        With processModel
                             .MessageNo = aryProcessData(0)
                             .ProcessSeq = CInt(aryProcessData(1))
                             .ActivityType = CInt(aryProcessData(2))
@@ -530,8 +530,8 @@ Partial Public Class CmMessageModel
                         End With
 
                         'レスポンスデータ設定(2)
-                        .ProcessList.Insert(index2, resultModel1)
-                        index2 += 1
+                        .ProcessList.Insert(processIndex, processModel)
+                        processIndex += 1
                     End While
                     processResultSet.Close()
                 End With
@@ -691,8 +691,8 @@ Partial Public Class CmMessageModel
         Dim log As WebFunction.LogFileFunction
         Dim errNo As String = String.Empty
         Dim segment As CacheActiveX.Syslist = Nothing
-        Dim segment1 As CacheActiveX.Syslist = Nothing
-        Dim className As Object = Nothing
+        Dim manageSegment As CacheActiveX.Syslist = Nothing
+        Dim stampData As Object = Nothing
 
         Dim functionReturn As Boolean = cache.ConnectCache(sessionId, terminalId, True)
         ' A failed connection returns the empty string without logging or opening a
@@ -720,8 +720,8 @@ Partial Public Class CmMessageModel
                 .Add(readRequestFlg.ToString)
                 .Add(processInfo)
             End With
-            segment1 = New CacheActiveX.Syslist
-            With segment1
+            manageSegment = New CacheActiveX.Syslist
+            With manageSegment
                 .Add(stampCategory)
                 .Add(parentId)
                 .Add(stampManageName)
@@ -729,11 +729,11 @@ Partial Public Class CmMessageModel
             End With
 
 
-            ' className is typed Object, so SetData is bound late at run time and its argument
+            ' stampData is typed Object, so SetData is bound late at run time and its argument
             ' list is not checked at compile time.
-            className = cache.Factory.Static("St.MessageStampData")
+            stampData = cache.Factory.Static("St.MessageStampData")
 
-            errNo = className.SetData(sessionId, segment, segment1)
+            errNo = stampData.SetData(sessionId, segment, manageSegment)
 
 
             ' A non-empty result from SetData is treated as success and committed. An empty
@@ -757,8 +757,8 @@ Partial Public Class CmMessageModel
             errNo = String.Empty
         Finally
             cache.ReleaseObject(segment)
-            cache.ReleaseObject(segment1)
-            cache.ReleaseObject(className)
+            cache.ReleaseObject(manageSegment)
+            cache.ReleaseObject(stampData)
         End Try
 
         cache.DisConnectCache(terminalId)

@@ -46,44 +46,44 @@ Partial Public Class CommonModel
             Return result
         End If
 
-        Dim ret As Object
-        ' Starting ret as a plain object keeps it non-Nothing in the Finally block when an
+        Dim objStampData As Object
+        ' Starting objStampData as a plain object keeps it non-Nothing in the Finally block when an
         ' exception comes before the Static call.
-        ret = New Object
-        Dim retList As Syslist
-        Dim retDetailList As Syslist
+        objStampData = New Object
+        Dim stampSysList As Syslist
+        Dim detailSysList As Syslist
         ' Both lists are created before the Try so the Finally block always hands a
         ' non-Nothing object to ReleaseObject, even if the Try fails on its first line.
-        retList = New CacheActiveX.Syslist
-        retDetailList = New CacheActiveX.Syslist
+        stampSysList = New CacheActiveX.Syslist
+        detailSysList = New CacheActiveX.Syslist
         Try
             '----------------------------'
             ' 入力データ一段目（基本）のリスト検索用ｵﾌﾞｼﾞｪｸﾄ作成
             '----------------------------'
-            cache.ReleaseObject(retList)
-            retList = New CacheActiveX.Syslist
+            cache.ReleaseObject(stampSysList)
+            stampSysList = New CacheActiveX.Syslist
             ' An empty stampList sends an empty Syslist. A Nothing list throws here and is
             ' reported through the Catch as error 99.
             For stampCnt As Integer = 0 To stampList.Count - 1
-                retList.Add(stampList(stampCnt))
+                stampSysList.Add(stampList(stampCnt))
             Next
 
             '----------------------------'
             ' 入力データ二段目（詳細）のリスト検索用ｵﾌﾞｼﾞｪｸﾄ作成
             '----------------------------'
-            cache.ReleaseObject(retDetailList)
-            retDetailList = New CacheActiveX.Syslist
+            cache.ReleaseObject(detailSysList)
+            detailSysList = New CacheActiveX.Syslist
             For detailCnt As Integer = 0 To detailList.Count - 1
-                retDetailList.Add(detailList(detailCnt))
+                detailSysList.Add(detailList(detailCnt))
             Next
 
             '----------------------------'
             ' ｽﾀﾝﾌﾟ情報の保存処理(Stamp/StampData)　'[DataModify]'
             '----------------------------'
-            ret = cache.Factory.[Static]("St.StampData")
-            ' ret is late-bound, so this call is resolved at run time. If the server returns
+            objStampData = cache.Factory.[Static]("St.StampData")
+            ' objStampData is late-bound, so this call is resolved at run time. If the server returns
             ' Nothing, ToString throws and the Catch reports error 99.
-            result.Result = ret.SaveStamp(sessionId, moduleName, pathFlg, retList, retDetailList).ToString()
+            result.Result = objStampData.SaveStamp(sessionId, moduleName, pathFlg, stampSysList, detailSysList).ToString()
 
             ' 取得エラーならば
             If result.Result.Length = 0 Then
@@ -114,9 +114,9 @@ Partial Public Class CommonModel
         Finally
             ' This runs after success, an empty result or an exception alike. Here the objects
             ' are released before the disconnect.
-            cache.ReleaseObject(ret)
-            cache.ReleaseObject(retList)
-            cache.ReleaseObject(retDetailList)
+            cache.ReleaseObject(objStampData)
+            cache.ReleaseObject(stampSysList)
+            cache.ReleaseObject(detailSysList)
             cache.DisConnectCache(terminalId)
 
             logFunc = Nothing

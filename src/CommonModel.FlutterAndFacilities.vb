@@ -297,7 +297,6 @@ Partial Public Class CommonModel
             End If
 
             cacheParamList = New CacheActiveX.Syslist
-            cacheParamList = New CacheActiveX.Syslist
             ' Every entry is passed to the backend in list order. A Nothing list throws, which is
             ' caught and returns an empty list.
             For i As Integer = 0 To paramList.Count - 1

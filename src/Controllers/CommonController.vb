@@ -2036,12 +2036,8 @@ Namespace Controllers
 
             Catch ex As Exception
                 oLogFileRW.WriteLog(piTerminalId, LogType.ERR, "CommonController", "GetInPatientDepartment", ex.ToString)
-                Dim oErrCommonModel As New CommonModel
-                oResult.MessageInfo = oErrCommonModel.GetExceptionErrorMessage(piSessionId, piTerminalId, ex.ToString)
+                oResult.MessageInfo = oCommonModel.GetExceptionErrorMessage(piSessionId, piTerminalId, ex.ToString)
                 oResult.MessageInfo.ErrorHandle = 99
-                If Not oErrCommonModel Is Nothing Then
-                    oErrCommonModel = Nothing
-                End If
                 Return Json(oResult)
             Finally
                 oLogFileRW.WriteLog(piTerminalId, LogType.DEBUG, "CommonController", "GetInPatientDepartment", "終了")
@@ -2968,11 +2964,11 @@ Namespace Controllers
                 Return Json(oNowDateTimeModel)
             Catch ex As Exception
                 oLogFileRW.WriteLog(strTerminal, LogType.ERR, "CommonController", "GetNowDate", ex.ToString())
-                Dim oErrCommonModel As New CommonModel
-                oNowDateTimeModel.MessageInfo = oErrCommonModel.GetExceptionErrorMessage(strSession, strTerminal, ex.ToString)
+                Dim oCommonModel As New CommonModel
+                oNowDateTimeModel.MessageInfo = oCommonModel.GetExceptionErrorMessage(strSession, strTerminal, ex.ToString)
                 oNowDateTimeModel.MessageInfo.ErrorHandle = 99
-                If Not oErrCommonModel Is Nothing Then
-                    oErrCommonModel = Nothing
+                If Not oCommonModel Is Nothing Then
+                    oCommonModel = Nothing
                 End If
                 If Not oCommon Is Nothing Then
                     oCommon = Nothing
